@@ -1,0 +1,148 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using Grasshopper.Kernel;
+using Rhino.Geometry;
+using Parakeet.Properties;
+using ArabesquePattern;
+
+namespace Parakeet
+{
+    /// <summary>
+    /// Creates an instance of a component
+    /// </summary>
+    public class RemoveDuplicateSurface : GH_Component
+    {
+        /// <summary>
+        /// Initializes a new instance of the RemoveDuplicateSurface class.
+        /// </summary>
+        public RemoveDuplicateSurface()
+            : base("RemoveDuplicateSurface", "RemoveDupSrf",
+                "Removes identical Surfaces from a List",
+                "Parakeet", "Surface")
+        {
+        }
+
+        /// <summary>
+        /// Registers all the input parameters for this component.
+        /// </summary>
+        /// <param name="pManager">The Parameter list to add the parameters to.</param>
+        protected override void RegisterInputParams(GH_Component.GH_InputParamManager pManager)
+        {
+            pManager.AddSurfaceParameter("Surfaces", "S", "Surfaces to clean", GH_ParamAccess.list);
+        }
+
+        /// <summary>
+        /// Registers all the output parameters for this component.
+        /// </summary>
+        /// <param name="pManager">The Parameter list to add the parameters to.</param>
+        protected override void RegisterOutputParams(GH_Component.GH_OutputParamManager pManager)
+        {
+            pManager.AddSurfaceParameter("Surfaces", "S", "Unique surfaces", GH_ParamAccess.list);
+            pManager.AddIntegerParameter("Unique Surfaces indexes", "Si", "Indexes of unique surfaces in input list", GH_ParamAccess.list);
+        }
+
+        /// <summary>
+        /// Called Each time the Component recalculates its outputs. This is the core of the component
+        /// and the most important part of the computation of the computable instance in GH.
+        /// </summary>
+        /// <param name="DA">The Data Access instance in which we store Input and get buffered Output.</param>
+        protected override void SolveInstance(IGH_DataAccess DA)
+        {
+            // The validity-period check runs before any input is read. If it fails, the component
+            // shows a warning and returns with both outputs left empty.
+            Time timeclass = new Time();
+            if (!timeclass.TimeChecking())
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, timeclass.GetMessage());
+                return;
+            }
+
+            List<Surface> inputsrf = new List<Surface>();
+            List<Surface> uniquesrf = new List<Surface>();
+            List<int> indexlist = new List<int>();
+            // With no surfaces connected, the component returns here and sets neither output.
+            if (!DA.GetDataList(0, inputsrf)) { return; }
+
+            // This one set is shared by every surface, so each sample point is checked against the
+            // points of all earlier surfaces.
+            HashSet<Point3d> mainpointlist = new HashSet<Point3d>();
+            List<Point3d> pt1srf = new List<Point3d>();
+            List<Point3d> pt2srf = new List<Point3d>();
+            List<Point3d> pt3srf = new List<Point3d>();
+            List<Point3d> pt4srf = new List<Point3d>();
+            List<Point3d> pt5srf = new List<Point3d>();
+
+            List<Surface> unqsrf = new List<Surface>();
+            List<int> unqsrfindex = new List<int>();
+
+
+
+            foreach (var srf in inputsrf)
+            {
+                // Both domains are set to 0..1 on each input surface, so the same parameters
+                // sample the same fractions of every surface whatever its original domain.
+                Interval domain = new Interval(0, 1);
+                srf.SetDomain(0, domain);
+                srf.SetDomain(1, domain);
+
+                // Five points along the parameter diagonal stand in for the whole surface.
+                // Surfaces that match at these five points count as identical.
+                pt1srf.Add(srf.PointAt(1, 1));
+                pt2srf.Add(srf.PointAt(0, 0));
+                pt3srf.Add(srf.PointAt(0.25, 0.25));
+                pt4srf.Add(srf.PointAt(0.50, 0.50));
+                pt5srf.Add(srf.PointAt(0.85, 0.85));
+             
+
+            }
+
+            // Loop indexes line up with inputsrf, since exactly one point per surface went into
+            // each list.
+            for (int i = 0; i < pt1srf.Count; i++)
+            {
+                // A surface is kept only if all five of its points are new. Because && stops at
+                // the first repeat, the later points of that surface are never added. Points added
+                // before the repeat stay in the set and count against later surfaces. Point3d
+                // compares exact coordinates, so no tolerance applies. The first of several
+                // matching surfaces is the one kept.
+                if (mainpointlist.Add(pt1srf[i]) && mainpointlist.Add(pt2srf[i]) && mainpointlist.Add(pt3srf[i]) && mainpointlist.Add(pt4srf[i]) && mainpointlist.Add(pt5srf[i]))
+                {
+                    unqsrf.Add(inputsrf[i]);
+                    unqsrfindex.Add(i);
+                }
+
+                
+            }
+         
+            uniquesrf = unqsrf;
+            indexlist = unqsrfindex;
+
+            // The two outputs run in parallel: the surface at output position k came from the
+            // input index at position k.
+            DA.SetDataList(0, uniquesrf);
+            DA.SetDataList(1, indexlist);
+
+
+        }
+
+        /// <summary>
+        /// Provides an Icon for the component.
+        /// </summary>
+        protected override System.Drawing.Bitmap Icon
+        {
+            get
+            {
+                return Resources._00_dupsrf;
+            }
+        }
+
+        /// <summary>
+        /// Gets the unique ID for this component. Do not change this ID after release.
+        /// </summary>
+        public override Guid ComponentGuid
+        {
+            get { return new Guid("0c9d5c70-2c48-426b-b49a-1ad1bd525708"); }
+        }
+    }
+}
