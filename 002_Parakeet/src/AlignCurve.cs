@@ -1,4 +1,4 @@
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper.Kernel;
 using Rhino;
 using Rhino.Geometry;

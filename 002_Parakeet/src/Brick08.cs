@@ -1,4 +1,4 @@
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Rhino.Geometry;
 using System;
 using System.Collections.Generic;

@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using System.Linq;
 using System.Text.RegularExpressions;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper.Kernel;
 
 namespace Parakeet

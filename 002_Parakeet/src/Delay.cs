@@ -1,4 +1,4 @@
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using System;
 using Grasshopper.Kernel;
 using Parakeet.Properties;

@@ -8,7 +8,7 @@ using Rhino.Geometry.Intersect;
 using Accord.MachineLearning.Structures;
 using Rhino.Collections;
 using System.Windows.Forms;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using System.Linq;
 
 namespace Parakeet

@@ -5,7 +5,7 @@ using Grasshopper;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using System.Drawing;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using System.Runtime.Remoting.Metadata.W3cXsd2001;
 using System.Security;
 using System.Security.Permissions;

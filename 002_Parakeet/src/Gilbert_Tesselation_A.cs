@@ -8,7 +8,7 @@ using Grasshopper;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using System.Drawing;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Rhino.Geometry.Intersect;
 
 namespace Parakeet

@@ -8,7 +8,7 @@ using Grasshopper;
 using System.Windows.Forms;
 using Parakeet.Properties;
 using System.Drawing;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

@@ -4,7 +4,7 @@ using Grasshopper.Kernel;
 using Parakeet.Properties;
 using Rhino.Geometry;
 using System.Drawing;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

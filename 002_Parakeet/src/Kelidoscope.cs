@@ -8,7 +8,7 @@ using Rhino;
 using Grasshopper.Kernel.Data;
 using System.Drawing;
 using Parakeet.Properties;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Rhino.Geometry.Intersect;
 
 namespace Parakeet

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper;
 using Grasshopper.Kernel;
 using Rhino;

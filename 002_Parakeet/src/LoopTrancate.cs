@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper;
 using Grasshopper.Kernel.Data;
 using Grasshopper.Kernel.Parameters;

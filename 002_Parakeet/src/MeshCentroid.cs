@@ -1,5 +1,5 @@
 using System;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 

@@ -6,7 +6,7 @@ using System.Drawing;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 using Grasshopper;
 using Grasshopper.Kernel.Data;

@@ -1,7 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper.Kernel;
 using Rhino.UI;
 

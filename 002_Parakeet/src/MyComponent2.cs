@@ -4,6 +4,7 @@ using System.Linq;
 
 using Grasshopper.Kernel;
 using Rhino.Geometry;
+using Rhino.Geometry.Intersect;
 
 
 namespace Parakeet

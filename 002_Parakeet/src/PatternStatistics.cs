@@ -1,4 +1,4 @@
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper.GUI;
 using Grasshopper.GUI.Canvas;
 using Grasshopper.Kernel;

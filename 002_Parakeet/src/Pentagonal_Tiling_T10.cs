@@ -3,7 +3,8 @@ using System.Collections.Generic;
 
 using Grasshopper.Kernel;
 using Rhino.Geometry;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
+using Utility = System.Math;
 
 namespace Parakeet
 {

@@ -10,7 +10,7 @@ using Grasshopper.GUI.Canvas;
 using Rhino.Geometry;
 using Grasshopper.Kernel.Parameters;
 using System.Drawing.Drawing2D;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

@@ -6,7 +6,7 @@ using Rhino.Geometry;
 using Rhino.Collections;
 
 using Accord.MachineLearning;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using System.Windows.Forms;
 
 namespace Parakeet

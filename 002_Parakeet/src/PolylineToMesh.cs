@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 

@@ -3,7 +3,7 @@ using System.Drawing;
 using Grasshopper.Kernel;
 using Parakeet.Properties;
 using Rhino.Geometry;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

@@ -2,7 +2,7 @@ using System;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using Accord.Collections;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using Grasshopper.Kernel;
 using Parakeet.Properties;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

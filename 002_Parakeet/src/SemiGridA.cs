@@ -5,7 +5,7 @@ using Grasshopper;
 using Grasshopper.Kernel;
 using Grasshopper.Kernel.Data;
 using Grasshopper.Kernel.Types;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Rhino;
 using Rhino.Geometry;
 using Rhino.Collections;

@@ -8,7 +8,6 @@ using Rhino.Display;
 using Rhino.Collections;
 using Rhino.Geometry.Collections;
 using Grasshopper;
-using Archimedes.Library;
 using System.Drawing.Text;
 using Grasshopper.GUI;
 

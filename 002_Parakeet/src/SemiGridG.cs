@@ -9,7 +9,7 @@ using Grasshopper.Kernel.Types;
 using Rhino;
 using Rhino.Geometry;
 using Rhino.Collections;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using System.Drawing;
 // In order to load the result of this wizard, you will also need to
 // add the output bin/ folder of this project to the list of loaded
@@ -80,9 +80,9 @@ namespace Parakeet
                     Vector3d c1 = P.XAxis;
                     Vector3d c2 = P.YAxis;
                     // The column step is 2*S along X. The row step is 2*S*cos(30 degrees) =
-                    // S*sqrt(3) along Y, which is about 1.732 for S = 1. Rows are not staggered.
+                    // S*sqrt(3) along Y, which is about 1.732 for S = 1. Each row shifts S along X.
                     Point3d pt = P.Origin + i * 2 * S * c1;
-                    pt += 2 * S * Math.Cos(Math.PI / 6) * j * c2;
+                    pt += 2 * S * Math.Cos(Math.PI / 6) * j * c2 + S * j * c1;
                     // Each cell keeps the base plane axes and only moves its origin.
                     polylines2.AddRange(Lpl(new Plane(pt, P.XAxis, P.YAxis), S));
                 }

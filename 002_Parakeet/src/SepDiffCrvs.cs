@@ -7,7 +7,7 @@ using Grasshopper.Kernel;
 using Grasshopper.Kernel.Data;
 using Grasshopper.Kernel.Special;
 using Accord.Collections;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 namespace Parakeet
 {

@@ -12,7 +12,7 @@ using Parakeet.Properties;
 using System.Security.Cryptography;
 using System.CodeDom.Compiler;
 using System.Resources;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 using Rhino.Display;
 using Grasshopper.GUI;
 using Rhino.Commands;

@@ -7,7 +7,7 @@ using Grasshopper.Kernel.Data;
 using Grasshopper.Kernel.Types;
 using Rhino.Geometry;
 using Rhino.Geometry.Intersect;
-using ArabesquePattern;
+using static Parakeet.ArabesquePattern;
 
 
 // In order to load the result of this wizard, you will also need to

@@ -1,0 +1,105 @@
+// GhRun: the host's part on the command line.
+//   GhRun list
+//   GhRun run "<name or nickname>" [NICK=VALUE | NICK{0;1}=VALUE]... [--beside "<name>"]...
+//             [--solutions N] [--menu "<item text>"] [--doubleclick]
+//   GhRun chart FILE [theme] [type]
+using System;
+using System.Linq;
+using System.Text.RegularExpressions;
+using System.Windows.Forms;
+using Grasshopper.GUI;
+using Grasshopper.Kernel;
+using Grasshopper.Kernel.Data;
+
+namespace GhRun
+{
+    public static class Program
+    {
+        [STAThread]
+        public static int Main(string[] args)
+        {
+            try
+            {
+                switch (args.FirstOrDefault())
+                {
+                    case "list": List(); return 0;
+                    case "run" when args.Length >= 2: return Run(args);
+                    case "chart" when args.Length >= 2: return Chart.Show(args[1], args.ElementAtOrDefault(2), args.ElementAtOrDefault(3));
+                }
+                Console.Error.WriteLine("usage: GhRun list | run \"<name or nickname>\" [NICK=VALUE]... [--beside NAME] [--solutions N] [--menu TEXT] [--doubleclick] | chart FILE [theme] [type]");
+                return 2;
+            }
+            catch (ArgumentException e)
+            {
+                Console.Error.WriteLine(e.Message);
+                return 1;
+            }
+        }
+
+        private static void List()
+        {
+            var all = Loader.All().ToList();
+            foreach (var (plugin, c) in all.OrderBy(x => x.plugin.Name).ThenBy(x => x.component.Category)
+                         .ThenBy(x => x.component.SubCategory).ThenBy(x => x.component.Name))
+                Console.Write(Printer.Component(plugin, c));
+            foreach (var g in all.GroupBy(x => x.plugin))
+                Console.WriteLine($"{g.Key.Name} {g.Key.Version}: {g.Count()} components");
+            Console.WriteLine($"total: {all.Count} components");
+        }
+
+        private static int Run(string[] args)
+        {
+            var session = new Session();
+            int solutions = 1;
+            string menu = null;
+            bool doubleClick = false;
+            var inputs = new System.Collections.Generic.List<string>();
+            for (int i = 2; i < args.Length; i++)
+            {
+                switch (args[i])
+                {
+                    case "--beside": session.Place(args[++i]); break;
+                    case "--solutions": solutions = int.Parse(args[++i]); break;
+                    case "--menu": menu = args[++i]; break;
+                    case "--doubleclick": doubleClick = true; break;
+                    default: inputs.Add(args[i]); break;
+                }
+            }
+            var comp = session.Place(args[1]);
+            var units = Rhino.RhinoDoc.ActiveDoc.ModelUnitSystem;
+            foreach (var a in inputs)
+            {
+                var m = Regex.Match(a, @"^([^={]+)(\{([\d;]+)\})?=(.*)$", RegexOptions.Singleline);
+                if (!m.Success) throw new ArgumentException($"Input must be NICK=VALUE or NICK{{0;1}}=VALUE: {a}");
+                var path = m.Groups[3].Success ? new GH_Path(m.Groups[3].Value.Split(';').Select(int.Parse).ToArray()) : null;
+                session.FeedText(comp, m.Groups[1].Value, path, m.Groups[4].Value);
+            }
+            session.Solve();
+            session.SolveScheduled(solutions - 1);
+            if (menu != null)
+            {
+                var dropDown = new ContextMenuStrip();
+                comp.AppendMenuItems(dropDown);
+                var item = dropDown.Items.OfType<ToolStripMenuItem>().FirstOrDefault(x => x.Text == menu)
+                           ?? throw new ArgumentException($"{comp.Name} has no menu item \"{menu}\"");
+                item.PerformClick();
+            }
+            if (doubleClick)
+                comp.Attributes.RespondToMouseDoubleClick(Grasshopper.Instances.ActiveCanvas,
+                    new GH_CanvasMouseEvent(comp.Attributes.Pivot, MouseButtons.Left));
+            Console.Write(Printer.Outputs(comp));
+            if (session.Document.Objects.Any(o => o != comp && !o.NickName.StartsWith("GhRun ")) || menu != null || doubleClick)
+            {
+                Console.WriteLine("Document:");
+                Console.Write(Printer.Document(session.Document));
+            }
+            var rhinoDoc = Rhino.RhinoDoc.ActiveDoc;
+            if (rhinoDoc != null && (rhinoDoc.Objects.Any() || rhinoDoc.ModelUnitSystem != units))
+            {
+                Console.WriteLine($"Rhino document: units {rhinoDoc.ModelUnitSystem}");
+                foreach (var o in rhinoDoc.Objects) Console.WriteLine("  " + Rhino.RhinoApp.Describe(rhinoDoc, o));
+            }
+            return 0;
+        }
+    }
+}

@@ -1,0 +1,55 @@
+// Stand-in for Grasshopper's object attributes (layout on the canvas and mouse responses): the
+// host can't be had here. Attributes keep a pivot and bounds; nothing is drawn.
+using System.Drawing;
+using Grasshopper.GUI;
+using Grasshopper.GUI.Canvas;
+
+namespace Grasshopper.Kernel
+{
+    public interface IGH_Attributes
+    {
+        PointF Pivot { get; set; }
+        RectangleF Bounds { get; set; }
+        IGH_DocumentObject DocObject { get; }
+        GH_ObjectResponse RespondToMouseDoubleClick(GH_Canvas sender, GH_CanvasMouseEvent e);
+    }
+}
+
+namespace Grasshopper.Kernel.Attributes
+{
+    public abstract class GH_Attributes<T> : IGH_Attributes where T : IGH_DocumentObject
+    {
+        private PointF m_pivot;
+
+        protected GH_Attributes(T owner) { Owner = owner; Bounds = new RectangleF(0, 0, 100, 40); }
+
+        public T Owner { get; }
+        public IGH_DocumentObject DocObject => Owner;
+
+        // The bounds move with the pivot.
+        public PointF Pivot
+        {
+            get => m_pivot;
+            set { Bounds = new RectangleF(value.X, value.Y, Bounds.Width, Bounds.Height); m_pivot = value; }
+        }
+
+        public RectangleF Bounds { get; set; }
+
+        public virtual GH_ObjectResponse RespondToMouseDoubleClick(GH_Canvas sender, GH_CanvasMouseEvent e) => GH_ObjectResponse.Ignore;
+    }
+
+    public class GH_ComponentAttributes : GH_Attributes<IGH_Component>
+    {
+        public GH_ComponentAttributes(IGH_Component owner) : base(owner) { }
+    }
+
+    public class GH_FloatingParamAttributes : GH_Attributes<IGH_Param>
+    {
+        public GH_FloatingParamAttributes(IGH_Param owner) : base(owner) { }
+    }
+
+    public class GH_GroupAttributes : GH_Attributes<IGH_DocumentObject>
+    {
+        public GH_GroupAttributes(IGH_DocumentObject owner) : base(owner) { }
+    }
+}
