@@ -380,10 +380,8 @@ namespace Parakeet
                             newtmparc.setPoints(ctrlPts);
 
                             Point3d A = ctrlPts[0];
-                            // ctrlPts holds the ten samples of one arc, so this index equals 9
-                            // only for p=10; for other p it is a middle sample, or out of range
-                            // when p exceeds 10.
-                            Point3d B = ctrlPts[IdPts.Count - 1];
+                            // B is the arc's last sample, its other end (ctrlPts holds the ten samples of one arc).
+                            Point3d B = ctrlPts[ctrlPts.Count - 1];
                             Point3d D = MobiusInverse(MobPt_2, 1, ctrlPts[0]);
 
 

@@ -122,9 +122,7 @@ namespace Parakeet
                         {
                             Point3d barycenter = new Point3d();
 
-                            // crvVertices is only cleared after the loop, so Greville points pile
-                            // up across curves and the average mixes in points from earlier
-                            // curves.
+                            crvVertices.Clear();
                             crvVertices.AddRange((crv3.ToNurbsCurve()).GrevillePoints());
                             // The last point is skipped because a closed curve repeats its first
                             // point at the end. A square gives 5 points, and the average of the
@@ -150,7 +148,6 @@ namespace Parakeet
 
 
                         }
-                        crvVertices.Clear();
 
                         // A single hit is still accepted to absorb tolerance noise along the
                         // shared edge; two or more hits mean the mirror overlaps and is dropped.
@@ -164,14 +161,11 @@ namespace Parakeet
 
                         }
 
-                        // The break skips the crashPts.Clear below, but the next segment loop
-                        // starts with a fresh crv, and the list is cleared before the next
-                        // decision.
+                        crashPts.Clear();
                         if (count >= branchNr)
                         {
                             break;
                         }
-                        crashPts.Clear();
                         j += 1;
                     }
 

@@ -111,6 +111,8 @@ namespace GhRun
             {
                 if (obj is GH_Group g)
                     sb.AppendLine($"  group \"{g.NickName}\" colour {g.Colour.A},{g.Colour.R},{g.Colour.G},{g.Colour.B} members: {string.Join(", ", g.Objects().Select(o => o.Name))}");
+                else if (obj is GH_ValueList list)
+                    sb.AppendLine($"  {obj.Name} ({obj.NickName}) items: {string.Join(", ", list.ListItems.Select(i => $"{i.Name}={i.Expression}{(i.Selected ? " (selected)" : "")}"))}{(list.Recipients.Any(r => r.WireDisplay == GH_ParamWireDisplay.faint) ? ", wire faint" : "")}");
                 else
                     sb.AppendLine($"  {obj.Name} ({obj.NickName})");
                 // A floating parameter's data, unless it is one GhRun placed to feed an input.

@@ -1,7 +1,8 @@
 // GhRun: the host's part on the command line.
 //   GhRun list
 //   GhRun run "<name or nickname>" [NICK=VALUE | NICK{0;1}=VALUE]... [--beside "<name>"]...
-//             [--solutions N] [--menu "<item text>"] [--doubleclick]
+//             [--solutions N] [--menu "<item text>"] [--doubleclick] [--valuelist NICK "name=value;..."]
+//             [--press] (press every button in the document after the first solution)
 //   GhRun chart FILE [theme] [type]
 using System;
 using System.Linq;
@@ -10,6 +11,7 @@ using System.Windows.Forms;
 using Grasshopper.GUI;
 using Grasshopper.Kernel;
 using Grasshopper.Kernel.Data;
+using Grasshopper.Kernel.Special;
 
 namespace GhRun
 {
@@ -53,7 +55,9 @@ namespace GhRun
             int solutions = 1;
             string menu = null;
             bool doubleClick = false;
+            bool press = false;
             var inputs = new System.Collections.Generic.List<string>();
+            var lists = new System.Collections.Generic.List<(string nick, string items)>();
             for (int i = 2; i < args.Length; i++)
             {
                 switch (args[i])
@@ -62,6 +66,8 @@ namespace GhRun
                     case "--solutions": solutions = int.Parse(args[++i]); break;
                     case "--menu": menu = args[++i]; break;
                     case "--doubleclick": doubleClick = true; break;
+                    case "--valuelist": lists.Add((args[i + 1], args[i + 2])); i += 2; break;
+                    case "--press": press = true; break;
                     default: inputs.Add(args[i]); break;
                 }
             }
@@ -74,8 +80,23 @@ namespace GhRun
                 var path = m.Groups[3].Success ? new GH_Path(m.Groups[3].Value.Split(';').Select(int.Parse).ToArray()) : null;
                 session.FeedText(comp, m.Groups[1].Value, path, m.Groups[4].Value);
             }
+            foreach (var (nick, items) in lists)
+            {
+                var list = session.Place(new GH_ValueList());
+                foreach (var kv in items.Split(';').Select(x => x.Split(new[] { '=' }, 2)))
+                    list.ListItems.Add(new GH_ValueListItem(kv[0], kv.Length > 1 ? kv[1] : kv[0]));
+                Session.Input(comp, nick).AddSource(list);
+            }
             session.Solve();
             session.SolveScheduled(solutions - 1);
+            if (press)
+                foreach (var button in session.Document.Objects.OfType<GH_ButtonObject>().ToList())
+                {
+                    button.ButtonDown = true;
+                    button.ExpireSolution(true);
+                    button.ButtonDown = false;
+                    button.ExpireSolution(true);
+                }
             if (menu != null)
             {
                 var dropDown = new ContextMenuStrip();

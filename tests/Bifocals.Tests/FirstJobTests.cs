@@ -1,6 +1,7 @@
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
+using GH_IO.Serialization;
 using GhRun;
 using Grasshopper;
 using Grasshopper.GUI;
@@ -45,6 +46,48 @@ namespace Bifocals.Tests
             Assert.Equal(Grasshopper.GUI.Canvas.GH_ObjectResponse.Handled, response);
             Assert.Equal("Inactive", bifocals.Message);
             Assert.Empty(s.Document.Objects.OfType<GH_Group>());
+        }
+    
+
+        [Fact]
+        public void Bifocals_ExceptionInputSkipsThatName()
+        {
+            var s = new Session();
+            s.Place("Polygon by Area");
+            var bifocals = s.Place("Bifocals");
+            s.Feed(bifocals, "E", "Polygon by Area");
+            s.Solve();
+
+            // Only the parameter that feeds E is labelled: the named component is skipped.
+            Assert.DoesNotContain(s.Document.Objects.OfType<GH_Group>(), g => g.NickName == "Polygon by Area");
+        }
+
+        [Fact]
+        public void Bifocals_DefaultExceptionsOffLabelsItselfToo()
+        {
+            var (s, other, bifocals) = Setup();
+            var menu = new ContextMenuStrip();
+            bifocals.AppendMenuItems(menu);
+            menu.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "Use Default Exceptions").PerformClick();
+
+            var names = s.Document.Objects.OfType<GH_Group>().Select(g => g.NickName).OrderBy(n => n);
+            Assert.Equal(new[] { "Bifocals", "Polygon by Area" }, names);
+        }
+
+        [Fact]
+        public void Bifocals_WriteAndReadKeepTheState()
+        {
+            var (s, other, bifocals) = Setup();
+            bifocals.Attributes.RespondToMouseDoubleClick(Instances.ActiveCanvas,
+                new GH_CanvasMouseEvent(bifocals.Attributes.Pivot, MouseButtons.Left));
+            var chunk = new GH_LooseChunk("Bifocals");
+            Assert.True(bifocals.Write(chunk));
+            Assert.False(chunk.GetBoolean("isActive"));
+
+            var copy = (GH_Component)System.Activator.CreateInstance(bifocals.GetType());
+            Assert.Equal("Active", copy.Message);
+            Assert.True(copy.Read(chunk));
+            Assert.Equal("Inactive", copy.Message);
         }
     }
 }

@@ -13,9 +13,7 @@ namespace GH_IO.Serialization
 
     public interface GH_IReader
     {
-        bool ItemExists(string name);
         bool GetBoolean(string name);
-        string GetString(string name);
         bool TryGetBoolean(string name, ref bool value);
         bool TryGetString(string name, ref string value);
     }
@@ -29,13 +27,11 @@ namespace GH_IO.Serialization
 
         public void SetBoolean(string name, bool value) => m_items[name] = value;
         public void SetString(string name, string value) => m_items[name] = value;
-        public bool ItemExists(string name) => m_items.ContainsKey(name);
 
         private T Get<T>(string name) =>
             m_items.TryGetValue(name, out object v) && v is T t ? t : throw new KeyNotFoundException($"No {typeof(T).Name} item named {name}");
 
         public bool GetBoolean(string name) => Get<bool>(name);
-        public string GetString(string name) => Get<string>(name);
 
         public bool TryGetBoolean(string name, ref bool value)
         {

@@ -107,7 +107,6 @@ namespace Grasshopper.Kernel
             internal GH_ParamManager(GH_Component owner, List<IGH_Param> list) { m_owner = owner; m_list = list; }
 
             public IGH_Param this[int index] => m_list[index];
-            public int ParamCount => m_list.Count;
             public void HideParameter(int index) => m_list[index].Hidden = true;
 
             private int Add<G>(GH_PersistentParam<G> p, string name, string nickname, string description, GH_ParamAccess access, IEnumerable defaults = null)

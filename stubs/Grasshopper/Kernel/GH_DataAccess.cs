@@ -15,7 +15,6 @@ namespace Grasshopper.Kernel
 {
     public interface IGH_DataAccess
     {
-        int Iteration { get; }
         bool GetData<T>(int index, ref T destination);
         bool GetData<T>(string name, ref T destination);
         bool GetDataList<T>(int index, List<T> list);
@@ -39,8 +38,6 @@ namespace Grasshopper.Kernel
             m_owner = owner; m_in = owner.Params.Input; m_out = owner.Params.Output;
         }
 
-        public int Iteration { get; private set; }
-
         public void Run(Action<IGH_DataAccess> solve)
         {
             int branches = 1, master = -1;
@@ -62,7 +59,6 @@ namespace Grasshopper.Kernel
                     m_listPath = items > 1 ? m_itemPath.AppendElement(m_item) : m_itemPath;
                     m_slots.Clear();
                     solve(this);
-                    Iteration++;
                 }
             }
         }

@@ -19,7 +19,6 @@ namespace Grasshopper.Kernel
         string SubCategory { get; set; }
         Guid InstanceGuid { get; }
         Guid ComponentGuid { get; }
-        GH_Exposure Exposure { get; }
         IGH_Attributes Attributes { get; set; }
         void CreateAttributes();
         void ExpireSolution(bool recompute);
@@ -59,7 +58,6 @@ namespace Grasshopper.Kernel
 
         protected virtual Bitmap Icon => Internal_Icon_24x24;
         protected virtual Bitmap Internal_Icon_24x24 => null;
-        public Bitmap Icon_24x24 => Icon;
 
         public abstract void CreateAttributes();
         public virtual void ExpireSolution(bool recompute) { if (recompute) m_document?.NewSolution(false); }

@@ -8,7 +8,7 @@ namespace Grasshopper.Kernel
     [Flags]
     public enum GH_Exposure
     {
-        hidden = 1, primary = 2, secondary = 4, tertiary = 8, quarternary = 16,
+        primary = 2, secondary = 4, tertiary = 8, quarternary = 16,
         quinary = 32, senary = 64, septenary = 128, obscure = 256
     }
 
@@ -19,5 +19,5 @@ namespace Grasshopper.Kernel
 
 namespace Grasshopper.GUI.Canvas
 {
-    public enum GH_ObjectResponse { Ignore, Capture, Release, Handled }
+    public enum GH_ObjectResponse { Ignore, Handled }
 }

@@ -13,7 +13,6 @@ namespace Grasshopper.Kernel
 {
     public interface IGH_Param : IGH_ActiveObject
     {
-        Type Type { get; }
         string TypeName { get; }
         GH_ParamAccess Access { get; set; }
         bool Optional { get; set; }
@@ -40,7 +39,6 @@ namespace Grasshopper.Kernel
         protected GH_Param(string name, string nickname, string description, string category, string subCategory, GH_ParamAccess access)
             : base(name, nickname, description, category, subCategory) { Access = access; }
 
-        public Type Type => typeof(T);
         public virtual string TypeName => typeof(T).Name.Substring(3);
         public GH_ParamAccess Access { get; set; }
         public bool Optional { get; set; }

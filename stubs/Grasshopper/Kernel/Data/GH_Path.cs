@@ -15,7 +15,6 @@ namespace Grasshopper.Kernel.Data
         public GH_Path(params int[] indices) { m_indices = indices == null || indices.Length == 0 ? new[] { 0 } : (int[])indices.Clone(); }
         public GH_Path(GH_Path other) : this(other.m_indices) { }
 
-        public int[] Indices => (int[])m_indices.Clone();
         public int Length => m_indices.Length;
 
         public GH_Path AppendElement(int index) => new GH_Path(m_indices.Concat(new[] { index }).ToArray());
@@ -94,11 +93,8 @@ namespace Grasshopper
 
     public class DataTree<T> : GH_SortedTree<T>, IGH_DataTree
     {
-        public List<List<T>> Branches => m_branches;
-
         public void Add(T data, GH_Path path) => EnsurePath(path).Add(data);
         public void AddRange(IEnumerable<T> data, GH_Path path) => EnsurePath(path).AddRange(data);
-        public List<T> Branch(GH_Path path) => (List<T>)get_Branch(path);
         public List<T> Branch(int index) => m_branches[index];
     }
 }

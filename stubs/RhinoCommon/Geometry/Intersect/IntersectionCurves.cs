@@ -99,7 +99,7 @@ namespace Rhino.Geometry.Intersect
                                 r.Add(new IntersectionEvent { IsOverlap = true, ParameterA = sa0, ParameterB = sb0, PointA = a.PointAt(sa0), PointB = b.PointAt(sb0), OverlapA = new Interval(sa0, sa1), OverlapB = new Interval(sb0, sb1) });
                                 continue;
                             }
-                            u = (lo + hi) / 2; v = Math.Max(0, Math.Min(1, lb.ClosestParameter(la.PointAt(u))));
+                            u = Math.Max(0, Math.Min(1, (lo + hi) / 2)); v = Math.Max(0, Math.Min(1, lb.ClosestParameter(la.PointAt(u))));
                         }
                     }
                     double s = ta[i] + u * (ta[i + 1] - ta[i]), t = tb[j] + v * (tb[j + 1] - tb[j]);
@@ -131,6 +131,8 @@ namespace Rhino.Geometry.Intersect
                 if (last != null && e.IsOverlap && !last.IsOverlap && e.OverlapA.IncludesParameter(last.ParameterA)) m.RemoveAt(m.Count - 1);
                 m.Add(e);
             }
+            // a touch at an overlap's end (e.g. across a closed curve's seam) is part of the overlap
+            m.RemoveAll(e => !e.IsOverlap && m.Any(o => o.IsOverlap && (a.PointAt(o.OverlapA.T0).DistanceTo(e.PointA) <= tol || a.PointAt(o.OverlapA.T1).DistanceTo(e.PointA) <= tol)));
             return m;
         }
     }

@@ -93,7 +93,7 @@ namespace Rhino.Geometry
             if (!IsClosed) return false;
             var mp = ClosestMeshPoint(point, 0);
             if (mp != null && mp.Point.DistanceTo(point) <= tolerance) return !strictlyIn;
-            var dir = new Vector3d(0.5773, 0.5774, 0.5775);
+            var dir = new Vector3d(0.3141, 0.5926, 0.7418); // skew, so rays from points at round offsets miss edges and corners
             int hits = 0;
             for (int f = 0; f < F.Count; f++)
                 foreach (var t in Triangles(f))
