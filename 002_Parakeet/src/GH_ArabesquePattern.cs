@@ -132,7 +132,7 @@ namespace Parakeet
                         p0[j] = crv0.PointAt(br);
                         v0[j] = crv0.TangentAt(br);
                     }
-                    for (int j = 0; j < BranchCount0; j++){
+                    for (int j = 1; j < BranchCount0; j++){
                         // The step length is scaled by a factor in [1−SD/2, 1+SD/2). SD 0.5 gives
                         // 0.75–1.25 × Size. SD 0 gives Next(100,100) = 100, so there is no
                         // deviation. m0 treats MD and MG the same way.

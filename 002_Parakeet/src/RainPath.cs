@@ -94,7 +94,7 @@ namespace Parakeet
                         int k = 0;
 
                         //rain calculation whatever
-                        for (double d = 0; d <= Math.PI * 2; d += (Math.PI * 2) / res) // whole Plane
+                        for (double d = 0; d < Math.PI * 2 + Math.PI / res; d += (Math.PI * 2) / res) // whole Plane
                         {
                             Point3d a = (p1.XAxis * Math.Cos(d) + p1.YAxis * Math.Sin(d)) * dist + p2; // point on the circle around the reference point
                             p3[k] = m.ClosestPoint(a); // collect list of points

@@ -105,8 +105,8 @@ namespace Parakeet
                 List<Curve> tilings = new List<Curve>();
                 lines.AddRange(pli.GetSegments());
                 // Segments 0/2 and 1/3 are opposite edges; only cells whose opposite edges match
-                // in length get curves.
-                if (lines[0].Length == lines[2].Length && lines[1].Length == lines[3].Length && lines.Count == 4)
+                // in length (within rounding) get curves.
+                if (Math.Abs(lines[0].Length - lines[2].Length) < Rhino.RhinoMath.ZeroTolerance && Math.Abs(lines[1].Length - lines[3].Length) < Rhino.RhinoMath.ZeroTolerance && lines.Count == 4)
                 {
                     // One input curve is reused on both edge pairs; the list stays at two items on
                     // later cells, so this only adds once.

@@ -75,11 +75,11 @@ Public Class MATH_Torus
         Dim u, v As Double
         v = v0 : u = u0
 
-        Do While u <= u1 + uStep
+        Do While u <= u1 + uStep / 2
             ' colCount restarts for each row, and only the last row's count reaches
             ' CreateFromPoints, so every row must add the same number of points.
             v = v0 : colCount = 0
-            Do While v <= v1 + vStep
+            Do While v <= v1 + vStep / 2
 
                 ' c is the distance from the z axis to the centre of the tube and r is the tube
                 ' radius. t multiplies v, so with t = 1 a 2π span of v goes once around the tube.

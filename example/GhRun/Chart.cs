@@ -30,15 +30,7 @@ namespace GhRun
         public static int Show(string file, string theme, string type)
         {
             var table = ReadCsv(file);
-            LunchBox.form_Chart form;
-            try { form = new LunchBox.form_Chart(table, theme ?? "Excel", type ?? "Column"); }
-            catch (NotImplementedException e)
-            {
-                // Mono's System.Windows.Forms.DataVisualization has the Chart type but not its members.
-                Console.Error.WriteLine($"form_Chart cannot open here: {e.TargetSite?.DeclaringType?.Name}.{e.TargetSite?.Name} is not implemented by this runtime.");
-                Console.Error.WriteLine($"table read from {file}: {table.Columns.Count} columns, {table.Rows.Count} rows");
-                return 3;
-            }
+            var form = new LunchBox.form_Chart(table, theme ?? "Excel", type ?? "Column");
             Application.Run(form);
             Console.WriteLine($"closed with theme \"{form._theme}\" and type \"{form._type}\"");
             return 0;

@@ -84,6 +84,14 @@ namespace GhRun
         public Session()
         {
             Instances.ActiveCanvas = new GH_Canvas { Document = Document };
+            // One editor window for the process, shown, holding the active canvas.
+            if (Instances.DocumentEditor == null)
+            {
+                Instances.DocumentEditor = new Grasshopper.GUI.GH_DocumentEditor();
+                Instances.DocumentEditor.Show();
+            }
+            Instances.DocumentEditor.Controls.Clear();
+            Instances.DocumentEditor.Controls.Add(Instances.ActiveCanvas);
             Rhino.RhinoDoc.ActiveDoc = new Rhino.RhinoDoc();
         }
 

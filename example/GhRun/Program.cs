@@ -114,6 +114,7 @@ namespace GhRun
                 Console.WriteLine("Document:");
                 Console.Write(Printer.Document(session.Document));
             }
+            if (!Grasshopper.Instances.DocumentEditor.Visible) Console.WriteLine("Editor: hidden");
             var rhinoDoc = Rhino.RhinoDoc.ActiveDoc;
             if (rhinoDoc != null && (rhinoDoc.Objects.Any() || rhinoDoc.ModelUnitSystem != units))
             {

@@ -139,10 +139,10 @@ namespace Parakeet.Tests
             for (int i = 0; i < 4; i++)
             {
                 var ctr = new Point3d(i < 2 ? 5 : 25, 5, 0);
-                Assert.Equal(ctr.DistanceTo(p[i].PointAtStart), 5, 9); Assert.Equal(ctr.DistanceTo(p[i].PointAtEnd), 5, 9);
+                Assert.Equal(5, ctr.DistanceTo(p[i].PointAtStart), 9); Assert.Equal(5, ctr.DistanceTo(p[i].PointAtEnd), 9);
                 Assert.Equal(5 * S2, p[i].PointAtStart.DistanceTo(p[i].PointAtEnd), 9);
                 // handles 1.875 inward (X = 7.5, Bf .25); the curve's middle is the mean of the two handles
-                Assert.Equal(ctr.DistanceTo(Mid(p[i])), 1.5625 * S2, 6);
+                Assert.Equal(1.5625 * S2, ctr.DistanceTo(Mid(p[i])), 6);
             }
         }
 
@@ -165,6 +165,7 @@ namespace Parakeet.Tests
             var a = Pl(p[0]);
             Assert.Equal(5, a.Count);
             At(a[0], 2.5, 0); At(a[2], 5, 5); At(a[4], 7.5, 0);
+            At(a[1], 1.8998, 2.9728, 3); // quarter of the far side's length, halfway from (3.75,0)
             Assert.Equal(a[1].X, 10 - a[3].X, 9); Assert.Equal(a[1].Y, a[3].Y, 9);
             Assert.Empty(Out(Run("PatternGenQ", "B", Poly(0, 0, 10, 0, 10, 10))));
         }
@@ -172,9 +173,9 @@ namespace Parakeet.Tests
         [Fact]
         public void PatternStatistics_SegmentExtremesAndClosedCount()
         {
-            var c = Run("PatternStat", "P", Square(), "P", Poly(0, 0, 2, 0), "P", new Circle(Point3d.Origin, 1).ToNurbsCurve());
+            var c = Run("PatternStat", "P", Square(), "P", Poly(0, 0, 2, 0), "P", new Circle(Point3d.Origin, 2).ToNurbsCurve());
             Assert.Equal(2, Session.Values<double>(c, "SS").Single(), 9);
-            Assert.Equal(10, Session.Values<double>(c, "LS").Single(), 9);
+            Assert.Equal(4 * Math.PI, Session.Values<double>(c, "LS").Single(), 9); // the circle is one segment
             Assert.Equal(2, Session.Values<int>(c, "R").Single());
             Assert.False(Session.Values<bool>(c, "I").Single());
         }

@@ -186,6 +186,7 @@ namespace Parakeet.Tests
         {
             Assert.Empty(Session.Items(Solve("hTilingA", "p", 4, "q", 4), "CP"));
             Assert.Equal(1 + 11, Session.Items(Solve("hTilingA", "p", 11, "q", 3, "S", 1), "CP").Count);
+            Assert.Equal(1 + 3, Session.Items(Solve("hTilingA", "p", 3, "q", 7, "S", 1), "CP").Count);   // cells told apart by their corners
         }
     }
 }

@@ -7,21 +7,13 @@ namespace Rhino.Collections
     public class RhinoList<T> : List<T>
     {
         public RhinoList() { }
-        public RhinoList(int capacity) : base(capacity) { }
         public RhinoList(IEnumerable<T> items) : base(items) { }
     }
 
     public class Point3dList : RhinoList<Point3d>
     {
         public Point3dList() { }
-        public Point3dList(int capacity) : base(capacity) { }
         public Point3dList(IEnumerable<Point3d> points) : base(points) { }
-        public Point3dList(params Point3d[] points) : base(points) { }
-        public Point3d First => this[0];
-        public Point3d Last => this[Count - 1];
-        public BoundingBox BoundingBox => new BoundingBox(this);
-        public void Add(double x, double y, double z) { Add(new Point3d(x, y, z)); }
         public void Transform(Transform xf) { for (int i = 0; i < Count; i++) this[i] = xf * this[i]; }
-        public Point3dList Duplicate() => new Point3dList(this);
     }
 }

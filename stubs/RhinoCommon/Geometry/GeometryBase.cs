@@ -17,7 +17,6 @@ namespace Rhino.Geometry
     {
         public virtual bool Transform(Transform xform) => false;
         public bool Translate(Vector3d translationVector) => Transform(Geometry.Transform.Translation(translationVector));
-        public bool Translate(double x, double y, double z) => Translate(new Vector3d(x, y, z));
         public bool Rotate(double angleRadians, Vector3d rotationAxis, Point3d rotationCenter) =>
             Transform(Geometry.Transform.Rotation(angleRadians, rotationAxis, rotationCenter));
         public bool Scale(double scaleFactor) => Transform(Geometry.Transform.Scale(Point3d.Origin, scaleFactor));
@@ -29,12 +28,6 @@ namespace Rhino.Geometry
         }
         // box in the plane's own coordinates
         public BoundingBox GetBoundingBox(Plane plane) => GetBoundingBox(Geometry.Transform.PlaneToPlane(plane, Plane.WorldXY));
-        public BoundingBox GetBoundingBox(Plane plane, out Box worldBox)
-        {
-            var bb = GetBoundingBox(plane);
-            worldBox = new Box(plane, bb);
-            return bb;
-        }
         public virtual GeometryBase Duplicate() => (GeometryBase)MemberwiseClone();
     }
 

@@ -365,19 +365,20 @@ namespace Rhino.Geometry
         public PolylineCurve ToPolyline(int mainSegmentCount, int subSegmentCount, double maxAngleRadians, double maxChordLengthRatio,
             double maxAspectRatio, double tolerance, double minEdgeLength, double maxEdgeLength, bool keepStartPoint)
         {
-            var ts = new List<double>(Breaks());
-            if (Degree != 1) ts = SampleParams().ToList();
+            // curved spans start whole when a tolerance or angle limits them, else from the fine polyline
+            var ts = Degree == 1 || tolerance > 0 || maxAngleRadians > 0 ? new List<double>(Breaks()) : SampleParams().ToList();
             if (mainSegmentCount > 0 && Degree != 1) ts = Enumerable.Range(0, mainSegmentCount + 1).Select(i => Domain.ParameterAt((double)i / mainSegmentCount)).ToList();
             var r = new List<Point3d> { PointAt(ts[0]) };
             void Add(double a, double b, int depth)
             {
-                Point3d pa = PointAt(a), pb = PointAt(b), pm = PointAt((a + b) / 2);
+                Point3d pa = PointAt(a), pb = PointAt(b); var ch = new Line(pa, pb);
                 double len = pa.DistanceTo(pb);
-                bool split = depth < 12 && (minEdgeLength <= 0 || len / 2 >= minEdgeLength) && (
+                int k = maxEdgeLength > 0 && len > maxEdgeLength ? (int)Math.Ceiling(len / maxEdgeLength) : 2; // even pieces under the length limit
+                bool split = depth < 12 && (minEdgeLength <= 0 || len / k >= minEdgeLength) && (
                     (maxEdgeLength > 0 && len > maxEdgeLength) ||
-                    (tolerance > 0 && new Line(pa, pb).DistanceTo(pm, true) > tolerance) ||
+                    (tolerance > 0 && new[] { 0.25, 0.5, 0.75 }.Any(f => ch.DistanceTo(PointAt(a + (b - a) * f), true) > tolerance)) ||
                     (maxAngleRadians > 0 && Vector3d.VectorAngle(DerivAt(a), DerivAt(b - 1e-9 * (b - a))) > maxAngleRadians));
-                if (split) { Add(a, (a + b) / 2, depth + 1); Add((a + b) / 2, b, depth + 1); }
+                if (split) for (int i = 0; i < k; i++) Add(a + (b - a) * i / k, a + (b - a) * (i + 1) / k, depth + 1);
                 else r.Add(pb);
             }
             for (int i = 0; i + 1 < ts.Count; i++) Add(ts[i], ts[i + 1], 0);

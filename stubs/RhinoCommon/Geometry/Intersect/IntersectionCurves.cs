@@ -71,6 +71,8 @@ namespace Rhino.Geometry.Intersect
             double[] ta = a.SampleParams(), tb = self ? ta : b.SampleParams();
             Point3d[] pa = ta.Select(a.PointAt).ToArray(), pb = self ? pa : tb.Select(b.PointAt).ToArray();
             double reach = tol + Sag(a, ta, pa) + (self ? Sag(a, ta, pa) : Sag(b, tb, pb));
+            BoundingBox boxA = new BoundingBox(pa), boxB = new BoundingBox(pb);
+            if (boxB.Min.X > boxA.Max.X + reach || boxB.Max.X < boxA.Min.X - reach || boxB.Min.Y > boxA.Max.Y + reach || boxB.Max.Y < boxA.Min.Y - reach || boxB.Min.Z > boxA.Max.Z + reach || boxB.Max.Z < boxA.Min.Z - reach) return r;
             bool closed = self && a.IsClosed; int na = pa.Length - 1, nb = pb.Length - 1;
             double lenA = self ? a.GetLength() : 0;
             for (int i = 0; i < na; i++)

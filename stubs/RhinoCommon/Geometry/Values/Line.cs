@@ -1,4 +1,4 @@
-// Stand-in for the CAD host's Line, Interval and Ray3d value types (the host can't be had here). Exact geometry.
+// Stand-in for the CAD host's Line and Interval value types (the host can't be had here). Exact geometry.
 using System;
 
 namespace Rhino.Geometry
@@ -7,9 +7,7 @@ namespace Rhino.Geometry
     {
         public double T0, T1;
         public Interval(double t0, double t1) { T0 = t0; T1 = t1; }
-        public Interval(Interval other) { T0 = other.T0; T1 = other.T1; }
         public static Interval Unset => new Interval(RhinoMath.UnsetValue, RhinoMath.UnsetValue);
-        public double this[int i] { get => i == 0 ? T0 : T1; set { if (i == 0) T0 = value; else T1 = value; } }
         public double Min => Math.Min(T0, T1);
         public double Max => Math.Max(T0, T1);
         public double Mid => T0 == T1 ? T0 : 0.5 * (T0 + T1);
@@ -19,16 +17,6 @@ namespace Rhino.Geometry
         public double ParameterAt(double normalizedParameter) => (1 - normalizedParameter) * T0 + normalizedParameter * T1;
         public double NormalizedParameterAt(double t) => T1 != T0 ? (t - T0) / (T1 - T0) : (t == T0 ? 0 : RhinoMath.UnsetValue);
         public bool IncludesParameter(double t) => Min <= t && t <= Max;
-        public void Swap() { double t = T0; T0 = T1; T1 = t; }
-        public void Reverse() { double t = T0; T0 = -T1; T1 = -t; }
-        public void Grow(double v) { if (T0 <= T1) { if (v < T0) T0 = v; else if (v > T1) T1 = v; } else { if (v > T0) T0 = v; else if (v < T1) T1 = v; } }
-        public static Interval FromIntersection(Interval a, Interval b)
-        {
-            double lo = Math.Max(a.Min, b.Min), hi = Math.Min(a.Max, b.Max);
-            return lo <= hi ? new Interval(lo, hi) : Unset;
-        }
-        public static Interval operator +(Interval a, double d) => new Interval(a.T0 + d, a.T1 + d);
-        public static Interval operator -(Interval a, double d) => new Interval(a.T0 - d, a.T1 - d);
         public static bool operator ==(Interval a, Interval b) => a.T0 == b.T0 && a.T1 == b.T1;
         public static bool operator !=(Interval a, Interval b) => !(a == b);
         public bool Equals(Interval o) => this == o;
@@ -43,7 +31,6 @@ namespace Rhino.Geometry
         public Line(Point3d from, Point3d to) { From = from; To = to; }
         public Line(Point3d start, Vector3d span) { From = start; To = start + span; }
         public Line(Point3d start, Vector3d direction, double length) { var d = direction; d.Unitize(); From = start; To = start + d * length; }
-        public Line(double x0, double y0, double z0, double x1, double y1, double z1) { From = new Point3d(x0, y0, z0); To = new Point3d(x1, y1, z1); }
         public static Line Unset => new Line(Point3d.Unset, Point3d.Unset);
         public double FromX { get => From.X; set => From.X = value; }
         public double FromY { get => From.Y; set => From.Y = value; }
@@ -83,12 +70,6 @@ namespace Rhino.Geometry
         public NurbsCurve ToNurbsCurve() => NurbsCurve.CreateFromLine(this);
         public void Flip() { var t = From; From = To; To = t; }
         public bool Transform(Transform xf) { From = xf * From; To = xf * To; return true; }
-        public bool Extend(double distanceFrom, double distanceTo)
-        {
-            var d = UnitTangent;
-            From -= d * distanceFrom; To += d * distanceTo;
-            return true;
-        }
         public BoundingBox BoundingBox => new BoundingBox(new[] { From, To });
         public static bool operator ==(Line a, Line b) => a.From == b.From && a.To == b.To;
         public static bool operator !=(Line a, Line b) => !(a == b);
@@ -97,5 +78,4 @@ namespace Rhino.Geometry
         public override int GetHashCode() => From.GetHashCode() ^ (To.GetHashCode() * 31);
         public override string ToString() => From + "," + To;
     }
-
 }

@@ -24,9 +24,6 @@ namespace Rhino.Geometry
             YAxis = Vector3d.CrossProduct(ZAxis, XAxis); YAxis.Unitize();
         }
         public Plane(Point3d origin, Point3d xPoint, Point3d yPoint) : this(origin, xPoint - origin, yPoint - origin) { }
-        public Plane(Plane other) { this = other; }
-        public Plane(double a, double b, double c, double d)
-            : this(Math.Abs(a) >= Math.Abs(b) && Math.Abs(a) >= Math.Abs(c) ? new Point3d(-d / a, 0, 0) : Math.Abs(b) >= Math.Abs(c) ? new Point3d(0, -d / b, 0) : new Point3d(0, 0, -d / c), new Vector3d(a, b, c)) { }
 
         public static Plane WorldXY => new Plane { Origin = Point3d.Origin, XAxis = Vector3d.XAxis, YAxis = Vector3d.YAxis, ZAxis = Vector3d.ZAxis };
         public static Plane Unset => new Plane { Origin = Point3d.Unset, XAxis = Vector3d.Unset, YAxis = Vector3d.Unset, ZAxis = Vector3d.Unset };
@@ -45,12 +42,6 @@ namespace Rhino.Geometry
         }
         public Point3d ClosestPoint(Point3d p) { ClosestParameter(p, out double s, out double t); return PointAt(s, t); }
         public double DistanceTo(Point3d p) => (p - Origin) * ZAxis;
-        public bool RemapToPlaneSpace(Point3d p, out Point3d mapped)
-        {
-            Vector3d d = p - Origin;
-            mapped = new Point3d(d * XAxis, d * YAxis, d * ZAxis);
-            return true;
-        }
         public double ValueAt(Point3d p) => (p - Origin) * ZAxis;
         public void Flip() { Vector3d t = XAxis; XAxis = YAxis; YAxis = t; ZAxis = -ZAxis; }
         public bool Transform(Transform xf)
@@ -61,10 +52,8 @@ namespace Rhino.Geometry
             this = p;
             return true;
         }
-        public bool Translate(Vector3d delta) { Origin += delta; return true; }
         public bool Rotate(double angle, Vector3d axis) => Rotate(angle, axis, Origin);
         public bool Rotate(double angle, Vector3d axis, Point3d center) => Transform(Geometry.Transform.Rotation(angle, axis, center));
-        public bool Rotate(double sinAngle, double cosAngle, Vector3d axis) => Rotate(Math.Atan2(sinAngle, cosAngle), axis, Origin);
         public static bool FitPlaneToPoints(IEnumerable<Point3d> points, out Plane plane)
         {
             plane = Unset;

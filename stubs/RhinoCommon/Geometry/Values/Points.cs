@@ -1,5 +1,6 @@
 // Stand-in for the CAD host's point and vector value types (the host can't be had here). Exact arithmetic.
 using System;
+using System.Collections.Generic;
 
 namespace Rhino.Geometry
 {
@@ -13,35 +14,25 @@ namespace Rhino.Geometry
         public static Point3d Origin => new Point3d(0, 0, 0);
         public static Point3d Unset => new Point3d(RhinoMath.UnsetValue, RhinoMath.UnsetValue, RhinoMath.UnsetValue);
         public bool IsValid => RhinoMath.IsValidDouble(X) && RhinoMath.IsValidDouble(Y) && RhinoMath.IsValidDouble(Z);
-        public double this[int i]
-        {
-            get => i == 0 ? X : i == 1 ? Y : Z;
-            set { if (i == 0) X = value; else if (i == 1) Y = value; else Z = value; }
-        }
         public double DistanceTo(Point3d o) => Math.Sqrt(DistanceToSquared(o));
         public double DistanceToSquared(Point3d o) { double a = X - o.X, b = Y - o.Y, c = Z - o.Z; return a * a + b * b + c * c; }
         public void Transform(Transform xf) { this = xf * this; }
         public static Point3d operator +(Point3d a, Point3d b) => new Point3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         public static Point3d operator +(Point3d a, Vector3d b) => new Point3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         public static Point3d operator +(Vector3d a, Point3d b) => new Point3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
-        public static Point3d operator +(Point3d a, Vector3f b) => new Point3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         public static Vector3d operator -(Point3d a, Point3d b) => new Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
         public static Point3d operator -(Point3d a, Vector3d b) => new Point3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
-        public static Point3d operator -(Point3d a) => new Point3d(-a.X, -a.Y, -a.Z);
         public static Point3d operator *(Point3d a, double t) => new Point3d(a.X * t, a.Y * t, a.Z * t);
         public static Point3d operator *(double t, Point3d a) => new Point3d(a.X * t, a.Y * t, a.Z * t);
         public static Point3d operator /(Point3d a, double t) => new Point3d(a.X / t, a.Y / t, a.Z / t);
         public static bool operator ==(Point3d a, Point3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
         public static bool operator !=(Point3d a, Point3d b) => !(a == b);
-        public static bool operator <(Point3d a, Point3d b) => a.CompareTo(b) < 0;
-        public static bool operator >(Point3d a, Point3d b) => a.CompareTo(b) > 0;
         public static implicit operator Point3d(Point3f p) => new Point3d(p.X, p.Y, p.Z);
         public static explicit operator Point3d(Vector3d v) => new Point3d(v.X, v.Y, v.Z);
-        public static implicit operator Point3d(Point2d p) => new Point3d(p.X, p.Y, 0);
         // keeps each point that is farther than tolerance from every point kept before it
-        public static Point3d[] CullDuplicates(System.Collections.Generic.IEnumerable<Point3d> points, double tolerance)
+        public static Point3d[] CullDuplicates(IEnumerable<Point3d> points, double tolerance)
         {
-            var kept = new System.Collections.Generic.List<Point3d>();
+            var kept = new List<Point3d>();
             foreach (var p in points)
             {
                 bool dup = false;
@@ -61,11 +52,8 @@ namespace Rhino.Geometry
     {
         public float X, Y, Z;
         public Point3f(float x, float y, float z) { X = x; Y = y; Z = z; }
-        public static Point3f Origin => new Point3f(0, 0, 0);
         public double DistanceTo(Point3f o) => new Point3d(this).DistanceTo(new Point3d(o));
         public static explicit operator Point3f(Point3d p) => new Point3f((float)p.X, (float)p.Y, (float)p.Z);
-        public static Vector3f operator -(Point3f a, Point3f b) => new Vector3f(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
-        public static Point3f operator +(Point3f a, Vector3f b) => new Point3f(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         public static bool operator ==(Point3f a, Point3f b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
         public static bool operator !=(Point3f a, Point3f b) => !(a == b);
         public bool Equals(Point3f o) => this == o;
@@ -78,12 +66,7 @@ namespace Rhino.Geometry
     {
         public double X, Y;
         public Point2d(double x, double y) { X = x; Y = y; }
-        public Point2d(Point3d p) { X = p.X; Y = p.Y; }
-        public static Point2d Origin => new Point2d(0, 0);
         public double DistanceTo(Point2d o) => Math.Sqrt((X - o.X) * (X - o.X) + (Y - o.Y) * (Y - o.Y));
-        public static Point2d operator +(Point2d a, Point2d b) => new Point2d(a.X + b.X, a.Y + b.Y);
-        public static Point2d operator *(Point2d a, double t) => new Point2d(a.X * t, a.Y * t);
-        public static Point2d operator /(Point2d a, double t) => new Point2d(a.X / t, a.Y / t);
         public static bool operator ==(Point2d a, Point2d b) => a.X == b.X && a.Y == b.Y;
         public static bool operator !=(Point2d a, Point2d b) => !(a == b);
         public bool Equals(Point2d o) => this == o;
@@ -92,15 +75,12 @@ namespace Rhino.Geometry
         public override string ToString() => RhinoMath.Fmt(X) + "," + RhinoMath.Fmt(Y);
     }
 
-
-
     public struct Vector3d : IEquatable<Vector3d>
     {
         public double X, Y, Z;
         public Vector3d(double x, double y, double z) { X = x; Y = y; Z = z; }
         public Vector3d(Point3d p) { X = p.X; Y = p.Y; Z = p.Z; }
         public Vector3d(Vector3d v) { X = v.X; Y = v.Y; Z = v.Z; }
-        public Vector3d(Vector3f v) { X = v.X; Y = v.Y; Z = v.Z; }
         public static Vector3d Zero => new Vector3d(0, 0, 0);
         public static Vector3d XAxis => new Vector3d(1, 0, 0);
         public static Vector3d YAxis => new Vector3d(0, 1, 0);
@@ -121,7 +101,6 @@ namespace Rhino.Geometry
             X /= l; Y /= l; Z /= l;
             return true;
         }
-        public bool Reverse() { X = -X; Y = -Y; Z = -Z; return true; }
         public void Transform(Transform xf) { this = xf * this; }
         public bool Rotate(double angle, Vector3d axis)
         {
@@ -174,17 +153,7 @@ namespace Rhino.Geometry
     {
         public float X, Y, Z;
         public Vector3f(float x, float y, float z) { X = x; Y = y; Z = z; }
-        public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
-        public bool Unitize()
-        {
-            double l = Length;
-            if (l <= 0) return false;
-            X = (float)(X / l); Y = (float)(Y / l); Z = (float)(Z / l);
-            return true;
-        }
         public static explicit operator Vector3f(Vector3d v) => new Vector3f((float)v.X, (float)v.Y, (float)v.Z);
-        public static Vector3f operator -(Vector3f a) => new Vector3f(-a.X, -a.Y, -a.Z);
-        public static Vector3f operator *(Vector3f a, float t) => new Vector3f(a.X * t, a.Y * t, a.Z * t);
         public override string ToString() => RhinoMath.Fmt(X) + "," + RhinoMath.Fmt(Y) + "," + RhinoMath.Fmt(Z);
     }
 }

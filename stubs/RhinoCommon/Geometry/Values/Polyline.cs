@@ -8,9 +8,7 @@ namespace Rhino.Geometry
     public class Polyline : Point3dList
     {
         public Polyline() { }
-        public Polyline(int capacity) : base(capacity) { }
         public Polyline(IEnumerable<Point3d> points) : base(points) { }
-        public bool IsValid => Count >= 2 && SegmentCount > 0;
         public bool IsClosed => Count > 2 && this[0].DistanceTo(this[Count - 1]) <= RhinoMath.ZeroTolerance;
         public int SegmentCount => Math.Max(0, Count - 1);
         public double Length { get { double l = 0; for (int i = 1; i < Count; i++) l += this[i - 1].DistanceTo(this[i]); return l; } }
@@ -26,15 +24,9 @@ namespace Rhino.Geometry
         {
             if (Count == 0) return Point3d.Unset;
             if (Count == 1) return this[0];
-            int i = (int)Math.Floor(t);
-            if (i < 0) i = 0; else if (i > Count - 2) i = Count - 2;
+            t = Math.Max(0, Math.Min(Count - 1, t));
+            int i = Math.Min((int)Math.Floor(t), Count - 2);
             return SegmentAt(i).PointAt(t - i);
-        }
-        public Vector3d TangentAt(double t)
-        {
-            int i = (int)Math.Floor(t);
-            if (i < 0) i = 0; else if (i > Count - 2) i = Count - 2;
-            return SegmentAt(i).UnitTangent;
         }
         public double ClosestParameter(Point3d p)
         {
@@ -80,19 +72,10 @@ namespace Rhino.Geometry
                 if (this[i].DistanceTo(this[i - 1]) <= tolerance) { RemoveAt(i == Count - 1 ? i - 1 : i); removed++; }
             return removed;
         }
-        public void Reverse() => base.Reverse();
-        public bool TryGetPlane(out Plane plane) => TryGetPlane(out plane, RhinoMath.ZeroTolerance);
-        public bool TryGetPlane(out Plane plane, double tolerance)
-        {
-            var pts = IsClosed ? GetRange(0, Count - 1) : this;
-            if (!Plane.FitPlaneToPoints(pts, out plane)) return false;
-            foreach (var p in this) if (Math.Abs(plane.DistanceTo(p)) > Math.Max(tolerance, 1e-9)) return false;
-            return true;
-        }
         // degree 1, vertex i at parameter i
         public NurbsCurve ToNurbsCurve() => NurbsCurve.Create(false, 1, this);
         public PolylineCurve ToPolylineCurve() => new PolylineCurve(this);
-        public new Polyline Duplicate() => new Polyline(this);
+        public Polyline Duplicate() => new Polyline(this);
         public BoundingBox BoundingBox => new BoundingBox(this);
     }
 }

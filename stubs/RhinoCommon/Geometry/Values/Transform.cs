@@ -32,17 +32,15 @@ namespace Rhino.Geometry
             }
         }
         public static Transform Identity => new Transform(1);
-        public static Transform ZeroTransformation => new Transform();
-        public bool IsValid { get { for (int i = 0; i < 16; i++) if (!RhinoMath.IsValidDouble(this[i / 4, i % 4])) return false; return true; } }
-
         public static Transform Translation(Vector3d m) { var t = Identity; t.M03 = m.X; t.M13 = m.Y; t.M23 = m.Z; return t; }
-        public static Transform Translation(double dx, double dy, double dz) => Translation(new Vector3d(dx, dy, dz));
 
-        public static Transform Rotation(double angle, Point3d center) => Rotation(angle, Vector3d.ZAxis, center);
         public static Transform Rotation(double angle, Vector3d axis, Point3d center) => Rotation(Math.Sin(angle), Math.Cos(angle), axis, center);
         public static Transform Rotation(double sinAngle, double cosAngle, Vector3d axis, Point3d center)
         {
             var a = axis; a.Unitize();
+            // quarter turns come out exact
+            if (Math.Abs(sinAngle) < 1e-15) sinAngle = 0;
+            if (Math.Abs(cosAngle) < 1e-15) cosAngle = 0;
             double s = sinAngle, c = cosAngle, t = 1 - c, x = a.X, y = a.Y, z = a.Z;
             var r = Identity;
             r.M00 = t * x * x + c; r.M01 = t * x * y - s * z; r.M02 = t * x * z + s * y;
@@ -50,28 +48,6 @@ namespace Rhino.Geometry
             r.M20 = t * x * z - s * y; r.M21 = t * y * z + s * x; r.M22 = t * z * z + c;
             var o = (Vector3d)center;
             return Translation(o) * r * Translation(-o);
-        }
-        // rotation taking startDirection to endDirection about center
-        public static Transform Rotation(Vector3d startDirection, Vector3d endDirection, Point3d center)
-        {
-            var a = startDirection; var b = endDirection;
-            if (!a.Unitize() || !b.Unitize()) return Identity;
-            var axis = Vector3d.CrossProduct(a, b);
-            double s = axis.Length, c = a * b;
-            if (s < 1e-12)
-            {
-                if (c > 0) return Identity;
-                axis.PerpendicularTo(a);
-                return Rotation(0, -1, axis, center);
-            }
-            return Rotation(s, c, axis, center);
-        }
-        // maps the axes x0,y0,z0 to x1,y1,z1 (both frames at the origin)
-        public static Transform Rotation(Vector3d x0, Vector3d y0, Vector3d z0, Vector3d x1, Vector3d y1, Vector3d z1)
-        {
-            var f0 = new Plane { Origin = Point3d.Origin, XAxis = x0, YAxis = y0, ZAxis = z0 };
-            var f1 = new Plane { Origin = Point3d.Origin, XAxis = x1, YAxis = y1, ZAxis = z1 };
-            return PlaneToPlane(f0, f1);
         }
         public static Transform Scale(Point3d anchor, double scaleFactor) => Scale(new Plane(anchor, Vector3d.XAxis, Vector3d.YAxis), scaleFactor, scaleFactor, scaleFactor);
         public static Transform Scale(Plane plane, double xScale, double yScale, double zScale)
@@ -142,26 +118,6 @@ namespace Rhino.Geometry
         public static bool operator ==(Transform a, Transform b) { for (int i = 0; i < 16; i++) if (a[i / 4, i % 4] != b[i / 4, i % 4]) return false; return true; }
         public static bool operator !=(Transform a, Transform b) => !(a == b);
 
-        public bool TryGetInverse(out Transform inverse)
-        {
-            // Gauss-Jordan with partial pivoting
-            var a = new double[4, 8];
-            for (int i = 0; i < 4; i++) { for (int j = 0; j < 4; j++) a[i, j] = this[i, j]; a[i, i + 4] = 1; }
-            for (int c = 0; c < 4; c++)
-            {
-                int p = c;
-                for (int r = c + 1; r < 4; r++) if (Math.Abs(a[r, c]) > Math.Abs(a[p, c])) p = r;
-                if (Math.Abs(a[p, c]) < 1e-300) { inverse = ZeroTransformation; return false; }
-                for (int j = 0; j < 8; j++) { double t = a[c, j]; a[c, j] = a[p, j]; a[p, j] = t; }
-                double d = a[c, c];
-                for (int j = 0; j < 8; j++) a[c, j] /= d;
-                for (int r = 0; r < 4; r++)
-                    if (r != c && a[r, c] != 0) { double f = a[r, c]; for (int j = 0; j < 8; j++) a[r, j] -= f * a[c, j]; }
-            }
-            inverse = new Transform();
-            for (int i = 0; i < 4; i++) for (int j = 0; j < 4; j++) inverse[i, j] = a[i, j + 4];
-            return true;
-        }
         public bool Equals(Transform o) => this == o;
         public override bool Equals(object obj) => obj is Transform t && this == t;
         public override int GetHashCode() { int h = 0; for (int i = 0; i < 16; i++) h = h * 31 + this[i / 4, i % 4].GetHashCode(); return h; }
