@@ -170,7 +170,7 @@ namespace Parakeet
                     pts.Add(pt);
                 }
 
-                for (int i = 0; i < pts.Count; i++)
+                for (int i = 1; i < pts.Count; i++)
                 {
                     if (i % 2 == 0)
                     {

@@ -183,6 +183,8 @@ Public Class JobTests
         Assert.Equal(100.0, cells.Sum(Function(x) Area(x)), 6)
         ' An inner cell spans 2 x 1.5 and loses four corner triangles of 1 x 0.25: area 2.
         Assert.Equal(2.0, Area(cells(12)), 6)
+        ' The cell of node (1,1) runs (0,1.25), (0,0.75), (1,0.25), (2,0.75), (2,1.25), (1,1.75).
+        Near(0, 1.25, 0, Corner(cells(6), 0)) : Near(1, 0.25, 0, Corner(cells(6), 2)) : Near(1, 1.75, 0, Corner(cells(6), 5))
         Assert.Equal(61, Session.Values(Of Point3d)(c, "Centers").Count)
     End Sub
 

@@ -100,6 +100,17 @@ namespace Parakeet.Tests
         }
 
         [Fact]
+        public void DiscontinuityWithThreshold_SmallTurnsSkipped_InvalidCurveGivesNothing()
+        {
+            // the turn at (10,0,0) is atan(0.1) = 5.7 degrees, under the 10 degree threshold
+            var c = Solve("Discontinuity+", "C", Pl(0, 0, 10, 0, 20, 1, 20, 10), "T", 10.0);
+            Pts(new Polyline(Session.Values<Point3d>(c, "P")), 20, 1);
+            Assert.Equal(new[] { 2.0 }, Session.Values<double>(c, "t"));
+            Assert.Equal(2, Session.Values<Point3d>(Solve("Discontinuity+", "C", Pl(0, 0, 10, 0, 20, 1, 20, 10), "T", 5.0), "P").Count);
+            Assert.Empty(Session.Items(Solve("Discontinuity+", "C", Pl(1, 1)), "P"));
+        }
+
+        [Fact]
         public void DivideCurveVariable_CircleWithinSag_MaxEdgeIsALength()
         {
             var p = Session.Values<Point3d>(Solve("DivideVar", "C", new ArcCurve(new Circle(10)), "T", 0.1, "ME", 1000.0), "P");
@@ -286,6 +297,16 @@ namespace Parakeet.Tests
             Cells(Out(t), 3, Math.Sqrt(3) / 4, 9);
         }
 
+        [Fact]
+        public void EscherQuadA_TurnedPlaneKeepsEveryCell()
+        {
+            // opposite edges of a turned cell differ in length by rounding only (once compared with ==, which dropped cells)
+            var pl = new Plane(new Point3d(1, 2, 3), new Vector3d(0.6, 0.8, 0), new Vector3d(-0.8, 0.6, 0));
+            var r = Out(Solve("EscherQuadA", "P", pl, "Ex", 3, "Ey", 3, "S", 0.3, "C", Pl(0, 0, 1.5, 0.4, 3, 0)));
+            Cells(r, 9, 0.09, 9);
+            At(r[0].PointAtStart - new Vector3d(0, 0, 3), 1, 2);
+        }
+
         // the meta tilings' zig-zag edge: 0.3606 + 0.5657 + 0.3606 long on a chord of 1
         static readonly PolylineCurve Zig = Pl(0, 0, 0.3, 0.2, 0.7, -0.2, 1, 0);
         static readonly double ZigLen = 2 * Math.Sqrt(0.13) + Math.Sqrt(0.32);
@@ -329,6 +350,16 @@ namespace Parakeet.Tests
             Cells(r, 4, 1);
             Assert.All(r, k => Assert.Equal(4 * ZigLen, k.GetLength(), 4));
             At(r[3].PointAtStart, 1, 1);
+        }
+
+        [Fact]
+        public void MetaEscherQuad_KinkFreeCurveIsRebuiltAsOnePiece()
+        {
+            // a smooth curve has no kinks to split at: it is taken whole, divided and interpolated again
+            var smooth = Curve.CreateInterpolatedCurve(new[] { new Point3d(0, 0, 0), new Point3d(0.3, 0.15, 0), new Point3d(0.7, -0.1, 0), new Point3d(1, 0, 0) }, 3);
+            var r = Out(Solve("MetaEscherQuad", "C1", smooth.DuplicateCurve(), "C2", smooth.DuplicateCurve(), "Ex", 2, "Ey", 2));
+            Cells(r, 4, 1, 3);
+            Assert.All(r, k => Assert.InRange(k.GetLength() / (4 * smooth.GetLength()), 0.995, 1.01)); // re-interpolated through 7 points an edge
         }
 
         [Fact]

@@ -322,7 +322,7 @@ namespace Bifocals
 
 
                         //Check if the object we're annotating is in an existing group, and store that pre-existing group if it does
-                        List<GH_Group> existingParentGroup = allGroups.Where(grp => grp.ObjectIDs[0] == objs[i].InstanceGuid).Cast<GH_Group>().ToList();
+                        List<GH_Group> existingParentGroup = allGroups.Where(grp => grp.ObjectIDs.Contains(objs[i].InstanceGuid)).Cast<GH_Group>().ToList();
 
 
 

@@ -166,7 +166,7 @@ namespace Rhino.Geometry
             var d = Domain; double eps = 1e-10 * (1 + Math.Abs(d.Length));
             var ps = t.Where(x => x > d.T0 + eps && x < d.T1 - eps).OrderBy(x => x).ToList();
             for (int i = ps.Count - 1; i > 0; i--) if (ps[i] - ps[i - 1] <= eps) ps.RemoveAt(i);
-            if (ps.Count == 0) return new Curve[0];
+            if (ps.Count == 0) return new[] { DuplicateCurve() }; // no parameter inside: the one piece is the whole curve
             var r = new List<Curve>();
             bool closed = IsClosed;
             if (!closed) r.Add(TrimCore(d.T0, ps[0]));

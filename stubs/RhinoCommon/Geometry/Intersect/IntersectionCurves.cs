@@ -45,6 +45,10 @@ namespace Rhino.Geometry.Intersect
             return s * 1.5;
         }
 
+        // a hit at a curve's end (up to rounding) gets the end's exact parameter
+        static double SnapEnd(double t, Interval d) =>
+            Math.Abs(t - d.T0) <= 1e-9 * d.Length ? d.T0 : Math.Abs(t - d.T1) <= 1e-9 * d.Length ? d.T1 : t;
+
         static void Refine(Curve a, Curve b, ref double s, ref double t)
         {
             if (a.Degree == 1 && b.Degree == 1) return;
@@ -107,6 +111,7 @@ namespace Rhino.Geometry.Intersect
                     double s = ta[i] + u * (ta[i + 1] - ta[i]), t = tb[j] + v * (tb[j + 1] - tb[j]);
                     if (a.PointAt(s).DistanceTo(b.PointAt(t)) > reach) continue;
                     Refine(a, b, ref s, ref t);
+                    s = SnapEnd(s, a.Domain); t = SnapEnd(t, b.Domain);
                     Point3d qa = a.PointAt(s), qb = b.PointAt(t);
                     if (qa.DistanceTo(qb) > tol) continue;
                     if (self)
@@ -135,6 +140,9 @@ namespace Rhino.Geometry.Intersect
             }
             // a touch at an overlap's end (e.g. across a closed curve's seam) is part of the overlap
             m.RemoveAll(e => !e.IsOverlap && m.Any(o => o.IsOverlap && (a.PointAt(o.OverlapA.T0).DistanceTo(e.PointA) <= tol || a.PointAt(o.OverlapA.T1).DistanceTo(e.PointA) <= tol)));
+            // and a point hit met twice (at both ends of a closed curve's domain) is one hit
+            for (int i = m.Count - 1; i > 0; i--)
+                if (!m[i].IsOverlap && m.Take(i).Any(o => !o.IsOverlap && o.PointA.DistanceTo(m[i].PointA) <= tol && o.PointB.DistanceTo(m[i].PointB) <= tol)) m.RemoveAt(i);
             return m;
         }
     }
