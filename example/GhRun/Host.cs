@@ -242,7 +242,8 @@ namespace GhRun
             return NurbsSurface.CreateFromCorners(c[0], c[1], c[2], c[3]).ToBrep();
         }
 
-        // grid:w,h,nx,ny on world XY from the origin  or  box:x,y,z;x,y,z.
+        // grid:w,h,nx,ny on world XY from the origin (grid:w,h,nx,ny;r,g,b;r,g,b adds vertex colours ramping
+        // from the first colour at x = 0 to the second at x = w)  or  box:x,y,z;x,y,z.
         private static Mesh Mesh(string t)
         {
             var mesh = new Mesh();
@@ -256,10 +257,18 @@ namespace GhRun
             }
             else
             {
-                var n = Numbers(t.StartsWith("grid:") ? t.Substring(5) : t);
+                var parts = (t.StartsWith("grid:") ? t.Substring(5) : t).Split(';');
+                var n = Numbers(parts[0]);
                 int nx = (int)n[2], ny = (int)n[3];
                 for (int j = 0; j <= ny; j++)
-                    for (int i = 0; i <= nx; i++) mesh.Vertices.Add(n[0] * i / nx, n[1] * j / ny, 0);
+                    for (int i = 0; i <= nx; i++)
+                    {
+                        mesh.Vertices.Add(n[0] * i / nx, n[1] * j / ny, 0);
+                        if (parts.Length < 3) continue;
+                        double[] c0 = Numbers(parts[1]), c1 = Numbers(parts[2]); // colour ramp along x
+                        int C(int k) => (int)Math.Round(c0[k] + (c1[k] - c0[k]) * i / nx);
+                        mesh.VertexColors.Add(System.Drawing.Color.FromArgb(C(0), C(1), C(2)));
+                    }
                 for (int j = 0; j < ny; j++)
                     for (int i = 0; i < nx; i++)
                     {

@@ -92,6 +92,18 @@ namespace Parakeet.Tests
         }
 
         [Fact]
+        public void CurveToArcsAndLines_AngleAndMinimumLengthShapeThePieces()
+        {
+            var c = Curve.CreateInterpolatedCurve(new[] { new Point3d(0, 0, 0), new Point3d(5, 3, 0), new Point3d(10, 0, 0), new Point3d(15, -3, 0), new Point3d(20, 0, 0) }, 3);
+            Curve[] Segs(params object[] nv) => Out(Solve("Curve > Arc/Line", new object[] { "C", c, "T", 0.5 }.Concat(nv).ToArray()))[0].DuplicateSegments();
+            var loose = Segs(); var ang = Segs("AT", 0.02); var longer = Segs("T", 0.01, "minL", 8.0);
+            Assert.True(ang.Length > loose.Length);
+            for (int i = 0; i + 1 < ang.Length; i++) // each end within 0.02 of the curve's direction, so kinks under 0.04
+                Assert.InRange(Vector3d.VectorAngle(ang[i].TangentAt(ang[i].Domain.T1), ang[i + 1].TangentAt(ang[i + 1].Domain.T0)), 0, 0.04);
+            Assert.All(longer.Take(longer.Length - 1), s => Assert.True(s.GetLength() >= 8 - 1e-6));
+        }
+
+        [Fact]
         public void DiscontinuityWithThreshold_ClosedSquareGivesSeamAndCorners()
         {
             var c = Solve("Discontinuity+", "C", Pl(0, 0, 10, 0, 10, 10, 0, 10, 0, 0));
@@ -162,6 +174,8 @@ namespace Parakeet.Tests
             var r = Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(10.05, 0, 20, 0) }, "T", 0.1));
             Assert.Single(r);
             At(r[0].PointAtStart, 0, 0); At(r[0].PointAtEnd, 20, 0);
+            // the gap is bridged: the second curve keeps its first vertex
+            Pts(Poly(Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(10.05, 0, 10.05, 10) }, "T", 0.1))[0]), 0, 0, 10, 0, 10.05, 0, 10.05, 10);
         }
 
         [Fact]

@@ -102,6 +102,17 @@ namespace Parakeet.Tests
         }
 
         [Fact]
+        public void CymaticPattern_ThreeOneGivesTheWholePlateEdges()
+        {
+            // cos3πx·cosπy − cosπx·cos3πy vanishes on the plate edges |x| = |y| = 0.5 (up to rounding) and on y = x;
+            // only the corner cells, flat to rounding, are left out
+            var segs = Crv(Run("Cymatic Pattern ", "N", 3, "M", 1, "L", 100.0, "T", 0.01), "C").Select(Pl).SelectMany(p => p.GetSegments()).ToList();
+            foreach (var f in new Func<Point3d, double>[] { p => p.X, p => -p.X, p => p.Y, p => -p.Y })
+                Assert.InRange(segs.Where(l => Math.Abs(f(l.From) - 50) < 1e-6 && Math.Abs(f(l.To) - 50) < 1e-6).Sum(l => l.Length), 94, 100);
+            Assert.InRange(segs.Where(l => Math.Abs(l.From.X - l.From.Y) < 1e-6 && Math.Abs(l.To.X - l.To.Y) < 1e-6).Sum(l => l.Length), 130, 100 * S2);
+        }
+
+        [Fact]
         public void CymaticPatternEx_DiagonalsOnTheTenUnitPlate()
         {
             // the grid runs -0.5..0.49 (the float loop drops +0.5), scaled by L and then by 10/L

@@ -27,7 +27,7 @@ namespace Rhino.Display
     {
         // Half the horizontal field of view (a 50 mm lens on a 36 mm frame).
         static readonly double HalfAngle = Math.Atan(18.0 / 50.0);
-        Plane _cplane;
+        readonly Plane _cplane;
 
         internal RhinoViewport(string name, Point3d camera, Vector3d up, bool parallel, Plane cplane)
         {
@@ -48,7 +48,6 @@ namespace Rhino.Display
         public Vector3d CameraDirection => CameraTarget - CameraLocation;
 
         public Plane ConstructionPlane() => _cplane;
-        public void SetConstructionPlane(Plane plane) => _cplane = plane;
 
         // Moves the camera; the up direction keeps as close to the old one as the new direction allows.
         public void SetCameraLocations(Point3d targetLocation, Point3d cameraLocation)

@@ -1,5 +1,5 @@
 // Stand-in for Rhino's plug-in description attributes (Rhino.PlugIns): the CAD host can't be had
-// here. They only carry their values for a loader to read.
+// here. Nothing here reads them, so they take their arguments and keep nothing.
 using System;
 
 namespace Rhino.PlugIns
@@ -11,15 +11,12 @@ namespace Rhino.PlugIns
     [AttributeUsage(AttributeTargets.Assembly)]
     public sealed class LoadingInstructionsAttribute : Attribute
     {
-        public LoadingInstructionsAttribute(PlugInLoadTime loadTime) { LoadTime = loadTime; }
-        public PlugInLoadTime LoadTime { get; }
+        public LoadingInstructionsAttribute(PlugInLoadTime loadTime) { }
     }
 
     [AttributeUsage(AttributeTargets.Assembly, AllowMultiple = true)]
     public sealed class PlugInDescriptionAttribute : Attribute
     {
-        public PlugInDescriptionAttribute(DescriptionType descriptionType, string value) { DescriptionType = descriptionType; Value = value; }
-        public DescriptionType DescriptionType { get; }
-        public string Value { get; }
+        public PlugInDescriptionAttribute(DescriptionType descriptionType, string value) { }
     }
 }

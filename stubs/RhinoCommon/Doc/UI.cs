@@ -11,7 +11,6 @@ namespace Rhino.UI
     public abstract class MouseCallback
     {
         static readonly List<MouseCallback> _enabled = new List<MouseCallback>();
-        public static IReadOnlyList<MouseCallback> EnabledCallbacks => _enabled;
 
         public bool Enabled
         {

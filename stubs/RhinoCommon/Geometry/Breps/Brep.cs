@@ -72,7 +72,7 @@ namespace Rhino.Geometry
         internal List<BrepLoop> loops = new List<BrepLoop>();
 
         internal int FaceIndex;
-        public bool OrientationIsReversed { get => rev; set => rev = value; }
+        public bool OrientationIsReversed => rev;
         internal bool IsTrimmedPlanar => plane.HasValue;
         public override Interval Domain(int direction) => srf.Domain(direction);
         public override bool SetDomain(int direction, Interval domain) => srf.SetDomain(direction, domain);
@@ -561,7 +561,6 @@ namespace Rhino.Geometry.Collections
         readonly Brep b;
         internal BrepVertexList(Brep brep) { b = brep; }
         public int Count => b.V.Count;
-        public BrepVertex this[int index] => b.V[index];
         public IEnumerator<BrepVertex> GetEnumerator() => b.V.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }

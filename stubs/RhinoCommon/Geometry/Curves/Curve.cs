@@ -352,8 +352,10 @@ namespace Rhino.Geometry
             if (polys != null)
             {
                 var pts = new List<Point3d>(polys[0]);
-                foreach (var p in polys.Skip(1)) pts.AddRange(p.Skip(1));
-                if (pts.Count > 3 && pts[0].DistanceTo(pts[pts.Count - 1]) <= tol) pts[pts.Count - 1] = pts[0];
+                // a gap within the tolerance is bridged by a segment; only a shared end point is taken once
+                foreach (var p in polys.Skip(1)) pts.AddRange(p.Skip(p[0].DistanceTo(pts[pts.Count - 1]) <= RhinoMath.ZeroTolerance ? 1 : 0));
+                double gap = pts[0].DistanceTo(pts[pts.Count - 1]);
+                if (pts.Count > 3 && gap <= tol) { if (gap <= RhinoMath.ZeroTolerance) pts[pts.Count - 1] = pts[0]; else pts.Add(pts[0]); }
                 return new PolylineCurve(pts);
             }
             var pc = new PolyCurve();
@@ -401,6 +403,9 @@ namespace Rhino.Geometry
             bool Fits(Curve c, double a, double b)
             {
                 if (maximumLength > 0 && c.GetLength() > maximumLength) return false;
+                if (c.GetLength() < minimumLength) return true; // no piece shorter than the minimum, whatever the deviation
+                if (angleTolerance > 0 && (Vector3d.VectorAngle(c.TangentAt(c.Domain.T0), TangentAt(a + (b - a) * 1e-9)) > angleTolerance ||
+                    Vector3d.VectorAngle(c.TangentAt(c.Domain.T1), TangentAt(b - (b - a) * 1e-9)) > angleTolerance)) return false;
                 for (int i = 1; i < 8; i++)
                 {
                     var p = PointAt(a + (b - a) * i / 8.0);
@@ -419,9 +424,10 @@ namespace Rhino.Geometry
                 var c = Piece(s, e);
                 if (!Fits(c, s, e))
                 {
-                    double lo = s, hi = e;
+                    double lo = s, hi = e, end = e;
                     for (int i = 0; i < 30; i++) { double m = (lo + hi) / 2; if (Fits(Piece(s, m), s, m)) lo = m; else hi = m; }
                     e = lo > s ? lo : (s + e) / 2;
+                    if (Piece(e, end).GetLength() < minimumLength) e = end; // leave no piece under the minimum before the span's end
                     c = Piece(s, e);
                 }
                 pc.Append(c); s = e;

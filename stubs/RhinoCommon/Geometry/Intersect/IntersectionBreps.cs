@@ -22,8 +22,8 @@ namespace Rhino.Geometry.Intersect
                 var ba = new BoundingBox(a);
                 for (int j = 0; j < tb.Count; j++)
                 {
-                    var b = bb[j];
-                    if (b.Min.X > ba.Max.X || b.Max.X < ba.Min.X || b.Min.Y > ba.Max.Y || b.Max.Y < ba.Min.Y || b.Min.Z > ba.Max.Z || b.Max.Z < ba.Min.Z) continue;
+                    var b = bb[j]; double g = Math.Max(tolerance, 1e-9); // boxes apart by rounding may still touch
+                    if (b.Min.X > ba.Max.X + g || b.Max.X < ba.Min.X - g || b.Min.Y > ba.Max.Y + g || b.Max.Y < ba.Min.Y - g || b.Min.Z > ba.Max.Z + g || b.Max.Z < ba.Min.Z - g) continue;
                     var s = TriTri(a, tb[j]);
                     if (s == null || s[0].DistanceTo(s[1]) <= 1e-12) continue;
                     // an edge lying in the other surface comes from both of its triangles: keep it once
@@ -34,47 +34,38 @@ namespace Rhino.Geometry.Intersect
             return true;
         }
 
-        // the piece of triangle t on the plane of u, as parameters along the line dir through o
-        static bool Cut(Point3d[] t, Point3d o, Vector3d n, Point3d lo, Vector3d dir, out double t0, out double t1)
-        {
-            t0 = double.MaxValue; t1 = double.MinValue;
-            var d = t.Select(p => (p - o) * n).ToArray();
-            if (d.All(x => x > 0) || d.All(x => x < 0) || d.All(x => x == 0)) return false;
-            for (int i = 0; i < 3; i++)
-            {
-                int j = (i + 1) % 3;
-                var pts = new List<Point3d>();
-                if (d[i] == 0) pts.Add(t[i]);
-                if (d[i] * d[j] < 0) pts.Add(t[i] + (t[j] - t[i]) * (d[i] / (d[i] - d[j])));
-                foreach (var p in pts) { double s = (p - lo) * dir; t0 = Math.Min(t0, s); t1 = Math.Max(t1, s); }
-            }
-            return t0 <= t1;
-        }
-
+        // the smaller triangle cut by the plane of the larger, clipped to the larger in its plane; distances within
+        // rounding of the coordinates count as 0 (so an edge lying in the other face comes out whole)
         static Point3d[] TriTri(Point3d[] a, Point3d[] b)
         {
             var na = Vector3d.CrossProduct(a[1] - a[0], a[2] - a[0]); var nb = Vector3d.CrossProduct(b[1] - b[0], b[2] - b[0]);
-            var dir = Vector3d.CrossProduct(na, nb);
-            if (!dir.Unitize()) return null;
-            var lo = a[0];
-            if (!Cut(a, b[0], nb, lo, dir, out double a0, out double a1) || !Cut(b, a[0], na, lo, dir, out double b0, out double b1)) return null;
-            double s0 = Math.Max(a0, b0), s1 = Math.Min(a1, b1);
-            if (s0 > s1) return null;
-            // points on the common line: project the cut of a onto it
-            var p = PointOnBoth(a, b[0], nb, lo, dir);
-            return new[] { p + dir * (s0 - (p - lo) * dir), p + dir * (s1 - (p - lo) * dir) };
-        }
-
-        static Point3d PointOnBoth(Point3d[] a, Point3d o, Vector3d n, Point3d lo, Vector3d dir)
-        {
-            var d = a.Select(p => (p - o) * n).ToArray();
+            if (na.Length > nb.Length) { var t = a; a = b; b = t; na = nb; nb = Vector3d.CrossProduct(b[1] - b[0], b[2] - b[0]); }
+            if (na.Length == 0 || !nb.Unitize()) return null;
+            double e = 1e-9 * Math.Max(1, a.Concat(b).Max(p => Math.Max(Math.Abs(p.X), Math.Max(Math.Abs(p.Y), Math.Abs(p.Z)))));
+            var d = a.Select(p => (p - b[0]) * nb).Select(x => Math.Abs(x) <= e ? 0 : x).ToArray();
+            if (d.All(x => x == 0)) return null;
+            var pts = new List<Point3d>();
             for (int i = 0; i < 3; i++)
             {
                 int j = (i + 1) % 3;
-                if (d[i] == 0) return a[i];
-                if (d[i] * d[j] < 0) return a[i] + (a[j] - a[i]) * (d[i] / (d[i] - d[j]));
+                if (d[i] == 0) pts.Add(a[i]);
+                if (d[i] * d[j] < 0) pts.Add(a[i] + (a[j] - a[i]) * (d[i] / (d[i] - d[j])));
             }
-            return lo;
+            if (pts.Count < 2) return null;
+            Point3d p0 = pts[0], p1 = pts[pts.Count - 1];
+            double t0 = 0, t1 = 1;
+            for (int i = 0; i < 3; i++)
+            {
+                var ed = b[(i + 1) % 3] - b[i];
+                double g0 = Vector3d.CrossProduct(ed, p0 - b[i]) * nb / ed.Length, g1 = Vector3d.CrossProduct(ed, p1 - b[i]) * nb / ed.Length;
+                if (Math.Abs(g0) <= e) g0 = 0;
+                if (Math.Abs(g1) <= e) g1 = 0;
+                if (g0 < 0 && g1 < 0) return null;
+                if (g0 < 0) t0 = Math.Max(t0, g0 / (g0 - g1));
+                else if (g1 < 0) t1 = Math.Min(t1, g0 / (g0 - g1));
+            }
+            if ((t1 - t0) * p0.DistanceTo(p1) <= e) return null;
+            return new[] { p0 + (p1 - p0) * t0, p0 + (p1 - p0) * t1 };
         }
 
         static List<List<Point3d>> Chain(List<Point3d[]> segs, double tol)

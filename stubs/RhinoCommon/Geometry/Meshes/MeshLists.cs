@@ -117,7 +117,6 @@ namespace Rhino.Geometry.Collections
         readonly Mesh m;
         internal MeshVertexNormalList(Mesh mesh) { m = mesh; }
         public int Count => m.N.Count;
-        public Vector3f this[int index] => m.N[index];
 
         // Area-weighted average of the normals of the faces around each vertex.
         public bool ComputeNormals()
@@ -152,7 +151,6 @@ namespace Rhino.Geometry.Collections
         readonly Mesh m;
         internal MeshVertexColorList(Mesh mesh) { m = mesh; }
         public int Count => m.Col.Count;
-        public Color this[int index] => m.Col[index];
         public int Add(Color color) { m.Col.Add(color); return m.Col.Count - 1; }
     }
 

@@ -21,7 +21,7 @@ namespace Rhino.Geometry
             Radius = center.DistanceTo(a);
             Plane = new Plane(center, a - center, Vector3d.CrossProduct(n, a - center));
         }
-        public Point3d Center { get => Plane.Origin; set => Plane.Origin = value; }
+        public Point3d Center => Plane.Origin;
         public bool IsValid => Plane.IsValid && Radius > 0 && RhinoMath.IsValidDouble(Radius);
         public Point3d PointAt(double t) => Plane.PointAt(Radius * Math.Cos(t), Radius * Math.Sin(t));
         public bool ClosestParameter(Point3d p, out double t)
@@ -65,7 +65,7 @@ namespace Rhino.Geometry
         public Plane EquatorialPlane;
         public double Radius;
         public Sphere(Point3d center, double radius) { EquatorialPlane = Plane.WorldXY; EquatorialPlane.Origin = center; Radius = radius; }
-        public Point3d Center { get => EquatorialPlane.Origin; set => EquatorialPlane.Origin = value; }
+        public Point3d Center => EquatorialPlane.Origin;
         public Point3d ClosestPoint(Point3d p)
         {
             var d = p - Center;

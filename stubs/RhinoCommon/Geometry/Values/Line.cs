@@ -32,12 +32,12 @@ namespace Rhino.Geometry
         public Line(Point3d start, Vector3d span) { From = start; To = start + span; }
         public Line(Point3d start, Vector3d direction, double length) { var d = direction; d.Unitize(); From = start; To = start + d * length; }
         public static Line Unset => new Line(Point3d.Unset, Point3d.Unset);
-        public double FromX { get => From.X; set => From.X = value; }
-        public double FromY { get => From.Y; set => From.Y = value; }
-        public double FromZ { get => From.Z; set => From.Z = value; }
-        public double ToX { get => To.X; set => To.X = value; }
-        public double ToY { get => To.Y; set => To.Y = value; }
-        public double ToZ { get => To.Z; set => To.Z = value; }
+        public double FromX => From.X;
+        public double FromY => From.Y;
+        public double FromZ => From.Z;
+        public double ToX => To.X;
+        public double ToY => To.Y;
+        public double ToZ => To.Z;
         public double Length { get => From.DistanceTo(To); set { var d = UnitTangent; To = From + d * value; } }
         public Vector3d Direction => To - From;
         public Vector3d UnitTangent { get { var d = To - From; d.Unitize(); return d; } }
