@@ -18,7 +18,6 @@ namespace Grasshopper.Kernel
     public interface IGH_Component : IGH_ActiveObject
     {
         GH_ComponentParamServer Params { get; }
-        string Message { get; set; }
     }
 
     public class GH_ComponentParamServer
@@ -129,7 +128,6 @@ namespace Grasshopper.Kernel
             public int AddIntegerParameter(string n, string nn, string d, GH_ParamAccess a) => Add(new Param_Integer(), n, nn, d, a);
             public int AddIntegerParameter(string n, string nn, string d, GH_ParamAccess a, int def) => Add(new Param_Integer(), n, nn, d, a, new[] { def });
             public int AddIntegerParameter(string n, string nn, string d, GH_ParamAccess a, IEnumerable<int> def) => Add(new Param_Integer(), n, nn, d, a, def);
-            public int AddIntervalParameter(string n, string nn, string d, GH_ParamAccess a) => Add(new Param_Interval(), n, nn, d, a);
             public int AddIntervalParameter(string n, string nn, string d, GH_ParamAccess a, Interval def) => Add(new Param_Interval(), n, nn, d, a, new[] { def });
             public int AddLineParameter(string n, string nn, string d, GH_ParamAccess a) => Add(new Param_Line(), n, nn, d, a);
             public int AddMeshParameter(string n, string nn, string d, GH_ParamAccess a) => Add(new Param_Mesh(), n, nn, d, a);

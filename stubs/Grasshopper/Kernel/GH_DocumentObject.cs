@@ -14,9 +14,6 @@ namespace Grasshopper.Kernel
     {
         string Name { get; set; }
         string NickName { get; set; }
-        string Description { get; set; }
-        string Category { get; set; }
-        string SubCategory { get; set; }
         Guid InstanceGuid { get; }
         Guid ComponentGuid { get; }
         IGH_Attributes Attributes { get; set; }
@@ -29,11 +26,8 @@ namespace Grasshopper.Kernel
 
     public interface IGH_ActiveObject : IGH_DocumentObject
     {
-        GH_RuntimeMessageLevel RuntimeMessageLevel { get; }
         IList<string> RuntimeMessages(GH_RuntimeMessageLevel level);
-        void AddRuntimeMessage(GH_RuntimeMessageLevel level, string text);
         void ClearData();
-        void ComputeData();
     }
 
     public abstract class GH_DocumentObject : IGH_DocumentObject
@@ -103,8 +97,7 @@ namespace Grasshopper.Kernel
         protected GH_ActiveObject(string name, string nickname, string description, string category, string subCategory)
             : base(name, nickname, description, category, subCategory) { }
 
-        public GH_RuntimeMessageLevel RuntimeMessageLevel =>
-            m_messages.Count == 0 ? GH_RuntimeMessageLevel.Blank : m_messages.Max(m => m.Key);
+
 
         public IList<string> RuntimeMessages(GH_RuntimeMessageLevel level) =>
             m_messages.Where(m => m.Key == level).Select(m => m.Value).ToList();

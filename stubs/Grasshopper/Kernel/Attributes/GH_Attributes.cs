@@ -10,7 +10,6 @@ namespace Grasshopper.Kernel
     {
         PointF Pivot { get; set; }
         RectangleF Bounds { get; set; }
-        IGH_DocumentObject DocObject { get; }
         GH_ObjectResponse RespondToMouseDoubleClick(GH_Canvas sender, GH_CanvasMouseEvent e);
     }
 }
@@ -24,7 +23,6 @@ namespace Grasshopper.Kernel.Attributes
         protected GH_Attributes(T owner) { Owner = owner; Bounds = new RectangleF(0, 0, 100, 40); }
 
         public T Owner { get; }
-        public IGH_DocumentObject DocObject => Owner;
 
         // The bounds move with the pivot.
         public PointF Pivot

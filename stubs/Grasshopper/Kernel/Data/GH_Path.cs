@@ -42,7 +42,6 @@ namespace Grasshopper.Kernel.Data
         int PathCount { get; }
         int DataCount { get; }
         IEnumerable<IGH_Goo> AllData(bool skipNulls);
-        void Clear();
     }
 
     // Branches kept in path order; shared by GH_Structure and DataTree.

@@ -24,7 +24,6 @@ namespace Grasshopper.Kernel.Parameters
     public class Param_Colour : GH_StandardParam<GH_Colour> { public Param_Colour() : base("Colour", "Col", "Contains a collection of colours") { } }
     public class Param_Interval : GH_StandardParam<GH_Interval> { public Param_Interval() : base("Domain", "Dom", "Contains a collection of numeric domains") { } public override string TypeName => "Domain"; }
     public class Param_Point : GH_StandardParam<GH_Point> { public Param_Point() : base("Point", "Pt", "Contains a collection of three-dimensional points") { } }
-    public class Param_Vector : GH_StandardParam<GH_Vector> { public Param_Vector() : base("Vector", "Vec", "Contains a collection of three-dimensional vectors") { } }
     public class Param_Plane : GH_StandardParam<GH_Plane> { public Param_Plane() : base("Plane", "Pln", "Contains a collection of three-dimensional axis-systems") { } }
     public class Param_Line : GH_StandardParam<GH_Line> { public Param_Line() : base("Line", "Ln", "Contains a collection of line segments") { } }
     public class Param_Curve : GH_StandardParam<GH_Curve> { public Param_Curve() : base("Curve", "Crv", "Contains a collection of generic curves") { } }

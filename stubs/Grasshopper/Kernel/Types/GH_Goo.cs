@@ -11,9 +11,7 @@ namespace Grasshopper.Kernel.Types
 {
     public interface IGH_Goo
     {
-        bool IsValid { get; }
         string TypeName { get; }
-        string TypeDescription { get; }
         IGH_Goo Duplicate();
         bool CastFrom(object source);
         bool CastTo<Q>(ref Q target);
@@ -28,9 +26,7 @@ namespace Grasshopper.Kernel.Types
         protected GH_Goo(T value) { m_value = value; }
 
         public virtual T Value { get => m_value; set => m_value = value; }
-        public virtual bool IsValid => m_value != null;
         public virtual string TypeName => GetType().Name.Substring(3);
-        public virtual string TypeDescription => TypeName;
 
         public virtual IGH_Goo Duplicate()
         {
@@ -77,9 +73,7 @@ namespace Grasshopper.Kernel.Types
     public class GH_Surface : GH_Goo<Brep>
     {
         public GH_Surface() { }
-        public GH_Surface(Brep v) : base(v) { }
         public GH_Surface(Surface v) : base(Brep.CreateFromSurface(v)) { }
-        public override bool IsValid => m_value != null && m_value.Faces.Count == 1;
     }
 
     internal static class GH_GooCast
