@@ -230,9 +230,11 @@ namespace GhRun
             return new PolylineCurve(pts);
         }
 
-        // box:x,y,z;x,y,z (two opposite corners)  or  four corner points p;p;p;p.
+        // box:x,y,z;x,y,z (two opposite corners), planar:CURVE|CURVE... (a plane region, inner loops are holes)
+        // or  four corner points p;p;p;p.
         private static Brep Brep(string t)
         {
+            if (t.StartsWith("planar:")) return Rhino.Geometry.Brep.CreatePlanarBreps(t.Substring(7).Split('|').Select(Curve), 0.01)[0];
             if (t.StartsWith("box:"))
             {
                 var p = Points(t.Substring(4));
@@ -243,17 +245,17 @@ namespace GhRun
         }
 
         // grid:w,h,nx,ny on world XY from the origin (grid:w,h,nx,ny;r,g,b;r,g,b adds vertex colours ramping
-        // from the first colour at x = 0 to the second at x = w)  or  box:x,y,z;x,y,z.
+        // from the first colour at x = 0 to the second at x = w)  or  box:x,y,z;x,y,z (openbox: without its top).
         private static Mesh Mesh(string t)
         {
             var mesh = new Mesh();
-            if (t.StartsWith("box:"))
+            if (t.StartsWith("box:") || t.StartsWith("openbox:"))
             {
-                var p = Points(t.Substring(4));
+                var p = Points(t.Substring(t.IndexOf(':') + 1));
                 var bb = new BoundingBox(p[0], p[1]);
                 foreach (var corner in bb.GetCorners()) mesh.Vertices.Add(corner);
                 int[][] quads = { new[] { 0, 3, 2, 1 }, new[] { 4, 5, 6, 7 }, new[] { 0, 1, 5, 4 }, new[] { 1, 2, 6, 5 }, new[] { 2, 3, 7, 6 }, new[] { 3, 0, 4, 7 } };
-                foreach (var q in quads) mesh.Faces.AddFace(q[0], q[1], q[2], q[3]);
+                foreach (var q in quads.Where(q => q[0] != 4 || t[0] == 'b')) mesh.Faces.AddFace(q[0], q[1], q[2], q[3]);
             }
             else
             {

@@ -103,6 +103,21 @@ namespace GhRun
             return sb.ToString();
         }
 
+        public static string Camera(Rhino.RhinoDoc doc)
+        {
+            var vp = doc.Views.ActiveView?.ActiveViewport;
+            return vp == null ? "none" : $"{vp.Name} camera {Pt(vp.CameraLocation)} target {Pt(vp.CameraTarget)}";
+        }
+
+        // Where an object sits on the canvas and where its wires go (GhRun's own feeders aside).
+        private static string Place(GH_Document doc, IGH_DocumentObject obj)
+        {
+            var outs = obj is IGH_Component c ? c.Params.Output : obj is IGH_Param p ? new List<IGH_Param> { p } : new List<IGH_Param>();
+            var to = outs.SelectMany(o => o.Recipients).Select(r =>
+                doc.Objects.OfType<IGH_Component>().FirstOrDefault(x => x.Params.Input.Contains(r)) is IGH_Component owner ? $"{owner.Name}.{r.NickName}" : r.NickName);
+            return obj.NickName.StartsWith("GhRun ") ? "" : $" at {Num(obj.Attributes.Pivot.X)},{Num(obj.Attributes.Pivot.Y)}" + string.Concat(to.Select(t => " -> " + t));
+        }
+
         // The document's objects, groups with their members.
         public static string Document(GH_Document doc)
         {
@@ -112,9 +127,9 @@ namespace GhRun
                 if (obj is GH_Group g)
                     sb.AppendLine($"  group \"{g.NickName}\" colour {g.Colour.A},{g.Colour.R},{g.Colour.G},{g.Colour.B} members: {string.Join(", ", g.Objects().Select(o => o.Name))}");
                 else if (obj is GH_ValueList list)
-                    sb.AppendLine($"  {obj.Name} ({obj.NickName}) items: {string.Join(", ", list.ListItems.Select(i => $"{i.Name}={i.Expression}{(i.Selected ? " (selected)" : "")}"))}{(list.Recipients.Any(r => r.WireDisplay == GH_ParamWireDisplay.faint) ? ", wire faint" : "")}");
+                    sb.AppendLine($"  {obj.Name} ({obj.NickName}){Place(doc, obj)} items: {string.Join(", ", list.ListItems.Select(i => $"{i.Name}={i.Expression}{(i.Selected ? " (selected)" : "")}"))}{(list.Recipients.Any(r => r.WireDisplay == GH_ParamWireDisplay.faint) ? ", wire faint" : "")}");
                 else
-                    sb.AppendLine($"  {obj.Name} ({obj.NickName})");
+                    sb.AppendLine($"  {obj.Name} ({obj.NickName}){Place(doc, obj)}");
                 // A floating parameter's data, unless it is one GhRun placed to feed an input.
                 if (obj is IGH_Param p && !p.NickName.StartsWith("GhRun "))
                     foreach (var path in p.VolatileData.Paths)

@@ -3,6 +3,7 @@
 //   GhRun run "<name or nickname>" [NICK=VALUE | NICK{0;1}=VALUE]... [--beside "<name>"]...
 //             [--solutions N] [--menu "<item text>"] [--doubleclick] [--valuelist NICK "name=value;..."]
 //             [--press] (press every button in the document after the first solution)
+//             [--view NAME] (make that Rhino view active first) [--then NICK=VALUE...] (replace those inputs, solve again)
 //   GhRun chart FILE [theme] [type]
 using System;
 using System.Linq;
@@ -56,7 +57,8 @@ namespace GhRun
             string menu = null;
             bool doubleClick = false;
             bool press = false;
-            var inputs = new System.Collections.Generic.List<string>();
+            string view = null;
+            var steps = new System.Collections.Generic.List<System.Collections.Generic.List<string>> { new System.Collections.Generic.List<string>() };
             var lists = new System.Collections.Generic.List<(string nick, string items)>();
             for (int i = 2; i < args.Length; i++)
             {
@@ -68,18 +70,31 @@ namespace GhRun
                     case "--doubleclick": doubleClick = true; break;
                     case "--valuelist": lists.Add((args[i + 1], args[i + 2])); i += 2; break;
                     case "--press": press = true; break;
-                    default: inputs.Add(args[i]); break;
+                    case "--view": view = args[++i]; break;
+                    case "--then": steps.Add(new System.Collections.Generic.List<string>()); break;
+                    default: steps[steps.Count - 1].Add(args[i]); break;
                 }
             }
             var comp = session.Place(args[1]);
-            var units = Rhino.RhinoDoc.ActiveDoc.ModelUnitSystem;
-            foreach (var a in inputs)
+            var rhino = Rhino.RhinoDoc.ActiveDoc;
+            if (view != null)
+                rhino.Views.ActiveView = rhino.Views.FirstOrDefault(v => v.ActiveViewport.Name == view) ?? throw new ArgumentException($"No view \"{view}\"");
+            var units = rhino.ModelUnitSystem;
+            string camera = Printer.Camera(rhino);
+            void Feed(System.Collections.Generic.List<string> inputs, bool replace)
             {
-                var m = Regex.Match(a, @"^([^={]+)(\{([\d;]+)\})?=(.*)$", RegexOptions.Singleline);
-                if (!m.Success) throw new ArgumentException($"Input must be NICK=VALUE or NICK{{0;1}}=VALUE: {a}");
-                var path = m.Groups[3].Success ? new GH_Path(m.Groups[3].Value.Split(';').Select(int.Parse).ToArray()) : null;
-                session.FeedText(comp, m.Groups[1].Value, path, m.Groups[4].Value);
+                foreach (var a in inputs)
+                {
+                    var m = Regex.Match(a, @"^([^={]+)(\{([\d;]+)\})?=(.*)$", RegexOptions.Singleline);
+                    if (!m.Success) throw new ArgumentException($"Input must be NICK=VALUE or NICK{{0;1}}=VALUE: {a}");
+                    var path = m.Groups[3].Success ? new GH_Path(m.Groups[3].Value.Split(';').Select(int.Parse).ToArray()) : null;
+                    if (replace)
+                        foreach (var src in Session.Input(comp, m.Groups[1].Value).Sources.OfType<Grasshopper.Kernel.Parameters.Param_GenericObject>())
+                            if (src.NickName == "GhRun " + m.Groups[1].Value) src.PersistentData.Clear();
+                    session.FeedText(comp, m.Groups[1].Value, path, m.Groups[4].Value);
+                }
             }
+            Feed(steps[0], false);
             foreach (var (nick, items) in lists)
             {
                 var list = session.Place(new GH_ValueList());
@@ -87,8 +102,23 @@ namespace GhRun
                     list.ListItems.Add(new GH_ValueListItem(kv[0], kv.Length > 1 ? kv[1] : kv[0]));
                 Session.Input(comp, nick).AddSource(list);
             }
+            // With several solutions, the outputs after each one but the last (printed below).
+            int k = 1;
+            bool several = steps.Count > 1 || solutions > 1;
             session.Solve();
-            session.SolveScheduled(solutions - 1);
+            for (int s = 1; s < steps.Count; s++)
+            {
+                Console.Write($"Solution {k++}:\n" + Printer.Outputs(comp));
+                Feed(steps[s], true);
+                session.Solve();
+            }
+            for (int n = 1; n < solutions; n++)
+            {
+                if (!session.Document.SolutionScheduled) break;
+                Console.Write($"Solution {k++}:\n" + Printer.Outputs(comp));
+                session.SolveScheduled(1);
+            }
+            if (several) Console.WriteLine($"Solution {k}:" + (session.Document.SolutionScheduled ? "" : " (no solution scheduled after it)"));
             if (press)
                 foreach (var button in session.Document.Objects.OfType<GH_ButtonObject>().ToList())
                 {
@@ -97,6 +127,8 @@ namespace GhRun
                     button.ButtonDown = false;
                     button.ExpireSolution(true);
                 }
+            if (menu != null || doubleClick)
+                Console.Write("Document before:\n" + Printer.Document(session.Document));
             if (menu != null)
             {
                 var dropDown = new ContextMenuStrip();
@@ -106,8 +138,7 @@ namespace GhRun
                 item.PerformClick();
             }
             if (doubleClick)
-                comp.Attributes.RespondToMouseDoubleClick(Grasshopper.Instances.ActiveCanvas,
-                    new GH_CanvasMouseEvent(comp.Attributes.Pivot, MouseButtons.Left));
+                comp.Attributes.RespondToMouseDoubleClick(Grasshopper.Instances.ActiveCanvas, new GH_CanvasMouseEvent());
             Console.Write(Printer.Outputs(comp));
             if (session.Document.Objects.Any(o => o != comp && !o.NickName.StartsWith("GhRun ")) || menu != null || doubleClick)
             {
@@ -116,10 +147,20 @@ namespace GhRun
             }
             if (!Grasshopper.Instances.DocumentEditor.Visible) Console.WriteLine("Editor: hidden");
             var rhinoDoc = Rhino.RhinoDoc.ActiveDoc;
-            if (rhinoDoc != null && (rhinoDoc.Objects.Any() || rhinoDoc.ModelUnitSystem != units))
+            // What the mouse callbacks do with a mouse-down of each button and with a mouse move in the active view.
+            var cancelled = rhinoDoc == null ? "" : string.Join(", ", new[] { MouseButtons.Left, MouseButtons.Middle, MouseButtons.Right }
+                .Where(b => Rhino.UI.MouseCallback.RaiseMouseDown(rhinoDoc.Views.ActiveView, b)));
+            bool scheduled = session.Document.SolutionScheduled;
+            if (rhinoDoc != null) Rhino.UI.MouseCallback.RaiseMouseMove(rhinoDoc.Views.ActiveView, MouseButtons.None);
+            bool moveSolves = !scheduled && session.Document.SolutionScheduled;
+            if (rhinoDoc != null && (rhinoDoc.Objects.Any() || rhinoDoc.ModelUnitSystem != units || view != null
+                                     || Printer.Camera(rhinoDoc) != camera || cancelled != "" || moveSolves))
             {
                 Console.WriteLine($"Rhino document: units {rhinoDoc.ModelUnitSystem}");
+                Console.WriteLine("  view " + Printer.Camera(rhinoDoc) + (Printer.Camera(rhinoDoc) != camera ? $" (was {camera})" : ""));
                 foreach (var o in rhinoDoc.Objects) Console.WriteLine("  " + Rhino.RhinoApp.Describe(rhinoDoc, o));
+                if (cancelled != "") Console.WriteLine("  mouse-down cancelled: " + cancelled);
+                if (moveSolves) Console.WriteLine("  a mouse move schedules a solution");
             }
             return 0;
         }

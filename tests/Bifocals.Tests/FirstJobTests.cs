@@ -5,6 +5,7 @@ using GH_IO.Serialization;
 using GhRun;
 using Grasshopper;
 using Grasshopper.GUI;
+using Grasshopper.GUI.Canvas;
 using Grasshopper.Kernel;
 using Grasshopper.Kernel.Special;
 using Xunit;
@@ -21,6 +22,18 @@ namespace Bifocals.Tests
             s.Solve();
             return (s, other, bifocals);
         }
+
+        private static GH_ObjectResponse DoubleClick(GH_Component c) =>
+            c.Attributes.RespondToMouseDoubleClick(Instances.ActiveCanvas, new GH_CanvasMouseEvent());
+
+        private static void Click(GH_Component c, string item)
+        {
+            var menu = new ContextMenuStrip();
+            c.AppendMenuItems(menu);
+            menu.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == item).PerformClick();
+        }
+
+        private static string[] Labels(Session s) => s.Document.Objects.OfType<GH_Group>().Select(g => g.NickName).OrderBy(n => n).ToArray();
 
         [Fact]
         public void Bifocals_LabelsTheComponentBesideIt()
@@ -40,14 +53,10 @@ namespace Bifocals.Tests
         {
             var (s, other, bifocals) = Setup();
 
-            var response = bifocals.Attributes.RespondToMouseDoubleClick(Instances.ActiveCanvas,
-                new GH_CanvasMouseEvent(bifocals.Attributes.Pivot, MouseButtons.Left));
-
-            Assert.Equal(Grasshopper.GUI.Canvas.GH_ObjectResponse.Handled, response);
+            Assert.Equal(GH_ObjectResponse.Handled, DoubleClick(bifocals));
             Assert.Equal("Inactive", bifocals.Message);
-            Assert.Empty(s.Document.Objects.OfType<GH_Group>());
+            Assert.Empty(Labels(s));
         }
-    
 
         [Fact]
         public void Bifocals_ExceptionInputSkipsThatName()
@@ -59,28 +68,24 @@ namespace Bifocals.Tests
             s.Solve();
 
             // Only the parameter that feeds E is labelled: the named component is skipped.
-            Assert.DoesNotContain(s.Document.Objects.OfType<GH_Group>(), g => g.NickName == "Polygon by Area");
+            Assert.DoesNotContain("Polygon by Area", Labels(s));
         }
 
         [Fact]
         public void Bifocals_DefaultExceptionsOffLabelsItselfToo()
         {
             var (s, other, bifocals) = Setup();
-            var menu = new ContextMenuStrip();
-            bifocals.AppendMenuItems(menu);
-            menu.Items.OfType<ToolStripMenuItem>().Single(i => i.Text == "Use Default Exceptions").PerformClick();
+            Click(bifocals, "Use Default Exceptions");
 
-            var names = s.Document.Objects.OfType<GH_Group>().Select(g => g.NickName).OrderBy(n => n);
-            Assert.Equal(new[] { "Bifocals", "Polygon by Area" }, names);
+            Assert.Equal(new[] { "Bifocals", "Polygon by Area" }, Labels(s));
         }
 
         [Fact]
         public void Bifocals_WriteAndReadKeepTheState()
         {
             var (s, other, bifocals) = Setup();
-            bifocals.Attributes.RespondToMouseDoubleClick(Instances.ActiveCanvas,
-                new GH_CanvasMouseEvent(bifocals.Attributes.Pivot, MouseButtons.Left));
-            var chunk = new GH_LooseChunk("Bifocals");
+            DoubleClick(bifocals);
+            var chunk = new GH_LooseChunk();
             Assert.True(bifocals.Write(chunk));
             Assert.False(chunk.GetBoolean("isActive"));
 
@@ -88,6 +93,57 @@ namespace Bifocals.Tests
             Assert.Equal("Active", copy.Message);
             Assert.True(copy.Read(chunk));
             Assert.Equal("Inactive", copy.Message);
+        }
+
+        [Fact]
+        public void Bifocals_LabelsLaterObjects_AndClearsLabelsWhenDeleted()
+        {
+            var s = new Session();
+            s.Place("Golden Point");
+            var bifocals = s.Place("Bifocals");
+            s.Solve();
+            s.Place("Case Formatter");
+            Assert.Equal(new[] { "Case Formatter", "Golden Point" }, Labels(s));
+
+            s.Document.RemoveObjects(new IGH_DocumentObject[] { bifocals }, false);
+            Assert.Empty(Labels(s));
+        }
+
+        [Fact]
+        public void Bifocals_ClearOff_KeepsLabelsWhenInactive_AndStopsLabelling()
+        {
+            var s = new Session();
+            s.Place("Golden Point");
+            var bifocals = s.Place("Bifocals");
+            s.Solve();
+            Click(bifocals, "Clear Labels when Inactive");
+            DoubleClick(bifocals);
+            s.Place("Case Formatter");
+
+            Assert.Equal("Inactive", bifocals.Message);
+            Assert.Equal(new[] { "Golden Point" }, Labels(s));
+        }
+
+        [Fact]
+        public void Bifocals_LabelJoinsTheUserGroup_AndLoneGroupMemberIsSkipped()
+        {
+            var s = new Session();
+            var golden = s.Place("Golden Point");
+            var caseFmt = s.Place("Case Formatter");
+            var round = s.Place("Custom Round");
+            var user = new GH_Group { NickName = "mine" };
+            user.AddObject(caseFmt.InstanceGuid);
+            user.AddObject(golden.InstanceGuid);
+            var lone = new GH_Group { NickName = "note" };
+            lone.AddObject(round.InstanceGuid);
+            s.Document.AddObject(user, false);
+            s.Document.AddObject(lone, false);
+            s.Place("Bifocals");
+            s.Solve();
+
+            var label = s.Document.Objects.OfType<GH_Group>().Single(g => g.NickName == "Golden Point");
+            Assert.Contains(label.InstanceGuid, user.ObjectIDs);
+            Assert.Equal(new[] { "Case Formatter", "Golden Point", "mine", "note" }, Labels(s));
         }
     }
 }

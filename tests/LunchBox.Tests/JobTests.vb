@@ -30,8 +30,13 @@ Public Class JobTests
         Return ls.Sum(Function(l) l.Length)
     End Function
 
+    ' A closed polyline's area by the shoelace formula (in XY); a surface's or brep's from its brep.
     Friend Shared Function Area(g As Object) As Double
-        Return AreaMassProperties.Compute(g).Area
+        Dim pl As Polyline = Nothing
+        If TypeOf g Is Curve AndAlso g.TryGetPolyline(pl) Then
+            Return Math.Abs(Enumerable.Range(0, pl.Count - 1).Sum(Function(i) pl(i).X * pl(i + 1).Y - pl(i + 1).X * pl(i).Y)) / 2
+        End If
+        Return AreaMassProperties.Compute(If(TypeOf g Is Surface, Brep.CreateFromSurface(g), CType(g, Brep))).Area
     End Function
 
     Friend Shared Function Corner(c As Curve, i As Integer) As Point3d
@@ -239,7 +244,7 @@ Public Class JobTests
         Dim b = Session.Values(Of Brep)(c, "Plato")(0)
         Assert.True(b.IsSolid) : Assert.Equal(8, b.Faces.Count) : Assert.Equal(6, b.Vertices.Count)
         Assert.Equal(16 * Math.Sqrt(3), Area(b), 6)
-        Assert.Equal(32 / 3, VolumeMassProperties.Compute(b).Volume, 6)
+        Assert.Equal(32 / 3, b.GetVolume(), 6)
         Dim bb = b.GetBoundingBox(True)
         Near(3, 3, 3, bb.Min) : Near(7, 7, 7, bb.Max)
     End Sub

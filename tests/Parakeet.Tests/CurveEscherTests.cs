@@ -5,51 +5,21 @@ using GhRun;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using Xunit;
+using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
     // Curve jobs (issue 4) and M.C. Escher tiling jobs (issue 8).
     public class CurveEscherTests
     {
-        static GH_Component Solve(string name, params object[] nv)
-        {
-            var s = new Session();
-            var c = s.Place(name);
-            for (int i = 0; i < nv.Length; i += 2) s.Feed(c, (string)nv[i], nv[i + 1] as object[] ?? new[] { nv[i + 1] });
-            s.Solve();
-            return c;
-        }
-
         static List<Curve> Out(GH_Component c, string nick = null) => Session.Values<Curve>(c, nick ?? c.Params.Output[0].NickName);
-
-        // a polyline through (x, y) pairs in the XY plane
-        static PolylineCurve Pl(params double[] xy) =>
-            new PolylineCurve(Enumerable.Range(0, xy.Length / 2).Select(i => new Point3d(xy[2 * i], xy[2 * i + 1], 0)));
 
         static Line Ln(double x0, double y0, double x1, double y1) => new Line(new Point3d(x0, y0, 0), new Point3d(x1, y1, 0));
         static Curve Cv(object goo) { Curve k = null; ((Grasshopper.Kernel.Types.IGH_Goo)goo).CastTo(ref k); return k; }
-        static Polyline Poly(Curve c) { Assert.True(c.TryGetPolyline(out Polyline p)); return p; }
 
         // shoelace area of a closed planar curve: its vertices, or 4000 points along its domain
-        static double Area(Curve c)
-        {
-            var d = c.Domain;
-            var p = c.TryGetPolyline(out Polyline pl) ? pl.ToList() : Enumerable.Range(0, 4001).Select(i => c.PointAt(d.ParameterAt(i / 4000.0))).ToList();
-            double a = 0;
-            for (int i = 0; i + 1 < p.Count; i++) a += p[i].X * p[i + 1].Y - p[i + 1].X * p[i].Y;
-            return Math.Abs(a) / 2;
-        }
-
-        static void At(Point3d p, double x, double y, int digits = 6)
-        {
-            Assert.Equal(x, p.X, digits); Assert.Equal(y, p.Y, digits); Assert.Equal(0, p.Z, digits);
-        }
-
-        static void Pts(Polyline p, params double[] xy)
-        {
-            Assert.Equal(xy.Length / 2, p.Count);
-            for (int i = 0; i < p.Count; i++) At(p[i], xy[2 * i], xy[2 * i + 1]);
-        }
+        static double Area(Curve c) => Jobs.Area(c.TryGetPolyline(out Polyline pl) ? pl
+            : new Polyline(Enumerable.Range(0, 4001).Select(i => c.PointAt(c.Domain.ParameterAt(i / 4000.0)))));
 
         // ---------------- curve jobs ----------------
 
@@ -57,12 +27,12 @@ namespace Parakeet.Tests
         public void AddOrnament_MapsOrnamentsToTangentFrameAtParameter()
         {
             // Pr 0.75 on the 0..1 domain of an L polyline: (10,5,0), tangent +Y, side axis -X.
-            var c = Solve("AddOrn", "BC", Pl(0, 0, 10, 0, 10, 10), "OCr", new object[] { Pl(0, 0, 0, 1), Pl(1, 0, 1, 2) },
+            var c = Solve("AddOrn", "BC", Poly(0, 0, 10, 0, 10, 10), "OCr", new object[] { Poly(0, 0, 0, 1), Poly(1, 0, 1, 2) },
                 "Dir", Ln(0, 0, 1, 0), "Pr", 0.75);
             var r = Out(c);
             Assert.Equal(2, r.Count);
-            Pts(Poly(r[0]), 10, 5, 9, 5);
-            Pts(Poly(r[1]), 10, 6, 8, 6);
+            Pts(Pl(r[0]), 10, 5, 9, 5);
+            Pts(Pl(r[1]), 10, 6, 8, 6);
         }
 
         [Fact]
@@ -70,7 +40,7 @@ namespace Parakeet.Tests
         {
             // guide: clockwise circle r=10 starting at (0,10,0)
             var guide = new ArcCurve(new Circle(new Plane(Point3d.Origin, Vector3d.YAxis, Vector3d.XAxis), 10));
-            var r = Out(Solve("AlignCrv", "C", new ArcCurve(new Circle(5)), "G", guide));
+            var r = Out(Solve("AlignCrv", "C", new ArcCurve(new Circle(Point3d.Origin, 5)), "G", guide));
             Assert.Single(r);
             At(r[0].PointAtStart, 0, 5);
             At(r[0].PointAtNormalizedLength(0.25), 5, 0);
@@ -81,14 +51,14 @@ namespace Parakeet.Tests
         [Fact]
         public void CurveToArcsAndLines_CircleWithinTolerance_LineStaysLine()
         {
-            var r = Out(Solve("Curve > Arc/Line", "C", NurbsCurve.CreateFromCircle(new Circle(5))))[0];
+            var r = Out(Solve("Curve > Arc/Line", "C", NurbsCurve.CreateFromCircle(new Circle(Point3d.Origin, 5))))[0];
             Assert.True(r.IsClosed);
             Assert.True(r.DuplicateSegments().All(s => s is ArcCurve || s is LineCurve));
             Assert.Equal(10 * Math.PI, r.GetLength(), 1);
             for (int i = 0; i < 100; i++) Assert.InRange(r.PointAtNormalizedLength(i / 100.0).DistanceTo(Point3d.Origin), 4.9, 5.1);
-            var line = Out(Solve("Curve > Arc/Line", "C", Pl(0, 0, 10, 0)))[0];
+            var line = Out(Solve("Curve > Arc/Line", "C", Poly(0, 0, 10, 0)))[0];
             Assert.Equal(10, line.GetLength(), 9);
-            Pts(Poly(line), 0, 0, 10, 0);
+            Pts(Pl(line), 0, 0, 10, 0);
         }
 
         [Fact]
@@ -106,7 +76,7 @@ namespace Parakeet.Tests
         [Fact]
         public void DiscontinuityWithThreshold_ClosedSquareGivesSeamAndCorners()
         {
-            var c = Solve("Discontinuity+", "C", Pl(0, 0, 10, 0, 10, 10, 0, 10, 0, 0));
+            var c = Solve("Discontinuity+", "C", Poly(0, 0, 10, 0, 10, 10, 0, 10, 0, 0));
             Pts(new Polyline(Session.Values<Point3d>(c, "P")), 0, 0, 10, 0, 10, 10, 0, 10);
             Assert.Equal(new[] { 0.0, 1, 2, 3 }, Session.Values<double>(c, "t"));
         }
@@ -115,33 +85,33 @@ namespace Parakeet.Tests
         public void DiscontinuityWithThreshold_SmallTurnsSkipped_InvalidCurveGivesNothing()
         {
             // the turn at (10,0,0) is atan(0.1) = 5.7 degrees, under the 10 degree threshold
-            var c = Solve("Discontinuity+", "C", Pl(0, 0, 10, 0, 20, 1, 20, 10), "T", 10.0);
+            var c = Solve("Discontinuity+", "C", Poly(0, 0, 10, 0, 20, 1, 20, 10), "T", 10.0);
             Pts(new Polyline(Session.Values<Point3d>(c, "P")), 20, 1);
             Assert.Equal(new[] { 2.0 }, Session.Values<double>(c, "t"));
-            Assert.Equal(2, Session.Values<Point3d>(Solve("Discontinuity+", "C", Pl(0, 0, 10, 0, 20, 1, 20, 10), "T", 5.0), "P").Count);
-            Assert.Empty(Session.Items(Solve("Discontinuity+", "C", Pl(1, 1)), "P"));
+            Assert.Equal(2, Session.Values<Point3d>(Solve("Discontinuity+", "C", Poly(0, 0, 10, 0, 20, 1, 20, 10), "T", 5.0), "P").Count);
+            Assert.Empty(Session.Items(Solve("Discontinuity+", "C", Poly(1, 1)), "P"));
         }
 
         [Fact]
         public void DivideCurveVariable_CircleWithinSag_MaxEdgeIsALength()
         {
-            var p = Session.Values<Point3d>(Solve("DivideVar", "C", new ArcCurve(new Circle(10)), "T", 0.1, "ME", 1000.0), "P");
+            var p = Session.Values<Point3d>(Solve("DivideVar", "C", new ArcCurve(new Circle(Point3d.Origin, 10)), "T", 0.1, "ME", 1000.0), "P");
             Assert.InRange(p.Count, 24, 200); // sag 0.1 on r=10 needs at least 23 segments
             At(p[0], 10, 0); At(p[p.Count - 1], 10, 0);
             Assert.All(p, q => Assert.Equal(10, q.DistanceTo(Point3d.Origin), 9));
             for (int i = 0; i + 1 < p.Count; i++) Assert.True(10 - ((p[i] + p[i + 1]) / 2).DistanceTo(Point3d.Origin) <= 0.1);
             // ME = 2 caps the edge length: 10 -> 5 edges of 2, 5 -> 3 edges of 5/3
-            var q2 = Session.Values<Point3d>(Solve("DivideVar", "C", Pl(0, 0, 10, 0, 10, 5), "T", 0.0, "ME", 2.0), "P");
+            var q2 = Session.Values<Point3d>(Solve("DivideVar", "C", Poly(0, 0, 10, 0, 10, 5), "T", 0.0, "ME", 2.0), "P");
             Pts(new Polyline(q2), 0, 0, 2, 0, 4, 0, 6, 0, 8, 0, 10, 0, 10, 5 / 3.0, 10, 10 / 3.0, 10, 5);
         }
 
         [Fact]
         public void DualGraph_FourSquaresGiveCentreSquare()
         {
-            var sq = new object[] { Pl(0, 0, 1, 0, 1, 1, 0, 1, 0, 0), Pl(1, 0, 2, 0, 2, 1, 1, 1, 1, 0), Pl(1, 1, 2, 1, 2, 2, 1, 2, 1, 1), Pl(0, 1, 1, 1, 1, 2, 0, 2, 0, 1) };
+            var sq = new object[] { Poly(0, 0, 1, 0, 1, 1, 0, 1, 0, 0), Poly(1, 0, 2, 0, 2, 1, 1, 1, 1, 0), Poly(1, 1, 2, 1, 2, 2, 1, 2, 1, 1), Poly(0, 1, 1, 1, 1, 2, 0, 2, 0, 1) };
             var r = Out(Solve("Dual", "P", sq));
             Assert.Single(r);
-            var p = Poly(r[0]);
+            var p = Pl(r[0]);
             Assert.True(p.IsClosed);
             Assert.Equal(1, Area(r[0]), 9);
             Assert.Equal(new[] { "0.5,0.5", "0.5,1.5", "1.5,0.5", "1.5,1.5" }, p.Skip(1).Select(q => $"{q.X},{q.Y}").OrderBy(x => x));
@@ -151,7 +121,7 @@ namespace Parakeet.Tests
         public void ExtendOnSurface_LineRunsToSurfaceEdges()
         {
             var srf = NurbsSurface.CreateFromCorners(new Point3d(0, 0, 0), new Point3d(10, 0, 0), new Point3d(10, 10, 0), new Point3d(0, 10, 0));
-            var r = Out(Solve("Extend Cr", "C", Pl(3, 5, 7, 5), "S", srf))[0];
+            var r = Out(Solve("Extend Cr", "C", Poly(3, 5, 7, 5), "S", srf))[0];
             At(r.PointAtStart, 0, 5); At(r.PointAtEnd, 10, 5);
             Assert.Equal(10, r.GetLength(), 6);
         }
@@ -171,72 +141,72 @@ namespace Parakeet.Tests
         [Fact]
         public void JoinCurvesPlus_GapWithinTolerance_Joins()
         {
-            var r = Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(10.05, 0, 20, 0) }, "T", 0.1));
+            var r = Out(Solve("Join Curves +", "C", new object[] { Poly(0, 0, 10, 0), Poly(10.05, 0, 20, 0) }, "T", 0.1));
             Assert.Single(r);
             At(r[0].PointAtStart, 0, 0); At(r[0].PointAtEnd, 20, 0);
             // the gap is bridged: the second curve keeps its first vertex
-            Pts(Poly(Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(10.05, 0, 10.05, 10) }, "T", 0.1))[0]), 0, 0, 10, 0, 10.05, 0, 10.05, 10);
+            Pts(Pl(Out(Solve("Join Curves +", "C", new object[] { Poly(0, 0, 10, 0), Poly(10.05, 0, 10.05, 10) }, "T", 0.1))[0]), 0, 0, 10, 0, 10.05, 0, 10.05, 10);
         }
 
         [Fact]
         public void JoinCurvesPlus_ToleranceAndPreserveDirectionRules()
         {
-            Assert.Equal(2, Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(10.05, 0, 20, 0) }, "T", 0.01)).Count);
+            Assert.Equal(2, Out(Solve("Join Curves +", "C", new object[] { Poly(0, 0, 10, 0), Poly(10.05, 0, 20, 0) }, "T", 0.01)).Count);
             // the second line runs backwards: joined by flipping it, unless the directions are preserved
-            Assert.Single(Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(20, 0, 10, 0) }, "P", false)));
-            Assert.Equal(2, Out(Solve("Join Curves +", "C", new object[] { Pl(0, 0, 10, 0), Pl(20, 0, 10, 0) }, "P", true)).Count);
+            Assert.Single(Out(Solve("Join Curves +", "C", new object[] { Poly(0, 0, 10, 0), Poly(20, 0, 10, 0) }, "P", false)));
+            Assert.Equal(2, Out(Solve("Join Curves +", "C", new object[] { Poly(0, 0, 10, 0), Poly(20, 0, 10, 0) }, "P", true)).Count);
         }
 
         [Fact]
         public void LoopTrancate_ThreeSpokesGiveVertexTriangleAndTrimmedLoops()
         {
-            var r = Out(Solve("Trancate", "C", new object[] { Pl(0, 0, 10, 0), Pl(0, 0, 0, 10), Pl(0, 0, -10, 0) }));
+            var r = Out(Solve("Trancate", "C", new object[] { Poly(0, 0, 10, 0), Poly(0, 0, 0, 10), Poly(0, 0, -10, 0) }));
             Assert.Equal(4, r.Count);
-            Pts(Poly(r[0]), 2.5, 0, -2.5, 0, 0, 2.5, 2.5, 0);
+            Pts(Pl(r[0]), 2.5, 0, -2.5, 0, 0, 2.5, 2.5, 0);
             Assert.Equal(6.25, Area(r[0]), 9);
-            Pts(Poly(r[1]), 2.5, 0, 7.5, 0, 2.5, 0);
-            Pts(Poly(r[3]), -2.5, 0, -7.5, 0, -2.5, 0);
+            Pts(Pl(r[1]), 2.5, 0, 7.5, 0, 2.5, 0);
+            Pts(Pl(r[3]), -2.5, 0, -7.5, 0, -2.5, 0);
         }
 
         [Fact]
         public void LoopTrancate_ClampsDistanceAndIterationZeroPassesInputs()
         {
             // D above 1 is taken as 1: the loop of a segment collapses to its midpoint
-            var r = Out(Solve("Trancate", "C", new object[] { Pl(0, 0, 10, 0), Pl(0, 0, 0, 10), Pl(0, 0, -10, 0) }, "D", 3.0));
-            Pts(Poly(r[0]), 5, 0, -5, 0, 0, 5, 5, 0);
-            Pts(Poly(r[1]), 5, 0, 5, 0, 5, 0);
-            var same = Out(Solve("Trancate", "C", new object[] { Pl(0, 0, 10, 0), Pl(0, 0, 0, 10) }, "I", 0));
+            var r = Out(Solve("Trancate", "C", new object[] { Poly(0, 0, 10, 0), Poly(0, 0, 0, 10), Poly(0, 0, -10, 0) }, "D", 3.0));
+            Pts(Pl(r[0]), 5, 0, -5, 0, 0, 5, 5, 0);
+            Pts(Pl(r[1]), 5, 0, 5, 0, 5, 0);
+            var same = Out(Solve("Trancate", "C", new object[] { Poly(0, 0, 10, 0), Poly(0, 0, 0, 10) }, "I", 0));
             Assert.Equal(2, same.Count);
-            Pts(Poly(same[1]), 0, 0, 0, 10);
+            Pts(Pl(same[1]), 0, 0, 0, 10);
         }
 
         [Fact]
         public void MapToLine_ScalesAndTurnsCurveOntoTarget()
         {
-            var r = Out(Solve("MapToLn", "C", Pl(0, 0, 2, 0, 2, 1), "SL", Ln(0, 0, 2, 0), "T", Ln(0, 0, 0, 5)));
-            Pts(Poly(r.Single()), 0, 0, 0, 5, -2.5, 5);
+            var r = Out(Solve("MapToLn", "C", Poly(0, 0, 2, 0, 2, 1), "SL", Ln(0, 0, 2, 0), "T", Ln(0, 0, 0, 5)));
+            Pts(Pl(r.Single()), 0, 0, 0, 5, -2.5, 5);
         }
 
         [Fact]
         public void MirroredSubdivideQuad_FourQuadsOddOnesReversedWhenMirrored()
         {
-            var sq = Pl(0, 0, 10, 0, 10, 10, 0, 10, 0, 0);
+            var sq = Poly(0, 0, 10, 0, 10, 10, 0, 10, 0, 0);
             var plain = Out(Solve("QuadSubM", "B", sq, "M", false));
             Assert.Equal(4, plain.Count);
             Assert.All(plain, k => Assert.Equal(25, Area(k), 9));
-            Pts(Poly(plain[0]), 0, 5, 0, 0, 5, 0, 5, 5, 0, 5);
-            Pts(Poly(plain[1]), 5, 0, 10, 0, 10, 5, 5, 5, 5, 0);
+            Pts(Pl(plain[0]), 0, 5, 0, 0, 5, 0, 5, 5, 0, 5);
+            Pts(Pl(plain[1]), 5, 0, 10, 0, 10, 5, 5, 5, 5, 0);
             var mirrored = Out(Solve("QuadSubM", "B", sq, "M", true));
-            Pts(Poly(mirrored[0]), 0, 5, 0, 0, 5, 0, 5, 5, 0, 5);
-            Pts(Poly(mirrored[1]), 5, 0, 5, 5, 10, 5, 10, 0, 5, 0);
+            Pts(Pl(mirrored[0]), 0, 5, 0, 0, 5, 0, 5, 5, 0, 5);
+            Pts(Pl(mirrored[1]), 5, 0, 5, 5, 10, 5, 10, 0, 5, 0);
         }
 
         [Fact]
         public void RandomSeam_SeamsMovedToSeededGrevillePoints()
         {
             // new Random(5): Next(4) = 1 (square corner 1), then Next(8) = 2 (circle Greville point at 90 degrees)
-            var r = Out(Solve("Random Seam", "C", new object[] { Pl(0, 0, 10, 0, 10, 10, 0, 10, 0, 0), NurbsCurve.CreateFromCircle(new Circle(5)) }, "S", 5));
-            Pts(Poly(r[0]), 10, 0, 10, 10, 0, 10, 0, 0, 10, 0);
+            var r = Out(Solve("Random Seam", "C", new object[] { Poly(0, 0, 10, 0, 10, 10, 0, 10, 0, 0), NurbsCurve.CreateFromCircle(new Circle(Point3d.Origin, 5)) }, "S", 5));
+            Pts(Pl(r[0]), 10, 0, 10, 10, 0, 10, 0, 0, 10, 0);
             At(r[1].PointAtStart, 0, 5);
             Assert.True(r[1].IsClosed);
             Assert.Equal(10 * Math.PI, r[1].GetLength(), 6);
@@ -245,7 +215,7 @@ namespace Parakeet.Tests
         [Fact]
         public void RemoveDuplicateCurvesPlus_ReversedAndNearCopiesAreDuplicates()
         {
-            var c = Solve("RmDupCrv+", "C", new object[] { Pl(0, 0, 10, 0), Pl(10, 0, 0, 0), Pl(0, 0, 10, 0.005), Pl(0, 5, 10, 5) }, "T", 0.01);
+            var c = Solve("RmDupCrv+", "C", new object[] { Poly(0, 0, 10, 0), Poly(10, 0, 0, 0), Poly(0, 0, 10, 0.005), Poly(0, 5, 10, 5) }, "T", 0.01);
             Assert.Equal(new[] { 0, 3 }, Session.Values<int>(c, "UI"));
             Assert.Equal(new[] { 1, 2 }, Session.Values<int>(c, "DI"));
         }
@@ -253,8 +223,8 @@ namespace Parakeet.Tests
         [Fact]
         public void RemoveShortSegments_DropsSegmentBelowTolerance()
         {
-            var r = Out(Solve("RmvShortSgmnt", "C", Pl(0, 0, 10, 0, 10.005, 0, 10.005, 10), "T", 0.01)).Single();
-            Pts(Poly(r), 0, 0, 10, 0, 10.005, 10);
+            var r = Out(Solve("RmvShortSgmnt", "C", Poly(0, 0, 10, 0, 10.005, 0, 10.005, 10), "T", 0.01)).Single();
+            Pts(Pl(r), 0, 0, 10, 0, 10.005, 10);
             Assert.Equal(10 + Math.Sqrt(100 + 0.005 * 0.005), r.GetLength(), 9);
         }
 
@@ -262,10 +232,10 @@ namespace Parakeet.Tests
         public void SeparateDifferentCurves_SquaresAndTriangleInTwoBranches()
         {
             double h = Math.Sqrt(2);
-            var c = Solve("SepCrvs", "P", new object[] { Pl(0, 0, 2, 0, 2, 2, 0, 2, 0, 0), Pl(5, 0, 7, 0, 7, 2, 5, 2, 5, 0),
-                Pl(10, 0, 10 + h, h, 10, 2 * h, 10 - h, h, 10, 0), Pl(0, 5, 3, 5, 1.5, 5 + 1.5 * Math.Sqrt(3), 0, 5) });
+            var c = Solve("SepCrvs", "P", new object[] { Poly(0, 0, 2, 0, 2, 2, 0, 2, 0, 0), Poly(5, 0, 7, 0, 7, 2, 5, 2, 5, 0),
+                Poly(10, 0, 10 + h, h, 10, 2 * h, 10 - h, h, 10, 0), Poly(0, 5, 3, 5, 1.5, 5 + 1.5 * Math.Sqrt(3), 0, 5) });
             var tree = Session.Output(c, "SP").VolatileData;
-            Assert.Equal(new[] { "1:4", "3:5" }, tree.Paths.Select(p => $"{tree.get_Branch(p).Count}:{Poly(Cv(tree.get_Branch(p)[0])).Count}").OrderBy(x => x));
+            Assert.Equal(new[] { "1:4", "3:5" }, tree.Paths.Select(p => $"{tree.get_Branch(p).Count}:{Pl(Cv(tree.get_Branch(p)[0])).Count}").OrderBy(x => x));
         }
 
         // ---------------- Escher tilings ----------------
@@ -293,16 +263,16 @@ namespace Parakeet.Tests
 
         [Fact]
         public void EscherHexB_DefaultsGiveTenHexagonCells() =>
-            Cells(Out(Solve("EscherHexB", "C", new object[] { Pl(0, 0, 1.5, 0.4, 3, 0), Pl(0, 0, 1, -0.3, 2, 0) })), 10, 1.5 * Math.Sqrt(3), 9);
+            Cells(Out(Solve("EscherHexB", "C", new object[] { Poly(0, 0, 1.5, 0.4, 3, 0), Poly(0, 0, 1, -0.3, 2, 0) })), 10, 1.5 * Math.Sqrt(3), 9);
 
         [Fact]
         public void EscherTriA_TwoByTwoGivesTenTriangleCells() =>
-            Cells(Out(Solve("EscherTriA", "Ex", 2, "Ey", 2, "C", Pl(0, 0, 0.5, 0.15, 1, 0))), 10, Math.Sqrt(3) / 4, 9);
+            Cells(Out(Solve("EscherTriA", "Ex", 2, "Ey", 2, "C", Poly(0, 0, 0.5, 0.15, 1, 0))), 10, Math.Sqrt(3) / 4, 9);
 
         [Fact]
         public void Escher_WrongCurveCountIsOnlyNoted()
         {
-            var bumps = new object[] { Pl(0, 0, 1.5, 0.4, 3, 0), Pl(0, 0, 1, -0.3, 2, 0), Pl(0, 0, 1, 0.2, 2, 0), Pl(0, 0, 1, 0.1, 2, 0) };
+            var bumps = new object[] { Poly(0, 0, 1.5, 0.4, 3, 0), Poly(0, 0, 1, -0.3, 2, 0), Poly(0, 0, 1, 0.2, 2, 0), Poly(0, 0, 1, 0.1, 2, 0) };
             var q = Solve("EscherQuadA", "Ex", 1, "Ey", 1, "C", bumps.Take(3).ToArray());
             Assert.Equal(new[] { "Remark: Number of Curves must be 1 or 2 Custom Curves " }, Session.Messages(q));
             Cells(Out(q), 1, 1, 9);
@@ -316,13 +286,13 @@ namespace Parakeet.Tests
         {
             // opposite edges of a turned cell differ in length by rounding only (once compared with ==, which dropped cells)
             var pl = new Plane(new Point3d(1, 2, 3), new Vector3d(0.6, 0.8, 0), new Vector3d(-0.8, 0.6, 0));
-            var r = Out(Solve("EscherQuadA", "P", pl, "Ex", 3, "Ey", 3, "S", 0.3, "C", Pl(0, 0, 1.5, 0.4, 3, 0)));
+            var r = Out(Solve("EscherQuadA", "P", pl, "Ex", 3, "Ey", 3, "S", 0.3, "C", Poly(0, 0, 1.5, 0.4, 3, 0)));
             Cells(r, 9, 0.09, 9);
             At(r[0].PointAtStart - new Vector3d(0, 0, 3), 1, 2);
         }
 
         // the meta tilings' zig-zag edge: 0.3606 + 0.5657 + 0.3606 long on a chord of 1
-        static readonly PolylineCurve Zig = Pl(0, 0, 0.3, 0.2, 0.7, -0.2, 1, 0);
+        static readonly PolylineCurve Zig = Poly(0, 0, 0.3, 0.2, 0.7, -0.2, 1, 0);
         static readonly double ZigLen = 2 * Math.Sqrt(0.13) + Math.Sqrt(0.32);
 
         static List<Curve> Meta(string name, int sets, params object[] more)
@@ -344,7 +314,7 @@ namespace Parakeet.Tests
         public void MetaEscherHexA_SecondCurveIsBlendedByDistanceToMetaPoint()
         {
             // C1 = [zig-zag, half as deep]: set 1's edges (0 and 1 of each cell) blend between them by distance from the meta point
-            var c = Solve("MetaEscherHexA", "C1", new object[] { Zig.DuplicateCurve(), Pl(0, 0, 0.3, 0.1, 0.7, -0.1, 1, 0) }, "C2", Zig.DuplicateCurve(), "C3", Zig.DuplicateCurve());
+            var c = Solve("MetaEscherHexA", "C1", new object[] { Zig.DuplicateCurve(), Poly(0, 0, 0.3, 0.1, 0.7, -0.1, 1, 0) }, "C2", Zig.DuplicateCurve(), "C3", Zig.DuplicateCurve());
             var r = Out(c);
             Cells(r, 22, 1.5 * Math.Sqrt(3));
             double half = 2 * Math.Sqrt(0.1) + Math.Sqrt(0.2);

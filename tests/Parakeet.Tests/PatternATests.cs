@@ -6,6 +6,7 @@ using Grasshopper.Kernel;
 using Grasshopper.Kernel.Parameters;
 using Rhino.Geometry;
 using Xunit;
+using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
@@ -31,20 +32,6 @@ namespace Parakeet.Tests
         }
 
         static List<Curve> Crv(GH_Component c, string nick) => Session.Values<Curve>(c, nick);
-
-        static void At(Point3d p, double x, double y, double z = 0, int d = 5)
-        {
-            Assert.Equal(x, p.X, d); Assert.Equal(y, p.Y, d); Assert.Equal(z, p.Z, d);
-        }
-
-        static Polyline Pl(Curve c) { Assert.True(c.TryGetPolyline(out Polyline p)); return p; }
-
-        static void Pts(Curve c, params double[] xy)
-        {
-            var p = Pl(c);
-            Assert.Equal(xy.Length / 2, p.Count);
-            for (int i = 0; i < p.Count; i++) At(p[i], xy[2 * i], xy[2 * i + 1]);
-        }
 
         // No two segments cross away from their ends (the first-arrival rule of the Gilbert jobs).
         static void NoCrossings(IList<Line> ls)

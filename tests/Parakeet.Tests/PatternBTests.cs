@@ -7,6 +7,7 @@ using Grasshopper.Kernel;
 using Grasshopper.Kernel.Data;
 using Rhino.Geometry;
 using Xunit;
+using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
@@ -16,41 +17,11 @@ namespace Parakeet.Tests
     {
         static readonly double S2 = Math.Sqrt(2);
 
-        static GH_Component Run(string name, params object[] nv)
-        {
-            var s = new Session();
-            var c = s.Place(name);
-            for (int i = 0; i < nv.Length; i += 2) s.Feed(c, (string)nv[i], nv[i + 1]);
-            s.Solve();
-            return c;
-        }
-
         static List<Curve> Out(GH_Component c, string nick = "P") => Session.Values<Curve>(c, nick);
-
-        static Curve Poly(params double[] xy) =>
-            new PolylineCurve(Enumerable.Range(0, xy.Length / 2).Select(i => new Point3d(xy[2 * i], xy[2 * i + 1], 0)));
 
         static Curve Square(double x = 0) => Poly(x, 0, x + 10, 0, x + 10, 10, x, 10, x, 0);
 
-        static Polyline Pl(Curve c) { Assert.True(c.TryGetPolyline(out Polyline p)); return p; }
-
-        static void At(Point3d p, double x, double y, int d = 5) { Assert.Equal(x, p.X, d); Assert.Equal(y, p.Y, d); Assert.Equal(0, p.Z, 9); }
-
-        static void Pts(Curve c, params double[] xy)
-        {
-            var p = Pl(c);
-            Assert.Equal(xy.Length / 2, p.Count);
-            for (int i = 0; i < p.Count; i++) At(p[i], xy[2 * i], xy[2 * i + 1]);
-        }
-
         static Point3d Mid(Curve c) => c.PointAt(c.Domain.Mid);
-
-        static double Area(Polyline p)
-        {
-            double a = 0;
-            for (int i = 0; i + 1 < p.Count; i++) a += p[i].X * p[i + 1].Y - p[i + 1].X * p[i].Y;
-            return Math.Abs(a) / 2;
-        }
 
         // Fans from each edge to the centre (E, F, H in edge order; G evens first, so item 1 is edge 2).
         [Theory]
@@ -60,7 +31,7 @@ namespace Parakeet.Tests
         [InlineData("PatternGenH", 0.25, 0, new[] { 2.5, 0, 1.25, 1.25, 5, 5 })]
         public void GenotypeEFGH_FanPerEdge(string name, double f, int item, double[] xy)
         {
-            var p = Out(Run(name, "B", Square(), "F", f));
+            var p = Out(Solve(name, "B", Square(), "F", f));
             Assert.Equal(4, p.Count);
             Pts(p[item], xy);
         }
@@ -68,10 +39,10 @@ namespace Parakeet.Tests
         [Fact]
         public void GenotypeI_LinesJoinOppositeEdges_OddCountWarns()
         {
-            var p = Out(Run("PatternGenI", "B", Square(), "F", 0.2));
+            var p = Out(Solve("PatternGenI", "B", Square(), "F", 0.2));
             Assert.Equal(2, p.Count);
             Pts(p[0], 2, 0, 8, 10); Pts(p[1], 10, 2, 0, 8);
-            var c = Run("PatternGenI", "B", Poly(0, 0, 10, 0, 5, 8, 0, 0));
+            var c = Solve("PatternGenI", "B", Poly(0, 0, 10, 0, 5, 8, 0, 0));
             Assert.Empty(Out(c));
             Assert.Contains("Warning: Number of Base Polygon's Segments Should be Even (4 or higher)", Session.Messages(c));
         }
@@ -79,16 +50,16 @@ namespace Parakeet.Tests
         [Fact]
         public void GenotypeJ_ClosedPolygonThroughEdgePoints()
         {
-            var p = Pl(Out(Run("PatternGenJ", "B", Square(), "F", 0.25)).Single());
+            var p = Pl(Out(Solve("PatternGenJ", "B", Square(), "F", 0.25)).Single());
             Assert.True(p.IsClosed);
-            Pts(p.ToPolylineCurve(), 2.5, 0, 10, 2.5, 7.5, 10, 0, 7.5, 2.5, 0);
+            Pts(p, 2.5, 0, 10, 2.5, 7.5, 10, 0, 7.5, 2.5, 0);
             Assert.Equal(100 - 4 * 0.5 * 2.5 * 7.5, Area(p), 9);
         }
 
         [Fact]
         public void GenotypeK_TurnedRaysTrimmedAtFartherNeighbour()
         {
-            var p = Out(Run("PatternGenK", "B", Square(), "F", 0.5));
+            var p = Out(Solve("PatternGenK", "B", Square(), "F", 0.5));
             Assert.Equal(4, p.Count);
             Assert.All(p, l => Assert.Equal(10 * Math.Cos(Math.PI / 8), l.GetLength(), 6));
             At(p[0].PointAtStart, 10, 0); At(p[0].PointAtEnd, 10 - 2.5 * S2, 5 + 2.5 * S2); // ray 1 first
@@ -98,7 +69,7 @@ namespace Parakeet.Tests
         [Fact]
         public void GenotypeL_ThreeLinesPerEdgeFromTurnedScaledMidpoint()
         {
-            var p = Out(Run("PatternGenL (PT)", "B", Square()));
+            var p = Out(Solve("PatternGenL (PT)", "B", Square()));
             Assert.Equal(12, p.Count);
             double a = 0.1 * Math.PI; // R = 0.05 of a turn, S = 0.8
             At(p[0].PointAtStart, 5, 5); At(p[0].PointAtEnd, 5 + 4 * Math.Sin(a), 5 - 4 * Math.Cos(a));
@@ -109,30 +80,30 @@ namespace Parakeet.Tests
         [Fact]
         public void GenotypeM_RegionsAroundOddEdges_OddCountGivesNothing()
         {
-            var p = Out(Run("PatternGenM (PT)", "B", Square()));
+            var p = Out(Solve("PatternGenM (PT)", "B", Square()));
             Assert.Equal(2, p.Count);
             Pts(p[0], 5, 5, 3, 0, 10, 0, 10, 10, 7, 10, 5, 5);
             Assert.All(p, c => Assert.Equal(50, Area(Pl(c)), 9));
-            var c3 = Run("PatternGenM (PT)", "B", Poly(0, 0, 10, 0, 5, 8, 0, 0));
+            var c3 = Solve("PatternGenM (PT)", "B", Poly(0, 0, 10, 0, 5, 8, 0, 0));
             Assert.Empty(Out(c3)); Assert.Empty(Session.Messages(c3));
         }
 
         [Fact]
         public void GenotypeN_ArcsFromStartEdge_StartIndexClamped()
         {
-            var p = Out(Run("PatternGenN", "B", Square()));
+            var p = Out(Solve("PatternGenN", "B", Square()));
             Assert.Equal(3, p.Count);
             Assert.All(p, c => At(c.PointAtStart, 5, 0));
             At(p[0].PointAtEnd, 10, 5); At(p[2].PointAtEnd, 0, 5);
             // control points (5,0), 0.9*(5,5)+0.1*(8,3), (10,5): the degree-2 curve's middle is their 1:2:1 mean
             At(Mid(p[0]), 6.4, 3.65); Assert.Equal(10, p[1].GetLength(), 6);
-            Assert.All(Out(Run("PatternGenN", "B", Square(), "Si", 9)), c => At(c.PointAtStart, 0, 5));
+            Assert.All(Out(Solve("PatternGenN", "B", Square(), "Si", 9)), c => At(c.PointAtStart, 0, 5));
         }
 
         [Fact]
         public void GenotypeO_TruchetCurvesPerCell()
         {
-            var c = Run("PatternGenO", "B", Square(), "B", Square(20));
+            var c = Solve("PatternGenO", "B", Square(), "B", Square(20));
             var p = Out(c); var lp = Out(c, "LP");
             Assert.Equal(4, p.Count); Assert.Equal(4, lp.Count);
             Assert.All(lp, l => Assert.Equal(5 * S2, l.GetLength(), 9));
@@ -149,31 +120,31 @@ namespace Parakeet.Tests
         [Fact]
         public void GenotypeP_CurlsFromCornersToCentre_BulgeClamped()
         {
-            var p = Out(Run("PatternGenP", "B", Square()));
+            var p = Out(Solve("PatternGenP", "B", Square()));
             Assert.Equal(4, p.Count);
             At(p[0].PointAtStart, 0, 0); At(p[0].PointAtEnd, 5, 5);
             double h = 0.25 * S2; // 0.5 sideways, turned left of the corner-centre line
             At(Mid(p[0]), (2 * (2.5 - h) + 5) / 4, (2 * (2.5 + h) + 5) / 4);
-            At(Mid(Out(Run("PatternGenP", "B", Square(), "Fb", 3.0))[0]), (2 * (5 - h) + 5) / 4, (2 * (5 + h) + 5) / 4);
+            At(Mid(Out(Solve("PatternGenP", "B", Square(), "Fb", 3.0))[0]), (2 * (5 - h) + 5) / 4, (2 * (5 + h) + 5) / 4);
         }
 
         [Fact]
         public void GenotypeQ_ArcsFromShiftedEdgeToOppositeSide_OpenCellGivesNothing()
         {
-            var p = Out(Run("PatternGenQ", "B", Square(), "F1", 0.5, "F2", 0.5));
+            var p = Out(Solve("PatternGenQ", "B", Square(), "F1", 0.5, "F2", 0.5));
             Assert.Equal(4, p.Count);
             var a = Pl(p[0]);
             Assert.Equal(5, a.Count);
             At(a[0], 2.5, 0); At(a[2], 5, 5); At(a[4], 7.5, 0);
-            At(a[1], 1.8998, 2.9728, 3); // quarter of the far side's length, halfway from (3.75,0)
+            At(a[1], 1.8998, 2.9728, 0, 3); // quarter of the far side's length, halfway from (3.75,0)
             Assert.Equal(a[1].X, 10 - a[3].X, 9); Assert.Equal(a[1].Y, a[3].Y, 9);
-            Assert.Empty(Out(Run("PatternGenQ", "B", Poly(0, 0, 10, 0, 10, 10))));
+            Assert.Empty(Out(Solve("PatternGenQ", "B", Poly(0, 0, 10, 0, 10, 10))));
         }
 
         [Fact]
         public void PatternStatistics_SegmentExtremesAndClosedCount()
         {
-            var c = Run("PatternStat", "P", Square(), "P", Poly(0, 0, 2, 0), "P", new Circle(Point3d.Origin, 2).ToNurbsCurve());
+            var c = Solve("PatternStat", "P", Square(), "P", Poly(0, 0, 2, 0), "P", new Circle(Point3d.Origin, 2).ToNurbsCurve());
             Assert.Equal(2, Session.Values<double>(c, "SS").Single(), 9);
             Assert.Equal(4 * Math.PI, Session.Values<double>(c, "LS").Single(), 9); // the circle is one segment
             Assert.Equal(2, Session.Values<int>(c, "R").Single());
@@ -183,23 +154,23 @@ namespace Parakeet.Tests
         [Fact]
         public void StarPatternI_RaysMeetInPairs()
         {
-            var p = Out(Run("StarPatternI", "C", Square()));
+            var p = Out(Solve("StarPatternI", "C", Square()));
             Assert.Equal(8, p.Count);
             double s = 5 / (Math.Sin(0.25) + Math.Cos(0.25)); // "Angle" 0.25 turns the rays
             Assert.All(p, c => Assert.Equal(s, c.GetLength(), 6));
             At(p[0].PointAtStart, 5, 0); At(p[0].PointAtEnd, 5 - s * Math.Sin(0.25), s * Math.Cos(0.25));
             At(p[7].PointAtEnd, 5 - s * Math.Sin(0.25), s * Math.Cos(0.25));
-            Assert.Empty(Out(Run("StarPatternI", "C", Square(), "D", 2.0))); // offset outside 0..1: no rays
+            Assert.Empty(Out(Solve("StarPatternI", "C", Square(), "D", 2.0))); // offset outside 0..1: no rays
         }
 
         [Fact]
         public void StarPatternII_HexagonStarWithEmptyWrapRows()
         {
             var hex = new PolylineCurve(Enumerable.Range(0, 7).Select(k => new Point3d(10 * Math.Cos(k * Math.PI / 3), 10 * Math.Sin(k * Math.PI / 3), 0)));
-            var items = Session.Items(Run("StarPatternII", "C", hex), "P");
+            var items = Session.Items(Solve("StarPatternII", "C", hex), "P");
             Assert.Equal(20, items.Count);
             Assert.All(items.Skip(12), g => Assert.Null(g));
-            var p = Out(Run("StarPatternII", "C", hex));
+            var p = Out(Solve("StarPatternII", "C", hex));
             Assert.Equal(12, p.Count);
             var a = Pl(p[0]);
             Vector3d v = new Point3d(5, 5 * Math.Sqrt(3), 0) - a[0]; v.Rotate(0.25, Vector3d.ZAxis);
@@ -211,7 +182,7 @@ namespace Parakeet.Tests
         [Fact]
         public void StarPatternIII_TwoPolylinesPerCorner()
         {
-            var p = Out(Run("StarPatternIII", "B", Square()));
+            var p = Out(Solve("StarPatternIII", "B", Square()));
             Assert.Equal(8, p.Count);
             double t = 0.25 * 5 * S2; // 0.25 of the centre-corner distance
             Pts(p[0], 8.75, 0, 5 + t, 5, 8.75, 10);
@@ -228,7 +199,7 @@ namespace Parakeet.Tests
             Assert.True(Out(c).Single().IsClosed);
             s.Feed(c, "I", -1); s.Solve();
             Assert.Equal(new[] { 3, 0, 1, 2, 3 }, Session.Values<int>(c, "I"));
-            Assert.Empty(Session.Items(Run("TSP", "Pts", new Point3d(1, 1, 0)), "P"));
+            Assert.Empty(Session.Items(Solve("TSP", "Pts", new Point3d(1, 1, 0)), "P"));
         }
 
         static List<Point3d> Grid5() =>
@@ -255,7 +226,7 @@ namespace Parakeet.Tests
             var mesh = new Mesh();
             foreach (var v in new[] { (0, 0), (10, 0), (10, 10), (0, 10) }) mesh.Vertices.Add(v.Item1, v.Item2, 0);
             mesh.Faces.AddFace(0, 1, 2, 3);
-            var l = Session.Values<Line>(Run("Venation II", "M", mesh, "RP", new Point3d(1, 1, 0), "P", new Point3d(2.1, 1, 0)), "V");
+            var l = Session.Values<Line>(Solve("Venation II", "M", mesh, "RP", new Point3d(1, 1, 0), "P", new Point3d(2.1, 1, 0)), "V");
             Assert.Equal(6, l.Count); // the 6th step starts within the cut-off (0.2) and overshoots
             Assert.All(l, x => Assert.Equal(0.2, x.Length, 9));
             At(l[0].From, 1, 1); At(l[5].To, 2.2, 1);

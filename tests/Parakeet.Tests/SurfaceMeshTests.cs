@@ -59,9 +59,7 @@ namespace Parakeet.Tests
         [Fact]
         public void BrepRemoveHoles_SquareWithCircularHoleFilled()
         {
-            var loops = new Curve[] { new PolylineCurve(new[] { new Point3d(0, 0, 0), new Point3d(10, 0, 0), new Point3d(10, 10, 0), new Point3d(0, 10, 0), new Point3d(0, 0, 0) }),
-                new Circle(new Point3d(5, 5, 0), 2).ToNurbsCurve() };
-            var holed = Brep.CreatePlanarBreps(loops, 0.01)[0];
+            var holed = (Brep)V("Brep", "planar:0,0,0;10,0,0;10,10,0;0,10,0;0,0,0|circle:5,5,0,2");
             Assert.Equal(100 - Math.PI * 4, Area(holed), 2);
             var r = Out<Brep>(Run("Brep Remove Holes", "B", holed, "T", 0.01)).Single();
             Assert.Equal(1, r.Faces.Count);
@@ -357,8 +355,7 @@ namespace Parakeet.Tests
         [Fact]
         public void MeshCap_OpenBoxClosed_GridGetsBackCap()
         {
-            var box = (Mesh)V("Mesh", "box:0,0,0;10,10,10");
-            box.Faces.DeleteFaces(new[] { 1 });   // the top
+            var box = (Mesh)V("Mesh", "openbox:0,0,0;10,10,10");
             Assert.False(box.IsClosed);
             var r = Out<Mesh>(Run("MeshCap", "M", new object[] { box, V("Mesh", "grid:10,10,2,2") }));
             Assert.Equal(2, r.Count);

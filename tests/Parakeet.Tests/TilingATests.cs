@@ -5,6 +5,7 @@ using GhRun;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using Xunit;
+using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
@@ -13,27 +14,11 @@ namespace Parakeet.Tests
     {
         const double Tri = 0.4330127, Hex = 2.5980762, Dod = 11.1961524; // unit-edge polygon areas
 
-        static GH_Component Solve(string name, params object[] nv)
-        {
-            var s = new Session();
-            var c = s.Place(name);
-            for (int i = 0; i < nv.Length; i += 2) s.Feed(c, (string)nv[i], nv[i + 1]);
-            s.Solve();
-            return c;
-        }
-
         static List<Polyline> Cells(GH_Component c, int output = 0) =>
             Session.Values<Curve>(c, c.Params.Output[output].Name) // Brick J's two outputs share one nickname
                 .Select(k => { Assert.True(k.IsClosed); Assert.True(k.TryGetPolyline(out Polyline p)); return p; }).ToList();
 
         static List<Polyline> Run(string name, params object[] nv) => Cells(Solve(name, nv));
-
-        static double Area(Polyline p)
-        {
-            double a = 0;
-            for (int i = 0; i + 1 < p.Count; i++) a += p[i].X * p[i + 1].Y - p[i + 1].X * p[i].Y;
-            return Math.Abs(a) / 2;
-        }
 
         // Cells counted by side count ("3:96 4:72"), every edge of length `edge`, and the total area.
         static void Tiling(List<Polyline> t, string kinds, double edge, double area)

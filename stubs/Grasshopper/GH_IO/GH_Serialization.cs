@@ -22,9 +22,6 @@ namespace GH_IO.Serialization
     {
         private readonly Dictionary<string, object> m_items = new Dictionary<string, object>();
 
-        public GH_LooseChunk(string name) { Name = name; }
-        public string Name { get; }
-
         public void SetBoolean(string name, bool value) => m_items[name] = value;
         public void SetString(string name, string value) => m_items[name] = value;
 

@@ -1,7 +1,6 @@
 // Stand-in for Grasshopper's editor window and canvas (Grasshopper.GUI.*): the host can't be had
 // here. The canvas is a plain Windows Forms control that shows one document; nothing is drawn.
 // The other Grasshopper.GUI namespaces exist because plug-in files name them in usings.
-using System.Drawing;
 using System.Windows.Forms;
 using Grasshopper.Kernel;
 
@@ -15,11 +14,9 @@ namespace Grasshopper.GUI.Canvas
 
 namespace Grasshopper.GUI
 {
+    // Nothing the plug-ins do reads the event's details, so it carries none.
     public class GH_CanvasMouseEvent
     {
-        public GH_CanvasMouseEvent(PointF canvasLocation, MouseButtons button) { CanvasLocation = canvasLocation; Button = button; }
-        public PointF CanvasLocation { get; }
-        public MouseButtons Button { get; }
     }
 
     public class GH_DocumentEditor : Form

@@ -10,13 +10,8 @@ namespace Grasshopper.Kernel
 {
     public class GH_DocObjectEventArgs : EventArgs
     {
-        public GH_DocObjectEventArgs(GH_Document document, IEnumerable<IGH_DocumentObject> objects)
-        {
-            Document = document;
-            Objects = objects.ToList().AsReadOnly();
-        }
+        public GH_DocObjectEventArgs(IEnumerable<IGH_DocumentObject> objects) { Objects = objects.ToList().AsReadOnly(); }
 
-        public GH_Document Document { get; }
         public IList<IGH_DocumentObject> Objects { get; }
     }
 
@@ -45,7 +40,7 @@ namespace Grasshopper.Kernel
             if (index < 0 || index >= m_objects.Count) m_objects.Add(obj); else m_objects.Insert(index, obj);
             if (obj is GH_DocumentObject d) d.m_document = this;
             obj.AddedToDocument(this);
-            ObjectsAdded?.Invoke(this, new GH_DocObjectEventArgs(this, new[] { obj }));
+            ObjectsAdded?.Invoke(this, new GH_DocObjectEventArgs(new[] { obj }));
             return true;
         }
 
@@ -64,7 +59,7 @@ namespace Grasshopper.Kernel
                 obj.RemovedFromDocument(this);
                 if (obj is GH_DocumentObject d) d.m_document = null;
             }
-            if (removed.Count > 0) ObjectsDeleted?.Invoke(this, new GH_DocObjectEventArgs(this, removed));
+            if (removed.Count > 0) ObjectsDeleted?.Invoke(this, new GH_DocObjectEventArgs(removed));
             return removed.Count > 0;
         }
 

@@ -97,8 +97,6 @@ namespace Grasshopper.Kernel
         protected GH_ActiveObject(string name, string nickname, string description, string category, string subCategory)
             : base(name, nickname, description, category, subCategory) { }
 
-
-
         public IList<string> RuntimeMessages(GH_RuntimeMessageLevel level) =>
             m_messages.Where(m => m.Key == level).Select(m => m.Value).ToList();
 

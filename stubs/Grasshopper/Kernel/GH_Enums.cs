@@ -14,7 +14,7 @@ namespace Grasshopper.Kernel
 
     public enum GH_RuntimeMessageLevel { Blank, Remark, Warning, Error }
     public enum GH_LoadingInstruction { Proceed, Abort }
-    public enum GH_ParamWireDisplay { @default, faint, hidden }
+    public enum GH_ParamWireDisplay { @default, faint }
 }
 
 namespace Grasshopper.GUI.Canvas

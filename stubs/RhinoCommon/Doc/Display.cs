@@ -41,7 +41,7 @@ namespace Rhino.Display
         public Guid Id { get; } = Guid.NewGuid();
         public string Name { get; }
         public bool IsParallelProjection { get; }
-        public Size Size { get; set; } = new Size(800, 600);
+        public Size Size { get; } = new Size(800, 600);
         public Point3d CameraLocation { get; private set; }
         public Point3d CameraTarget { get; private set; }
         public Vector3d CameraUp { get; private set; }

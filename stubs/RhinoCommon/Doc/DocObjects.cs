@@ -13,7 +13,7 @@ using Rhino.Geometry;
 
 namespace Rhino.DocObjects
 {
-    public enum ObjectColorSource { ColorFromLayer, ColorFromObject, ColorFromMaterial, ColorFromParent }
+    public enum ObjectColorSource { ColorFromLayer, ColorFromObject }
 
     public class ObjectAttributes
     {
@@ -98,8 +98,6 @@ namespace Rhino.DocObjects.Tables
         readonly RhinoDoc _doc;
         readonly List<RhinoObject> _objects = new List<RhinoObject>();
         internal ObjectTable(RhinoDoc doc) { _doc = doc; }
-
-        public int Count => _objects.Count;
 
         Guid Add(RhinoObject o) { _objects.Add(o); return o.Id; }
         public Guid AddPoint(Point3d point, ObjectAttributes attributes) => Add(new RhinoObject(new Rhino.Geometry.Point(point), attributes));

@@ -6,7 +6,6 @@ namespace Rhino.Runtime
 {
     public abstract class CommonObject : IDisposable
     {
-        public virtual bool IsValid => true;
         public void Dispose() { }
     }
 }
@@ -35,7 +34,7 @@ namespace Rhino.Geometry
     {
         public Point(Point3d location) { Location = location; }
         public Point3d Location { get; set; }
-        public override bool IsValid => Location.IsValid;
+
         public override bool Transform(Transform xform) { Location = xform * Location; return true; }
         public override BoundingBox GetBoundingBox(bool accurate) => new BoundingBox(Location, Location);
         public override GeometryBase Duplicate() => new Point(Location);

@@ -1,5 +1,5 @@
 // Stand-in for Grasshopper's object attributes (layout on the canvas and mouse responses): the
-// host can't be had here. Attributes keep a pivot and bounds; nothing is drawn.
+// host can't be had here. Attributes keep a pivot; nothing is drawn.
 using System.Drawing;
 using Grasshopper.GUI;
 using Grasshopper.GUI.Canvas;
@@ -9,7 +9,6 @@ namespace Grasshopper.Kernel
     public interface IGH_Attributes
     {
         PointF Pivot { get; set; }
-        RectangleF Bounds { get; set; }
         GH_ObjectResponse RespondToMouseDoubleClick(GH_Canvas sender, GH_CanvasMouseEvent e);
     }
 }
@@ -18,20 +17,10 @@ namespace Grasshopper.Kernel.Attributes
 {
     public abstract class GH_Attributes<T> : IGH_Attributes where T : IGH_DocumentObject
     {
-        private PointF m_pivot;
-
-        protected GH_Attributes(T owner) { Owner = owner; Bounds = new RectangleF(0, 0, 100, 40); }
+        protected GH_Attributes(T owner) { Owner = owner; }
 
         public T Owner { get; }
-
-        // The bounds move with the pivot.
-        public PointF Pivot
-        {
-            get => m_pivot;
-            set { Bounds = new RectangleF(value.X, value.Y, Bounds.Width, Bounds.Height); m_pivot = value; }
-        }
-
-        public RectangleF Bounds { get; set; }
+        public PointF Pivot { get; set; }
 
         public virtual GH_ObjectResponse RespondToMouseDoubleClick(GH_Canvas sender, GH_CanvasMouseEvent e) => GH_ObjectResponse.Ignore;
     }

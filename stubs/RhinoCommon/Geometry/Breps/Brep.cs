@@ -87,11 +87,6 @@ namespace Rhino.Geometry
         public int[] AdjacentFaces() => AdjacentEdges().SelectMany(e => brep.E[e].AdjacentFaces()).Where(i => i != FaceIndex).Distinct().ToArray();
         public override BoundingBox GetBoundingBox(bool accurate) => new BoundingBox(Brep.Triangles(this).SelectMany(t => t));
 
-        // the closed boundary loops in 3d, outer first
-        internal List<Polyline> MeshLoops() => loops.Select(l => { var p = new Polyline(l.Polygon()); if (p.Count > 0) p.Add(p[0]); return p; }).ToList();
-
-        internal Vector3d FaceNormal() => plane.HasValue ? (rev ? -plane.Value.ZAxis : plane.Value.ZAxis) : NormalAt(Domain(0).Mid, Domain(1).Mid);
-
         // plane of a flat face, oriented like the face
         internal bool TryGetFacePlane(out Plane pl)
         {
@@ -153,7 +148,6 @@ namespace Rhino.Geometry
         public BrepEdgeList Edges => new BrepEdgeList(this);
         public BrepVertexList Vertices => new BrepVertexList(this);
         public bool IsSolid => F.Count > 0 && E.All(e => e.Valence == 2);
-        public override bool IsValid => F.Count > 0;
 
         // ---- building ----
         internal static List<Point3d> Sample(Curve c)
@@ -314,7 +308,7 @@ namespace Rhino.Geometry
                             }
                 }
             }
-            if (IsSolid && SignedVolume(out _) < 0) foreach (var f in F) f.rev = !f.rev;
+            if (IsSolid && SignedVolume() < 0) foreach (var f in F) f.rev = !f.rev;
         }
 
         internal static Plane PlaneFor(Point3d p, Vector3d n)
@@ -438,22 +432,12 @@ namespace Rhino.Geometry
             return area;
         }
 
-        internal double SignedVolume(out Vector3d moment)
-        {
-            double vol = 0; moment = Vector3d.Zero;
-            foreach (var f in F)
-                foreach (var t in Triangles(f))
-                {
-                    double v = new Vector3d(t[0]) * Vector3d.CrossProduct(new Vector3d(t[1]), new Vector3d(t[2])) / 6;
-                    vol += v;
-                    moment += v / 4 * (new Vector3d(t[0]) + new Vector3d(t[1]) + new Vector3d(t[2]));
-                }
-            return vol;
-        }
+        internal double SignedVolume() =>
+            F.Sum(f => Triangles(f).Sum(t => new Vector3d(t[0]) * Vector3d.CrossProduct(new Vector3d(t[1]), new Vector3d(t[2])) / 6));
 
         public double GetArea() => F.Sum(f => FaceArea(f, out _));
         public double GetArea(double relativeTolerance, double absoluteTolerance) => GetArea();
-        public double GetVolume() => IsSolid ? Math.Abs(SignedVolume(out _)) : 0;
+        public double GetVolume() => IsSolid ? Math.Abs(SignedVolume()) : 0;
 
         // ---- GeometryBase ----
         public override bool Transform(Transform xform)

@@ -29,7 +29,7 @@ namespace Rhino.Geometry
         public Point3d PointAtStart => PointAt(Domain.T0);
         public Point3d PointAtEnd => PointAt(Domain.T1);
         public virtual bool IsClosed => PointAtStart.DistanceTo(PointAtEnd) <= 1e-10 * (1 + PointAtStart.DistanceTo(PointAt(Domain.Mid)));
-        public override bool IsValid => Domain.IsIncreasing;
+        public virtual bool IsValid => Domain.IsIncreasing;
         public Vector3d TangentAt(double t) { var v = DerivAt(t); v.Unitize(); return v; }
         public Curve DuplicateCurve() => (Curve)Duplicate();
         public override BoundingBox GetBoundingBox(bool accurate) => new BoundingBox(SamplePoints());

@@ -102,7 +102,7 @@ namespace Rhino.Geometry
 
         public override BoundingBox GetBoundingBox(bool accurate) => V.Count == 0 ? BoundingBox.Empty : new BoundingBox(V);
 
-        public override bool IsValid => V.Count > 0 && F.Count > 0 && F.All(f => f.Corners.All(i => i >= 0 && i < V.Count));
+        public bool IsValid => V.Count > 0 && F.Count > 0 && F.All(f => f.Corners.All(i => i >= 0 && i < V.Count));
 
         public bool IsClosed => F.Count > 0 && Topo.EF.All(fs => fs.Count != 1);
 

@@ -116,7 +116,6 @@ namespace Rhino.Geometry.Collections
     {
         readonly Mesh m;
         internal MeshVertexNormalList(Mesh mesh) { m = mesh; }
-        public int Count => m.N.Count;
 
         // Area-weighted average of the normals of the faces around each vertex.
         public bool ComputeNormals()
@@ -142,7 +141,6 @@ namespace Rhino.Geometry.Collections
     {
         readonly Mesh m;
         internal MeshFaceNormalList(Mesh mesh) { m = mesh; }
-        public int Count => m.F.Count;
         public Vector3f this[int index] => (Vector3f)m.FaceNormal(index);
     }
 
@@ -150,7 +148,6 @@ namespace Rhino.Geometry.Collections
     {
         readonly Mesh m;
         internal MeshVertexColorList(Mesh mesh) { m = mesh; }
-        public int Count => m.Col.Count;
         public int Add(Color color) { m.Col.Add(color); return m.Col.Count - 1; }
     }
 

@@ -11,7 +11,7 @@ using System.Linq;
 
 namespace Rhino.Geometry
 {
-    public enum IsoStatus { None = 0, West = 3, South = 4, East = 5, North = 6 }
+    public enum IsoStatus { West = 3, South = 4, East = 5, North = 6 }
 
     public abstract class Surface : GeometryBase
     {
@@ -243,7 +243,6 @@ namespace Rhino.Geometry
         }
         public override NurbsSurface ToNurbsSurface() => Copy();
         public override GeometryBase Duplicate() => Copy();
-        public override bool IsValid => cv != null;
 
         public override bool Transform(Transform xform)
         {

@@ -7,7 +7,6 @@ namespace Rhino.Geometry
     {
         public Plane Plane;
         public double Radius;
-        public Circle(double radius) { Plane = Plane.WorldXY; Radius = radius; }
         public Circle(Plane plane, double radius) { Plane = plane; Radius = radius; }
         public Circle(Point3d center, double radius) { Plane = Plane.WorldXY; Plane.Origin = center; Radius = radius; }
         public Circle(Point3d a, Point3d b, Point3d c)
@@ -50,7 +49,7 @@ namespace Rhino.Geometry
         }
         public bool IsValid => Plane.IsValid && Radius > 0 && AngleDomain.IsValid && AngleDomain.Length > 0;
         public double StartAngle => AngleDomain.T0;
-        public double Angle { get => AngleDomain.Length; set => AngleDomain = new Interval(AngleDomain.T0, AngleDomain.T0 + value); }
+        public double Angle => AngleDomain.Length;
         public Point3d PointAt(double t) => new Circle(Plane, Radius).PointAt(t);
         public void Reverse()
         {

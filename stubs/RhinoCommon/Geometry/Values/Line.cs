@@ -38,7 +38,7 @@ namespace Rhino.Geometry
         public double ToX => To.X;
         public double ToY => To.Y;
         public double ToZ => To.Z;
-        public double Length { get => From.DistanceTo(To); set { var d = UnitTangent; To = From + d * value; } }
+        public double Length => From.DistanceTo(To);
         public Vector3d Direction => To - From;
         public Vector3d UnitTangent { get { var d = To - From; d.Unitize(); return d; } }
         public bool IsValid => From.IsValid && To.IsValid && From != To;
