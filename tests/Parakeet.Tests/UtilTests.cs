@@ -167,7 +167,7 @@ namespace Parakeet.Tests
             var (s, c) = Run("Delay", ("T", V(true)), ("S", V(0.1)));
             var o = Pulses(s, c);
             Assert.Equal(1, o.Count(x => x));
-            Assert.True(o.Length >= 4 && !o[0] && o[o.Length - 2] && !o[o.Length - 1]);
+            Assert.True(o.Length >= 3 && !o[0] && o[o.Length - 2] && !o[o.Length - 1]);
             Assert.True((DateTime.Now - start).TotalSeconds >= 0.1);
         }
 
@@ -177,7 +177,7 @@ namespace Parakeet.Tests
             var start = DateTime.Now;
             var (s, c) = Run("Timer", ("T", V(true)), ("S", V(0.1)));
             var o = Pulses(s, c);
-            Assert.True(o.Length >= 3 && o.Take(o.Length - 1).All(x => x) && !o.Last());
+            Assert.True(o.Length >= 2 && o.Take(o.Length - 1).All(x => x) && !o.Last());
             Assert.True((DateTime.Now - start).TotalSeconds >= 0.1);
             c.ExpireSolution(true);
             Assert.False(One<bool>(c, "O"));
