@@ -213,6 +213,23 @@ namespace Parakeet.Tests
         }
 
         [Fact]
+        public void NetworkTopology_SharedEndsAreOneNode_ReversedLineIsDropped()
+        {
+            var c = Solve("Network Topology", "L", new object[] { Ln(0, 0, 10, 0), Ln(10, 0, 10, 10), Ln(10, 10, 0, 0), Ln(10, 0, 0, 0) });
+            Pts(new Polyline(Session.Values<Point3d>(c, "N")), 0, 0, 10, 0, 10, 10);
+            Assert.Equal(3, Session.Values<Line>(c, "E").Count);
+            string Tree(string nick)
+            {
+                var t = Session.Output(c, nick).VolatileData;
+                return string.Join(" ", t.Paths.Select(p => p + ":" + string.Join(",", t.get_Branch(p).Cast<object>())));
+            }
+            Assert.Equal("{0}:1,2 {1}:0,2 {2}:1,0", Tree("PP"));
+            Assert.Equal("{0}:0,2 {1}:0,1 {2}:1,2", Tree("PL"));
+            Assert.Equal("{0}:0,1 {1}:1,2 {2}:2,0", Tree("LP"));
+            Assert.Equal("{0}:2,1 {1}:0,2 {2}:1,0", Tree("LL"));
+        }
+
+        [Fact]
         public void RemoveDuplicateCurvesPlus_ReversedAndNearCopiesAreDuplicates()
         {
             var c = Solve("RmDupCrv+", "C", new object[] { Poly(0, 0, 10, 0), Poly(10, 0, 0, 0), Poly(0, 0, 10, 0.005), Poly(0, 5, 10, 5) }, "T", 0.01);

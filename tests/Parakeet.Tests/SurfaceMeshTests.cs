@@ -5,23 +5,13 @@ using GhRun;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using Xunit;
+using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
     // Surface, Primitive and Mesh jobs (issues 7 and 8).
     public class SurfaceMeshTests
     {
-        // Inputs as NICK, value pairs; an object[] value is a list.
-        static GH_Component Run(string name, params object[] nv)
-        {
-            var s = new Session();
-            var c = s.Place(name);
-            for (int i = 0; i < nv.Length; i += 2)
-                if (nv[i + 1] is object[] list) s.Feed(c, (string)nv[i], list); else s.Feed(c, (string)nv[i], nv[i + 1]);
-            s.Solve();
-            return c;
-        }
-
         // Values written as on GhRun's command line.
         static object V(string type, string text) => ValueReader.Read(type, text);
         static Brep Sq(double x0, double y0, double x1, double y1) => (Brep)V("Brep", $"{x0},{y0},0;{x1},{y0},0;{x1},{y1},0;{x0},{y1},0");
@@ -29,7 +19,6 @@ namespace Parakeet.Tests
         static List<T> Out<T>(GH_Component c, int i = 0) => Session.Values<T>(c, c.Params.Output[i].NickName);
         static double Area(Brep b) => AreaMassProperties.Compute(b).Area;
         static double Area(Mesh m) => AreaMassProperties.Compute(m).Area;
-        static void Near(Point3d p, double x, double y, double z, int d = 6) { Assert.Equal(x, p.X, d); Assert.Equal(y, p.Y, d); Assert.Equal(z, p.Z, d); }
         static int[] Counts(GH_Component c, string nick)
         {
             var t = Session.Output(c, nick).VolatileData;
@@ -49,7 +38,7 @@ namespace Parakeet.Tests
         public void BooleanSplit_PlainBooleansGiveSolidsOfAThenB()
         {
             // Solid booleans are plain in the stand-in: differences are copies of the first set, the intersection empty.
-            var c = Run("BooleanSplit", "A", new object[] { BoxB(0, 10), Sq(0, 0, 1, 1), BoxB(20, 30) }, "B", BoxB(5, 15));
+            var c = Solve("BooleanSplit", "A", new object[] { BoxB(0, 10), Sq(0, 0, 1, 1), BoxB(20, 30) }, "B", BoxB(5, 15));
             var r = Out<Brep>(c);
             Assert.Equal(3, r.Count);   // the open square is dropped
             Assert.Equal(new[] { 0.0, 20, 5 }, r.Select(b => b.GetBoundingBox(true).Min.X));
@@ -61,7 +50,7 @@ namespace Parakeet.Tests
         {
             var holed = (Brep)V("Brep", "planar:0,0,0;10,0,0;10,10,0;0,10,0;0,0,0|circle:5,5,0,2");
             Assert.Equal(100 - Math.PI * 4, Area(holed), 2);
-            var r = Out<Brep>(Run("Brep Remove Holes", "B", holed, "T", 0.01)).Single();
+            var r = Out<Brep>(Solve("Brep Remove Holes", "B", holed, "T", 0.01)).Single();
             Assert.Equal(1, r.Faces.Count);
             Assert.Equal(4, r.Edges.Count);
             Assert.Equal(100, Area(r), 9);
@@ -70,7 +59,7 @@ namespace Parakeet.Tests
         [Fact]
         public void BrepTopology_UnitBox()
         {
-            var c = Run("Brep Topology", "B", BoxB(0, 1, 1));
+            var c = Solve("Brep Topology", "B", BoxB(0, 1, 1));
             Assert.Equal(8, Out<Point3d>(c).Count);
             Assert.All(Out<Line>(c, 1), l => Assert.Equal(1, l.Length, 9));
             Assert.Equal(12, Out<Line>(c, 1).Count);
@@ -86,7 +75,7 @@ namespace Parakeet.Tests
         [Fact]
         public void BrepJoinPlus_TouchingSquaresJoinOthersStay()
         {
-            var r = Out<Brep>(Run("Brep join plus", "B", new object[] { Sq(0, 0, 10, 10), Sq(30, 0, 40, 10), Sq(10, 0, 20, 10) }, "T", 0.01));
+            var r = Out<Brep>(Solve("Brep join plus", "B", new object[] { Sq(0, 0, 10, 10), Sq(30, 0, 40, 10), Sq(10, 0, 20, 10) }, "T", 0.01));
             Assert.Equal(2, r.Count);
             Assert.Equal(new[] { 2, 1 }, r.Select(b => b.Faces.Count));
             Assert.Equal(7, r[0].Edges.Count);   // the shared edge counted once
@@ -99,35 +88,35 @@ namespace Parakeet.Tests
             Brep F(string s) => (Brep)V("Brep", s);
             var sides = new object[] { F("0,0,0;10,0,0;10,10,0;0,10,0"), F("0,0,10;10,0,10;10,10,10;0,10,10"), F("0,0,0;10,0,0;10,0,10;0,0,10"),
                 F("0,10,0;10,10,0;10,10,10;0,10,10"), F("0,0,0;0,10,0;0,10,10;0,0,10"), F("10,0,0;10,10,0;10,10,10;10,0,10") };
-            var r = Out<Brep>(Run("CreateSolid", "S", sides)).Single();
+            var r = Out<Brep>(Solve("CreateSolid", "S", sides)).Single();
             Assert.True(r.IsSolid);
             Assert.Equal(1000, r.GetVolume(), 6);
-            Assert.Empty(Out<Brep>(Run("CreateSolid", "S", sides[0])));
+            Assert.Empty(Out<Brep>(Solve("CreateSolid", "S", sides[0])));
         }
 
         [Fact]
         public void ExtendSurface_IndexZeroIsEast_AllFourSides_BadIndexSkipped()
         {
-            var east = Out<Surface>(Run("Extend Surface", "B", Sq(0, 0, 10, 10), "i", 0, "D", 2.0)).Single();
-            Near(Corners(east)[2], 12, 10, 0);
-            var all = Out<Brep>(Run("Extend Surface", "B", Sq(0, 0, 10, 10), "i", new object[] { 0, 1, 2, 3, 7 }, "D", 2.0)).Single();
+            var east = Out<Surface>(Solve("Extend Surface", "B", Sq(0, 0, 10, 10), "i", 0, "D", 2.0)).Single();
+            At(Corners(east)[2], 12, 10, 0);
+            var all = Out<Brep>(Solve("Extend Surface", "B", Sq(0, 0, 10, 10), "i", new object[] { 0, 1, 2, 3, 7 }, "D", 2.0)).Single();
             Assert.Equal(196, Area(all), 6);
-            Near(all.GetBoundingBox(true).Min, -2, -2, 0);
+            At(all.GetBoundingBox(true).Min, -2, -2, 0);
         }
 
         [Fact]
         public void MapToSurface_SquareMappedIntoFourPatches()
         {
             var src = Sq(0, 0, 10, 10);
-            var c = Run("Map To Surface", "C", V("Curve", "2,2,0;8,2,0;8,8,0;2,8,0;2,2,0"), "S", src, "T", Sq(0, 0, 10, 10), "U", 2, "V", 2);
-            var r = Out<Curve>(c).Select(k => { k.TryGetPolyline(out Polyline p); return p; }).ToList();
+            var c = Solve("Map To Surface", "C", V("Curve", "2,2,0;8,2,0;8,8,0;2,8,0;2,2,0"), "S", src, "T", Sq(0, 0, 10, 10), "U", 2, "V", 2);
+            var r = Out<Curve>(c).Select(Pl).ToList();
             Assert.Equal(4, r.Count);
             double[][] at = { new[] { 1.0, 1 }, new[] { 1.0, 6 }, new[] { 6.0, 1 }, new[] { 6.0, 6 } };   // U outer, V inner
             for (int k = 0; k < 4; k++)
             {
                 Assert.Equal(5, r[k].Count);
-                Near(r[k][0], at[k][0], at[k][1], 0);
-                Near(r[k][2], at[k][0] + 3, at[k][1] + 3, 0);
+                At(r[k][0], at[k][0], at[k][1], 0);
+                At(r[k][2], at[k][0] + 3, at[k][1] + 3, 0);
             }
         }
 
@@ -135,36 +124,36 @@ namespace Parakeet.Tests
         public void MapToSurface_CurveOnSlopedTargetFollowsIt()
         {
             // target z = x/4; a circle (not a polyline) goes through InterpolatedCurveOnSurface
-            var c = Run("Map To Surface", "C", V("Curve", "circle:5,5,0,2"), "S", Sq(0, 0, 10, 10),
+            var c = Solve("Map To Surface", "C", V("Curve", "circle:5,5,0,2"), "S", Sq(0, 0, 10, 10),
                 "T", V("Surface", "0,0,0;20,0,5;20,10,5;0,10,0"), "U", 2, "V", 1);
             var r = Out<Curve>(c);
             Assert.Equal(2, r.Count);
-            Near(r[0].PointAtStart, 7, 5, 1.75, 4);
-            Near(r[1].PointAtStart, 17, 5, 4.25, 4);
+            At(r[0].PointAtStart, 7, 5, 1.75, 4);
+            At(r[1].PointAtStart, 17, 5, 4.25, 4);
             for (int i = 0; i <= 8; i++) { var p = r[1].PointAt(r[1].Domain.ParameterAt(i / 8.0)); Assert.Equal(p.X / 4, p.Z, 3); }
         }
 
         [Fact]
         public void OffsetBrep_SquareMovesUp_SolidBoxKeptWithOffset_BothSides()
         {
-            var r = Out<Brep>(Run("Offset Brep", "B", Sq(0, 0, 10, 10))).Single();
+            var r = Out<Brep>(Solve("Offset Brep", "B", Sq(0, 0, 10, 10))).Single();
             Assert.Equal(1, r.GetBoundingBox(true).Min.Z, 9);
             Assert.Equal(100, Area(r), 9);
-            var box = Out<Brep>(Run("Offset Brep", "B", BoxB(0, 10), "S", true));
+            var box = Out<Brep>(Solve("Offset Brep", "B", BoxB(0, 10), "S", true));
             Assert.Equal(new[] { 600.0, 864 }, box.Select(b => Math.Round(Area(b), 6)));   // input first, then 12x12x12
             // "Both Sides" shares the nickname B with the brep input: fed by its name
-            var both = Out<Brep>(Run("Offset Brep", "B", BoxB(0, 10), "Both Sides", true));
+            var both = Out<Brep>(Solve("Offset Brep", "B", BoxB(0, 10), "Both Sides", true));
             Assert.Equal(new[] { 864.0, 384 }, both.Select(b => Math.Round(Area(b), 6)));
         }
 
         [Fact]
         public void PanelizedSumSurface_LineAndCircleGiveTranslationPanels()
         {
-            var r = Out<Surface>(Run("Panelized Sum Surface", "A", V("Curve", "0,0,0;10,0,0"), "B", V("Curve", "circle:0,0,0,5"), "U", 2, "V", 3));
+            var r = Out<Surface>(Solve("Panelized Sum Surface", "A", V("Curve", "0,0,0;10,0,0"), "B", V("Curve", "circle:0,0,0,5"), "U", 2, "V", 3));
             Assert.Equal(6, r.Count);
             double h = 5 * Math.Sqrt(3) / 2;
             var c = Corners(r[1]);   // i = 0, j = 1: circle points at 120 and 240 degrees
-            Near(c[0], -7.5, h, 0); Near(c[1], -7.5, -h, 0); Near(c[2], -2.5, -h, 0);
+            At(c[0], -7.5, h, 0); At(c[1], -7.5, -h, 0); At(c[2], -2.5, -h, 0);
             Assert.Equal(new[] { 5 * h, 10 * h, 5 * h, 5 * h, 10 * h, 5 * h }.Select(a => Math.Round(a, 6)),
                 r.Select(s => Math.Round(Area(Brep.CreateFromSurface(s)), 6)));
         }
@@ -172,23 +161,23 @@ namespace Parakeet.Tests
         [Fact]
         public void RemoveDuplicateSurface_CopyDropped_OneSharedSamplePointDropsToo()
         {
-            var c = Run("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(0, 0, 10, 10), Sq(20, 0, 30, 10) });
+            var c = Solve("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(0, 0, 10, 10), Sq(20, 0, 30, 10) });
             Assert.Equal(new[] { 0, 2 }, Out<int>(c, 1));
             Assert.Equal(20, Out<Brep>(c)[1].GetBoundingBox(true).Min.X, 9);
             // as coded, all surfaces share one point set: D's PointAt(0,0) equals A's PointAt(1,1)
-            Assert.Equal(new[] { 0 }, Out<int>(Run("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(10, 10, 20, 20) }), 1));
+            Assert.Equal(new[] { 0 }, Out<int>(Solve("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(10, 10, 20, 20) }), 1));
         }
 
         [Fact]
         public void ReverseSurface_ModesAndMissingMode()
         {
-            Surface R(int m) => Out<Surface>(Run("Reverse Surface", "S", Sq(0, 0, 10, 10), "R", m)).Single();
+            Surface R(int m) => Out<Surface>(Solve("Reverse Surface", "S", Sq(0, 0, 10, 10), "R", m)).Single();
             double Nz(Surface s) => s.NormalAt(s.Domain(0).Mid, s.Domain(1).Mid).Z;
             Assert.Equal(new[] { 1.0, -1, -1, 1, -1, -1 }, new[] { -1, 1, 2, 3, 4, 9 }.Select(m => Math.Round(Nz(R(m)), 9)));
-            Near(Corners(R(1))[0], 10, 0, 0);
-            Near(Corners(R(3))[0], 10, 10, 0);
-            Near(Corners(R(4))[1], 0, 10, 0);   // u runs along y after the transpose
-            var none = Run("Reverse Surface", "S", Sq(0, 0, 10, 10));
+            At(Corners(R(1))[0], 10, 0, 0);
+            At(Corners(R(3))[0], 10, 10, 0);
+            At(Corners(R(4))[1], 0, 10, 0);   // u runs along y after the transpose
+            var none = Solve("Reverse Surface", "S", Sq(0, 0, 10, 10));
             Assert.Empty(Out<Surface>(none));
             Assert.Contains("Warning: Input parameter R failed to collect data", Session.Messages(none));
         }
@@ -196,24 +185,24 @@ namespace Parakeet.Tests
         [Fact]
         public void UnjoinBrepFaces_AllEdgesGiveSixSquares_BottomEdgesFreeOneFace()
         {
-            var all = Out<Brep>(Run("Unjoin Brep Faces", "B", BoxB(0, 10), "EI", Enumerable.Range(0, 12).Cast<object>().ToArray()));
+            var all = Out<Brep>(Solve("Unjoin Brep Faces", "B", BoxB(0, 10), "EI", Enumerable.Range(0, 12).Cast<object>().ToArray()));
             Assert.Equal(6, all.Count);
             Assert.All(all, b => { Assert.Equal(1, b.Faces.Count); Assert.Equal(100, Area(b), 9); });
-            var some = Out<Brep>(Run("Unjoin Brep Faces", "B", BoxB(0, 10), "EI", new object[] { 0, 1, 2, 3, 99 }));
+            var some = Out<Brep>(Solve("Unjoin Brep Faces", "B", BoxB(0, 10), "EI", new object[] { 0, 1, 2, 3, 99 }));
             Assert.Equal(new[] { 1, 5 }, some.Select(b => b.Faces.Count));
         }
 
         [Fact]
         public void VoronoiOnSurface_TwoPointsHalveTheSquare()
         {
-            var r = Out<Curve>(Run("Voronoi On Surface", "P", new object[] { new Point3d(2.5, 5, 0), new Point3d(7.5, 5, 0) }, "S", Sq(0, 0, 10, 10)));
+            var r = Out<Curve>(Solve("Voronoi On Surface", "P", new object[] { new Point3d(2.5, 5, 0), new Point3d(7.5, 5, 0) }, "S", Sq(0, 0, 10, 10)));
             Assert.Equal(2, r.Count);
             for (int k = 0; k < 2; k++)
             {
                 Assert.True(r[k].IsClosed);
                 Assert.Equal(30, r[k].GetLength(), 9);
                 var bb = r[k].GetBoundingBox(true);
-                Near(bb.Min, 5 * k, 0, 0); Near(bb.Max, 5 * k + 5, 10, 0);
+                At(bb.Min, 5 * k, 0, 0); At(bb.Max, 5 * k + 5, 10, 0);
             }
         }
 
@@ -222,7 +211,7 @@ namespace Parakeet.Tests
         [Fact]
         public void GeodesicDome_FrequencyZeroSplitsOnce()
         {
-            var c = Run("Geodesic Dome", "B", new Point3d(1, 2, 3), "R", 10.0, "F", 0);
+            var c = Solve("Geodesic Dome", "B", new Point3d(1, 2, 3), "R", 10.0, "F", 0);
             var dome = Out<Mesh>(c).Single();
             Assert.Equal(80, dome.Faces.Count);
             Assert.Equal(72, dome.Vertices.Count);   // 12 corners + 3 midpoints per face
@@ -232,51 +221,51 @@ namespace Parakeet.Tests
             Assert.Equal(20 * Math.Sqrt(3) / 4 * a * a, Area(Out<Mesh>(c, 1).Single()), 3);   // icosahedron area (float vertices)
             Assert.Equal(12, Out<Point3d>(c, 2).Count);
             Assert.Equal(80, Out<Curve>(c, 3).Count);
-            Assert.Equal(320, Out<Mesh>(Run("Geodesic Dome", "F", 1)).Single().Faces.Count);
+            Assert.Equal(320, Out<Mesh>(Solve("Geodesic Dome", "F", 1)).Single().Faces.Count);
         }
 
         [Fact]
         public void KleinBottle_Defaults()
         {
-            var c = Run("Klein Bottle");
+            var c = Solve("Klein Bottle");
             var p = Out<Point3d>(c, 1);
             Assert.Equal(301 * 51, p.Count);
-            Near(p[0], 7.5, 0, 0);
-            Near(p[75 * 51], 0, 25, 0, 9);   // u = pi/2, v = 0: (0, Y + R, 0)
-            Near(p[p.Count - 1], 2.5, 0, 0);
+            At(p[0], 7.5, 0, 0);
+            At(p[75 * 51], 0, 25, 0, 9);   // u = pi/2, v = 0: (0, Y + R, 0)
+            At(p[p.Count - 1], 2.5, 0, 0);
             var s = Out<Surface>(c).Single();
-            Near(Corners(s)[0], 7.5, 0, 0);
-            Near(Corners(s)[1], 2.5, 0, 0);
+            At(Corners(s)[0], 7.5, 0, 0);
+            At(Corners(s)[1], 2.5, 0, 0);
             Assert.True(Out<Mesh>(c, 2).Single().Faces.Count > 0);
         }
 
         [Fact]
         public void KleinSurface_DefaultsAndOwnRadii()
         {
-            var p = Out<Point3d>(Run("Klein Surface"), 1);
+            var p = Out<Point3d>(Solve("Klein Surface"), 1);
             Assert.Equal(101 * 101, p.Count);
-            Near(p[0], 2, 0, 0);
-            Near(p[25 * 101 + 25], 0, 2 + Math.Sqrt(0.5), Math.Sqrt(0.5), 9);   // u = v = pi/2
-            var c = Run("Klein Surface", "U", 20, "R1", 3.0, "R2", 1.0);
+            At(p[0], 2, 0, 0);
+            At(p[25 * 101 + 25], 0, 2 + Math.Sqrt(0.5), Math.Sqrt(0.5), 9);   // u = v = pi/2
+            var c = Solve("Klein Surface", "U", 20, "R1", 3.0, "R2", 1.0);
             Assert.Equal(101 * 21, Out<Point3d>(c, 1).Count);
-            Near(Out<Point3d>(c, 1)[0], 3, 0, 0);
+            At(Out<Point3d>(c, 1)[0], 3, 0, 0);
             Assert.True(Out<Mesh>(c, 2).Single().Vertices.Count > 0);
         }
 
         [Fact]
         public void Mobius_BandClosesWithHalfTurn_NoOutputForZeroRadius()
         {
-            var c = Run("Mobius Surface");
+            var c = Solve("Mobius Surface");
             var pl = Out<Plane>(c, 1);
             Assert.Equal(200, pl.Count);
-            Near(pl[0].Origin, 1, 0, 0);
+            At(pl[0].Origin, 1, 0, 0);
             var k = Corners(Out<Surface>(c).Single());
             Assert.Equal(0, k[0].DistanceTo(k[2]), 9);   // the last section is the first one turned by pi
             Assert.Equal(0, k[1].DistanceTo(k[3]), 9);
             Assert.Equal(1, k[0].DistanceTo(k[3]), 9);
-            var lifted = Corners(Out<Surface>(Run("Mobius Surface", "P", new Plane(new Point3d(0, 0, 5), Vector3d.ZAxis))).Single());
+            var lifted = Corners(Out<Surface>(Solve("Mobius Surface", "P", new Plane(new Point3d(0, 0, 5), Vector3d.ZAxis))).Single());
             Assert.Equal(k[0].Z + 5, lifted[0].Z, 9);
-            var none = Run("Mobius Surface", "R", 0.0);
+            var none = Solve("Mobius Surface", "R", 0.0);
             Assert.Empty(Out<Surface>(none));
             Assert.Empty(Out<Plane>(none, 1));
         }
@@ -284,16 +273,16 @@ namespace Parakeet.Tests
         [Fact]
         public void PlukerSurface_PointPairs_RadiusClampedToOne()
         {
-            var c = Run("PlukerSurface");
+            var c = Solve("PlukerSurface");
             var p = Out<Point3d>(c, 1);
             Assert.Equal(102, p.Count);
             double z5 = 10 * Math.Cos(0.3 * Math.PI) * Math.Sin(0.3 * Math.PI);
-            Near(p[10], 0, 0, z5);
-            Near(p[11], 10 * Math.Cos(0.2 * Math.PI), 10 * Math.Sin(0.2 * Math.PI), z5);
-            Near(p[100], 0, 0, 0); Near(p[101], 10, 0, 0);
+            At(p[10], 0, 0, z5);
+            At(p[11], 10 * Math.Cos(0.2 * Math.PI), 10 * Math.Sin(0.2 * Math.PI), z5);
+            At(p[100], 0, 0, 0); At(p[101], 10, 0, 0);
             Assert.NotNull(Out<Surface>(c).Single());
             Assert.True(Out<Mesh>(c, 2).Single().Faces.Count > 0);
-            Near(Out<Point3d>(Run("PlukerSurface", "R", 0.5), 1)[1], 1, 0, 0);
+            At(Out<Point3d>(Solve("PlukerSurface", "R", 0.5), 1)[1], 1, 0, 0);
         }
 
         // ---- Mesh ----
@@ -301,38 +290,38 @@ namespace Parakeet.Tests
         [Fact]
         public void AngleSplitMesh_BoxSidesApart_GentleFoldStays()
         {
-            var r = Out<Mesh>(Run("Angle Split Mesh", "M", V("Mesh", "box:0,0,0;10,10,10"), "A", 30));
+            var r = Out<Mesh>(Solve("Angle Split Mesh", "M", V("Mesh", "box:0,0,0;10,10,10"), "A", 30));
             Assert.Equal(6, r.Count);
             Assert.All(r, m => { Assert.Equal(4, m.Vertices.Count); Assert.Equal(100, Area(m), 9); });
             var fold = new Mesh();   // two unit squares folded by 20 degrees along x = 1
             foreach (var q in new[] { new Point3d(0, 0, 0), new Point3d(1, 0, 0), new Point3d(1, 1, 0), new Point3d(0, 1, 0),
                 new Point3d(1 + Math.Cos(0.349066), 0, Math.Sin(0.349066)), new Point3d(1 + Math.Cos(0.349066), 1, Math.Sin(0.349066)) }) fold.Vertices.Add(q);
             fold.Faces.AddFace(0, 1, 2, 3); fold.Faces.AddFace(1, 4, 5, 2);
-            Assert.Single(Out<Mesh>(Run("Angle Split Mesh", "M", fold, "A", 30)));
-            Assert.Equal(2, Out<Mesh>(Run("Angle Split Mesh", "M", fold, "A", 10)).Count);
+            Assert.Single(Out<Mesh>(Solve("Angle Split Mesh", "M", fold, "A", 30)));
+            Assert.Equal(2, Out<Mesh>(Solve("Angle Split Mesh", "M", fold, "A", 10)).Count);
         }
 
         [Fact]
         public void MeshCentroid_BoxCentreAndOnMesh_EmptyMeshUnset()
         {
             var box = V("Mesh", "box:0,0,0;10,10,10");
-            Near(Out<Point3d>(Run("Mesh Centroid", "M", box)).Single(), 5, 5, 5);
-            var on = Out<Point3d>(Run("Mesh Centroid", "M", box, "OM", true)).Single();
+            At(Out<Point3d>(Solve("Mesh Centroid", "M", box)).Single(), 5, 5, 5);
+            var on = Out<Point3d>(Solve("Mesh Centroid", "M", box, "OM", true)).Single();
             Assert.Equal(5, on.DistanceTo(new Point3d(5, 5, 5)), 9);
             Assert.Equal(2, new[] { on.X, on.Y, on.Z }.Count(x => Math.Abs(x - 5) < 1e-9));   // a face centre
-            Assert.False(Out<Point3d>(Run("Mesh Centroid", "M", new Mesh())).Single().IsValid);
+            Assert.False(Out<Point3d>(Solve("Mesh Centroid", "M", new Mesh())).Single().IsValid);
         }
 
         [Fact]
         public void MeshSurfaceVariable_SeedGridAndRefinedSaddle()
         {
-            var flat = Out<Mesh>(Run("MeshSrfVar", "S", Sq(0, 0, 10, 10), "I", 0)).Single();
+            var flat = Out<Mesh>(Solve("MeshSrfVar", "S", Sq(0, 0, 10, 10), "I", 0)).Single();
             Assert.Equal(new[] { 16, 9 }, new[] { flat.Vertices.Count, flat.Faces.Count });
             Assert.Equal(100, Area(flat), 9);
-            var tri = Out<Mesh>(Run("MeshSrfVar", "S", Sq(0, 0, 10, 10))).Single();
+            var tri = Out<Mesh>(Solve("MeshSrfVar", "S", Sq(0, 0, 10, 10))).Single();
             Assert.Equal(new[] { 16, 18 }, new[] { tri.Vertices.Count, tri.Faces.Count });   // flat: nothing added
             // z = xy/20: faces off the surface by more than T get a new vertex; area of the saddle is 107.904
-            var saddle = Out<Mesh>(Run("MeshSrfVar", "S", V("Surface", "0,0,0;10,0,0;10,10,5;0,10,0"), "T", 0.01, "I", 3)).Single();
+            var saddle = Out<Mesh>(Solve("MeshSrfVar", "S", V("Surface", "0,0,0;10,0,0;10,10,5;0,10,0"), "T", 0.01, "I", 3)).Single();
             Assert.True(saddle.Vertices.Count > 16);
             Assert.Equal(107.904, Area(saddle), 0);
             Assert.All(saddle.Vertices.ToPoint3dArray(), p => Assert.Equal(p.X * p.Y / 20, p.Z, 5));
@@ -341,7 +330,7 @@ namespace Parakeet.Tests
         [Fact]
         public void MeshTopology_TwoQuads()
         {
-            var c = Run("Mesh Topology", "M", V("Mesh", "grid:2,1,2,1"));
+            var c = Solve("Mesh Topology", "M", V("Mesh", "grid:2,1,2,1"));
             Assert.Equal(6, Out<Point3d>(c).Count);
             Assert.Equal(7, Out<Line>(c, 1).Count);
             Assert.Equal(new[] { 4, 4 }, Out<Mesh>(c, 2).Select(m => m.Vertices.Count));
@@ -357,7 +346,7 @@ namespace Parakeet.Tests
         {
             var box = (Mesh)V("Mesh", "openbox:0,0,0;10,10,10");
             Assert.False(box.IsClosed);
-            var r = Out<Mesh>(Run("MeshCap", "M", new object[] { box, V("Mesh", "grid:10,10,2,2") }));
+            var r = Out<Mesh>(Solve("MeshCap", "M", new object[] { box, V("Mesh", "grid:10,10,2,2") }));
             Assert.Equal(2, r.Count);
             Assert.True(r[0].IsClosed);
             Assert.Equal(600, Area(r[0]), 9);
@@ -368,15 +357,15 @@ namespace Parakeet.Tests
         [Fact]
         public void PolylineToMesh_FlatSquare_ExtrudedTriangle_CircleSkipped()
         {
-            var c = Run("Polyline To Mesh", "P", new object[] { V("Curve", "0,0,0;10,0,0;10,10,0;0,10,0;0,0,0"), V("Curve", "20,0,0;30,0,0;25,5,0;20,0,0"), V("Curve", "circle:0,0,0,1") }, "T", 2.0);
+            var c = Solve("Polyline To Mesh", "P", new object[] { V("Curve", "0,0,0;10,0,0;10,10,0;0,10,0;0,0,0"), V("Curve", "20,0,0;30,0,0;25,5,0;20,0,0"), V("Curve", "circle:0,0,0,1") }, "T", 2.0);
             var r = Out<Mesh>(c);
             Assert.Equal(2, r.Count);
             Assert.Equal(6, r[0].Faces.Count);
             Assert.Equal(2 * 100 + 4 * 20, Area(r[0]), 9);
             Assert.Equal(2 * 25 + 2 * 10 + 2 * 2 * Math.Sqrt(50), Area(r[1]), 9);
             var bb = r[1].GetBoundingBox(true);
-            Near(bb.Min, 20, 0, -2); Near(bb.Max, 30, 5, 0);
-            Assert.Equal(100, Area(Out<Mesh>(Run("Polyline To Mesh", "P", V("Curve", "0,0,0;10,0,0;10,10,0;0,10,0;0,0,0"))).Single()), 9);
+            At(bb.Min, 20, 0, -2); At(bb.Max, 30, 5, 0);
+            Assert.Equal(100, Area(Out<Mesh>(Solve("Polyline To Mesh", "P", V("Curve", "0,0,0;10,0,0;10,10,0;0,10,0;0,0,0"))).Single()), 9);
         }
     }
 }

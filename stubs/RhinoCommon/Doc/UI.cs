@@ -12,9 +12,6 @@ namespace Rhino.UI
     {
         static readonly List<MouseCallback> _enabled = new List<MouseCallback>();
 
-        // The callbacks now enabled (GhRun prints their count).
-        public static IReadOnlyList<MouseCallback> EnabledCallbacks => _enabled;
-
         public bool Enabled
         {
             get => _enabled.Contains(this);
