@@ -308,7 +308,7 @@ namespace Parakeet
 
                 double S0 = 0;
 
-                // Each ray of edge i is trimmed where it meets the opposite ray of edge i + S.
+                // The first ray of edge i and the second ray of edge i + S are trimmed where they meet.
                 // When there are two or more crossings, the second is used.
                 CurveIntersections LPT = Intersection.CurveCurve(LP[i, 0].ToNurbsCurve(), LP[i + S, 1].ToNurbsCurve(), 0.0001, 0.0001);
 
@@ -328,12 +328,12 @@ namespace Parakeet
                 {
                     double UP1 = LPT1[1].ParameterA;
 
-                    SP[i, 1] = LP[i, 1].Trim(new Interval(S0, UP1));
+                    SP[(i + S) % Plg.GetSegments().Length, 1] = LP[i + S, 1].Trim(new Interval(S0, UP1));
                 }
                 else
                 {
                     double UP1 = LPT1[0].ParameterA;
-                    SP[i, 1] = LP[i, 1].Trim(new Interval(S0, UP1));
+                    SP[(i + S) % Plg.GetSegments().Length, 1] = LP[i + S, 1].Trim(new Interval(S0, UP1));
                 }
             }
 

@@ -177,6 +177,8 @@ namespace Parakeet.Tests
             At(a[0], 7.5, 2.5 * Math.Sqrt(3)); At(a[1], 7.5 + 0.7 * v.X, 2.5 * Math.Sqrt(3) + 0.7 * v.Y);
             Assert.Equal(0, a[2].X, 6); At(Pl(p[5])[2], a[2].X, a[2].Y); // meets edge 2's mirrored ray on the axis
             Assert.All(p, c => Assert.Equal(p[0].GetLength(), c.GetLength(), 6));
+            var q = Out(Solve("StarPatternII", "C", Poly(0, 0, 8, 0, 10, 6, 2, 8, 0, 0), "S", 1)); // irregular cell
+            for (int i = 0; i < 4; i++) At(q[2 * i].PointAtEnd, q[(2 * i + 3) % 8].PointAtEnd.X, q[(2 * i + 3) % 8].PointAtEnd.Y); // edge i's first ray ends where edge i + 1's second does
         }
 
         [Fact]
