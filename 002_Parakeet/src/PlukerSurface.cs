@@ -82,13 +82,13 @@ namespace Parakeet
             
             // The grid has udiv+1 rows of 2 points, an axis point and a rim point, with degree 3
             // along U and a clamped degree of 1 across.
-            srf[0] = NurbsSurface.CreateFromPoints(Lpt(rds, pfcr, udiv, zfac), udiv+1, 2, 3, 3);
+            srf[0] = NurbsSurface.CreateFromPoints(Lpt(rds, pfcr, udiv, zfac), Math.Max(udiv, 4)+1, 2, 3, 3);
             pts = Lpt(rds, pfcr, udiv, zfac);
 
             Brep brpRe = new Brep();
 
             // The same point list is rebuilt a third time to make the Brep for meshing.
-            brpRe = NurbsSurface.CreateFromPoints(Lpt(rds, pfcr, udiv, zfac), udiv+1, 2, 3, 3).ToBrep();
+            brpRe = NurbsSurface.CreateFromPoints(Lpt(rds, pfcr, udiv, zfac), Math.Max(udiv, 4)+1, 2, 3, 3).ToBrep();
 
             MeshingParameters mpm = MeshingParameters.FastRenderMesh;
             mpm.JaggedSeams = false;
@@ -125,8 +125,8 @@ namespace Parakeet
             List<double> vz = new List<double>();
             List<Point3d> list = new List<Point3d>();
 
-            // The radius and P factor are held at 1 or more, and num at 4 or more. These clamps
-            // happen here, so SolveInstance still passes the unclamped udiv+1 as the row count.
+            // The radius and P factor are held at 1 or more, and num at 4 or more. SolveInstance
+            // holds its row count at the same 4 or more.
             if (rds<1)
             {
                 rds = 1;

@@ -283,6 +283,9 @@ namespace Parakeet.Tests
             Assert.NotNull(Out<Surface>(c).Single());
             Assert.True(Out<Mesh>(c, 2).Single().Faces.Count > 0);
             At(Out<Point3d>(Solve("PlukerSurface", "R", 0.5), 1)[1], 1, 0, 0);
+            var u3 = Solve("PlukerSurface", "U", 3); // held at 4 steps, like U = 4
+            Assert.Equal(10, Out<Point3d>(u3, 1).Count);
+            Assert.Equal(Out<Surface>(Solve("PlukerSurface", "U", 4)).Single().PointAt(0.3, 0.5), Out<Surface>(u3).Single().PointAt(0.3, 0.5));
         }
 
         // ---- Mesh ----
