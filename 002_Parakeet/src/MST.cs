@@ -78,16 +78,16 @@ namespace Parakeet
             int start = 0;
             TreeIndex.Add(0);
             UnTreeIndex.RemoveAt(0);
-            // Each point considers only its 7 nearest neighbours from the KD tree, and the first
-            // of those is normally the point itself, which the inner loop skips by starting at 1.
-            int k = 7;
+            // Each point considers every point, nearest first, from the KD tree; the first of
+            // those is normally the point itself, which the inner loop skips by starting at 1.
+            int k = BasePoints.Count;
             List<List<int>> index = new List<List<int>>();
             List<List<Point3d>> pts = new List<List<Point3d>>();
             ClosestPoints(BasePoints, BasePoints, k, out pts, out index);
             while (UnTreeIndex.Count > 0)
             {
                 // Any candidate edge must be shorter than this starting distance to be taken.
-                double dis = 100000;
+                double dis = double.MaxValue;
                 for (int i = 0; i < TreeIndex.Count; i++)
                 {
                     // Index 0 is skipped because a point's nearest neighbour in its own cloud is
@@ -103,11 +103,6 @@ namespace Parakeet
                                 dis = d;
                                 result = TreeIndex[i];
                                 start = index[TreeIndex[i]][j];
-                                foreach (int item in index[result])
-                                {
-                                    index[item].Remove(result);
-                                    break;
-                                }
                             }
                         }
                     }

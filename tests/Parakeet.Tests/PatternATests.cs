@@ -312,6 +312,12 @@ namespace Parakeet.Tests
             Assert.Equal(5, ls.Count);
             Assert.Equal(16, ls.Sum(l => l.Length), 9);          // four 2.5 spokes to the centre and 6 to (10,0)
             Assert.Contains(ls, l => l.From == new Point3d(10, 0, 0) && l.To == new Point3d(4, 0, 0));
+            foreach (var (xy, total) in new[] { (new[] { 2, 5, 5, 1, 3, 1, 4, 7, 8, 8.0 }, 13.074638), (new[] { 4.8, 9, 5.4, 8.8, 5.7, 9.9, 3.6, 6.6, 4.9, 5.7, 3.2, 8.1, 8.1, 6.6, 5.8, 0.4 }, 15.441969) })
+            {
+                ls = Session.Values<Line>(Run("MST", "P", Enumerable.Range(0, xy.Length / 2).Select(i => (object)new Point3d(xy[2 * i], xy[2 * i + 1], 0)).ToArray()), "MST");
+                Assert.Equal(xy.Length / 2 - 1, ls.Count);
+                Assert.Equal(total, ls.Sum(l => l.Length), 6);   // the minimum spanning tree
+            }
         }
 
         // First polyline on the 10x10 square (edge (0,0)-(10,0), centre (5,5), F = 0.5).
