@@ -11,14 +11,16 @@ Public Class ChartTests
 
     ' The form's own Save Chart button runs; a timer, ticking inside the modal loops, types the
     ' file name into the save dialog, presses its Save button, then closes the "File saved" box.
-    <Fact>
-    Public Sub SaveChart_WritesTheChartAsJpeg()
+    <Theory>
+    <InlineData("Column")>
+    <InlineData("Stacked Area")>
+    Public Sub SaveChart_WritesTheChartAsJpeg(type As String)
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "lunchbox-chart-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
         Dim csv = IO.Path.Combine(dir, "rain.csv"), jpeg = IO.Path.Combine(dir, "chart.jpeg")
         IO.File.WriteAllText(csv, "Month,Rain,Sun" & vbLf & "Jan,30,2" & vbLf & "Feb,10,6" & vbLf)
         Dim dialogs As New List(Of String)
-        Using form As New LunchBox.form_Chart(GhRun.Chart.ReadCsv(csv), "Fire", "Column")
+        Using form As New LunchBox.form_Chart(GhRun.Chart.ReadCsv(csv), "Fire", type)
             form.Show()
             Dim timer As New Timer With {.Interval = 100}
             AddHandler timer.Tick,
@@ -42,7 +44,7 @@ Public Class ChartTests
             Using img As New Bitmap(jpeg)
                 Assert.Equal(Imaging.ImageFormat.Jpeg.Guid, img.RawFormat.Guid)
                 Assert.Equal(chart.Size, img.Size)
-                ' Not blank: the columns fill a good part of it with saturated colour.
+                ' Not blank: the columns or the stacked bands fill a good part of it with saturated colour.
                 Dim coloured = 0
                 For x = 0 To img.Width - 1 Step 4
                     For y = 0 To img.Height - 1 Step 4
