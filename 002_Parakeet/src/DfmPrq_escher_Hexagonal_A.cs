@@ -689,10 +689,10 @@ namespace Parakeet
             List<double> Piv = new List<double>();
             // Pivots are evenly spaced. With 3 curves they are 0, 0.5 and 1. For t = 0.75 curves 1
             // and 2 are blended with nu = 0.5.
-            double N = 1.0 / (InputCurves.Count - 1);
-            for (double i = 0.0; i <= 1.0; i += N)
+            double N = InputCurves.Count - 1;
+            for (int i = 0; i <= N; i++)
             {
-                Piv.Add(i);
+                Piv.Add(i / N);
             }
             //**********************GetAllPointsForEveryInputCrv*************************//
             List<Point3d> arr = new List<Point3d>();

@@ -797,14 +797,12 @@ namespace Parakeet
             }
 
             var normalParameterList2 = new List<double>();
-            // Positions of the input curves along t: with 3 curves they sit at 0, 0.5 and 1. The
-            // float loop can leave out the last value, in which case reading [f + 1] at the end
-            // goes past the list.
-            var numDUValue = 1.0 / (InputCurves.Count - 1);
+            // Positions of the input curves along t: with 3 curves they sit at 0, 0.5 and 1.
+            var numDUValue = InputCurves.Count - 1.0;
 
-            for (double param = 0.0; param <= 1.00; param += (numDUValue))
+            for (var param = 0; param <= numDUValue; param++)
             {
-                normalParameterList2.Add(param);
+                normalParameterList2.Add(param / numDUValue);
             }
 
             //GENERATE INTER-CURVES

@@ -643,10 +643,10 @@ namespace Parakeet
 
             // These are the evenly spaced t values at which each input curve is reached exactly.
             // For example, 4 curves give 0, 1/3, 2/3 and 1.
-            double num1 = 1.0 / (InputCurves.Count - 1);
-            for (double i = 0; i <= 1; i = i + num1)
+            double num1 = InputCurves.Count - 1;
+            for (int i = 0; i <= num1; i = i + 1)
             {
-                jointList2.Add(i);
+                jointList2.Add(i / num1);
             }
 
 

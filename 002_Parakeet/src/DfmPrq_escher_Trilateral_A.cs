@@ -851,10 +851,10 @@ namespace Parakeet
 
             List<double> Clamp = new List<double>();
             // Curves sit at evenly spaced t values; with three curves the steps are 0, 0.5 and 1.
-            double crvSpace = (1 / (double)(InputCurves.Count - 1));
-            for (double split = 0; split <= 1; split += crvSpace)
+            double crvSpace = InputCurves.Count - 1;
+            for (int split = 0; split <= crvSpace; split++)
             {
-                Clamp.Add(split);
+                Clamp.Add(split / crvSpace);
             }
 
             List<Point3d> pls = new List<Point3d>();
@@ -888,11 +888,11 @@ namespace Parakeet
             //Outside Boundary Setting
             if (t == 0)
             {
-                return InputCurves[0];
+                return InputCurves[0].DuplicateCurve();
             }
             else if (t == 1)
             {
-                return InputCurves[crvs.Count - 1];
+                return InputCurves[crvs.Count - 1].DuplicateCurve();
             }
             else
             {

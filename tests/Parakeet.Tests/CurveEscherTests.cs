@@ -369,6 +369,25 @@ namespace Parakeet.Tests
             var r = Meta("MetaEscherTri", 3, "Ex", 2, "Ey", 2);
             Cells(r, 10, Math.Sqrt(3) / 4);
             Assert.All(r, k => Assert.Equal(3 * ZigLen, k.GetLength(), 4));
+            // two curves a set, meta point on the row's axis x = 2: the lengths read the same from both ends
+            // (a set's first and last curve were once scaled in place, changing every later blend)
+            object[] Two() => new object[] { Poly(0, 0, 0.3, 0.02, 0.7, -0.02, 1, 0), Poly(0, 0, 0.3, 0.4, 0.7, -0.4, 1, 0) };
+            var len = Out(Solve("MetaEscherTri", "C1", Two(), "C2", Two(), "C3", Two(), "MP", new Point3d(2, 0.1, 0), "Ex", 3, "Ey", 1)).Select(k => k.GetLength()).ToList();
+            Assert.Equal(7, len.Count);
+            for (int i = 0; i < 7; i++) Assert.Equal(len[i], len[6 - i], 6);
+        }
+
+        // seven curves a set: every pivot position from 0 to 1 is there (adding up 1/6 once lost the last)
+        [Theory]
+        [InlineData("MetaEscherHexA", 3, 9, 2.598076)]
+        [InlineData("MetaEscherHexB", 3, 4, 2.598076)]
+        [InlineData("MetaEscherQuad", 2, 4, 1)]
+        [InlineData("MetaEscherTri", 3, 10, 0.433013)]
+        public void MetaEscher_SevenCurvesASet(string name, int sets, int count, double area)
+        {
+            var nv = new List<object> { "Ex", 2, "Ey", 2 };
+            for (int i = 1; i <= sets; i++) { nv.Add("C" + i); nv.Add(Enumerable.Range(1, 7).Select(a => (object)Poly(0, 0, 0.3, a / 100.0, 0.7, -a / 100.0, 1, 0)).ToArray()); }
+            Cells(Out(Solve(name, nv.ToArray())), count, area, 3);
         }
     }
 }
