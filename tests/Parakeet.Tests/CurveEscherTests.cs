@@ -312,10 +312,13 @@ namespace Parakeet.Tests
         static readonly PolylineCurve Zig = Poly(0, 0, 0.3, 0.2, 0.7, -0.2, 1, 0);
         static readonly double ZigLen = 2 * Math.Sqrt(0.13) + Math.Sqrt(0.32);
 
-        static List<Curve> Meta(string name, int sets, params object[] more)
+        static List<Curve> Meta(string name, int sets, params object[] more) => Meta(name, sets, () => Zig.DuplicateCurve(), more);
+
+        // each set Ci gets set(): one curve, or an object[] of curves
+        static List<Curve> Meta(string name, int sets, Func<object> set, params object[] more)
         {
             var nv = new List<object>();
-            for (int i = 1; i <= sets; i++) { nv.Add("C" + i); nv.Add(Zig.DuplicateCurve()); }
+            for (int i = 1; i <= sets; i++) { nv.Add("C" + i); nv.Add(set()); }
             return Out(Solve(name, nv.Concat(more).ToArray()));
         }
 
@@ -383,11 +386,7 @@ namespace Parakeet.Tests
         [InlineData("MetaEscherHexB", 3, 4, 2.598076)]
         [InlineData("MetaEscherQuad", 2, 4, 1)]
         [InlineData("MetaEscherTri", 3, 10, 0.433013)]
-        public void MetaEscher_SevenCurvesASet(string name, int sets, int count, double area)
-        {
-            var nv = new List<object> { "Ex", 2, "Ey", 2 };
-            for (int i = 1; i <= sets; i++) { nv.Add("C" + i); nv.Add(Enumerable.Range(1, 7).Select(a => (object)Poly(0, 0, 0.3, a / 100.0, 0.7, -a / 100.0, 1, 0)).ToArray()); }
-            Cells(Out(Solve(name, nv.ToArray())), count, area, 3);
-        }
+        public void MetaEscher_SevenCurvesASet(string name, int sets, int count, double area) =>
+            Cells(Meta(name, sets, () => Enumerable.Range(1, 7).Select(a => (object)Poly(0, 0, 0.3, a / 100.0, 0.7, -a / 100.0, 1, 0)).ToArray(), "Ex", 2, "Ey", 2), count, area, 3);
     }
 }
