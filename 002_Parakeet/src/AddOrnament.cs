@@ -75,10 +75,10 @@ namespace Parakeet
                 Transform Tr = Transform.PlaneToPlane(P2,P1);
                 List<Curve> D = new List<Curve>();
                 foreach (Curve crv in Ornaments) {
-                    // Each input curve is transformed in place and the same instance is returned,
-                    // not a copy.
-                    crv.Transform(Tr);
-                    D.Add(crv);
+                    // Each input curve is copied, and the copy is transformed and returned.
+                    Curve dup = crv.DuplicateCurve();
+                    dup.Transform(Tr);
+                    D.Add(dup);
                 }
 
                 DA.SetDataList(0, D);
