@@ -48,6 +48,7 @@ namespace Parakeet
 
                 if (Crvs[0] != null) 
                 {
+                    Crvs[0] = Crvs[0].DuplicateCurve();
                     double t;
                     // The seam is moved to the point on the curve nearest the guide's start, so
                     // both curves begin at matching locations. A failed ClosestPoint leaves t at
