@@ -68,7 +68,7 @@ namespace Parakeet
                 // from there, so the two span −d to +d. Example: distance 1 gives surfaces at −1
                 // and +1 from the original.
                 o2 =   Brep.CreateOffsetBrep(brep[0],-1 * distance, false, true, 0.01,out brep2,out brep3);
-                o = Brep.CreateOffsetBrep(o2[0], 2 * distance, solid, round, 0.01, out brep3, out B);
+                o = Brep.CreateOffsetBrep(o2[0], 2 * distance, solid, !round, 0.01, out brep3, out B);
                 
                 // Only the first result brep has its coplanar faces merged, in place.
                 if (merge) { o[0].MergeCoplanarFaces(0.01); }
@@ -94,7 +94,7 @@ namespace Parakeet
                         solid = false;
                     }
                 }
-                o = Brep.CreateOffsetBrep(brep[0], distance, solid, round, 0.01, out brep2, out B);
+                o = Brep.CreateOffsetBrep(brep[0], distance, solid, !round, 0.01, out brep2, out B);
                 if (merge) { o[0].MergeCoplanarFaces(0.01); }
                 sp.AddRange(o);
             }
