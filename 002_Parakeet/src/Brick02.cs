@@ -283,7 +283,7 @@ namespace Parakeet
                         // Insets each brick in the plane given by the surface normal at its
                         // centre. A negative distance shrinks the loop, and square corners are
                         // dropped.
-                        t1.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), s[0].NormalAt(u, v)), -1 * offDistance, 0.01, CurveOffsetCornerStyle.None));
+                        t1.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), s[0].NormalAt(u, v)), -1 * offDistance, 0.01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
 
                         if (t1 != null)
                         {
@@ -305,7 +305,7 @@ namespace Parakeet
                         double v;
 
                         s[0].ClosestPoint(item.CenterPoint(), out u, out v);
-                        t2.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), s[0].NormalAt(u, v)), -1 * offDistance, 0.01, CurveOffsetCornerStyle.None));
+                        t2.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), s[0].NormalAt(u, v)), -1 * offDistance, 0.01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
 
                         if (t2 != null)
                         {
