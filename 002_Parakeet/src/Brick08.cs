@@ -155,7 +155,8 @@ namespace Parakeet
                     // The offset is done in a plane normal to the surface at the point closest to
                     // each outline centre, using a tolerance of 0.01. A negative distance is taken
                     // as inward here, as the summary says.
-                    LineOffSET.AddRange(l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None));
+                    Curve[] off = l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None);
+                    if (off != null) LineOffSET.AddRange(off);
 
                     // JoinCurves is given every offset piece of one brick. The list is cleared
                     // after each brick so that pieces never mix between bricks.
