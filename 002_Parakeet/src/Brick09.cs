@@ -171,7 +171,8 @@ namespace Parakeet
                 {
                     double u, v;
                     BASE[0].ClosestPoint(l.CenterPoint(), out u, out v);
-                    LineOffSET.AddRange(l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None));
+                    var offsetCurves = l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None);
+                    if (offsetCurves != null) LineOffSET.AddRange(offsetCurves);
 
                     // Each brick's offset pieces are joined on their own, and the list is cleared
                     // before the next brick.
