@@ -248,7 +248,7 @@ namespace Parakeet
                 {
                     double P3, P4;
                     S[0].ClosestPoint(Crv3.CenterPoint(), out P3, out P4);
-                    OS1.AddRange(Crv3.ToPolylineCurve().Offset(new Plane(Crv3.CenterPoint(), S[0].NormalAt(P3, P4)), -1 * D, 0.01, CurveOffsetCornerStyle.None));
+                    OS1.AddRange(Crv3.ToPolylineCurve().Offset(new Plane(Crv3.CenterPoint(), S[0].NormalAt(P3, P4)), -1 * D, 0.01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                     // Joining per brick keeps the pieces of one offset result together; OS1 is
                     // cleared so bricks never merge with each other.
                     OS2.AddRange(Curve.JoinCurves(OS1));
@@ -271,7 +271,7 @@ namespace Parakeet
                 {
                     double P3, P4;
                     S[0].ClosestPoint(Crv3.CenterPoint(), out P3, out P4);
-                    JC1.AddRange(Crv3.ToPolylineCurve().Offset(new Plane(Crv3.CenterPoint(), S[0].NormalAt(P3, P4)), -1 * D, 0.01, CurveOffsetCornerStyle.None));
+                    JC1.AddRange(Crv3.ToPolylineCurve().Offset(new Plane(Crv3.CenterPoint(), S[0].NormalAt(P3, P4)), -1 * D, 0.01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                     JC.AddRange(Curve.JoinCurves(JC1));
                     JC1.Clear();
                 }
