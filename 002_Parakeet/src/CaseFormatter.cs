@@ -53,13 +53,13 @@ namespace Parakeet
             if (string.IsNullOrWhiteSpace(input)) return;
 
             // Split input into words at any common separator or whitespace
-            string[] words = Regex.Split(input.Trim(), @"[^A-Za-z0-9]+");
+            string[] words = Regex.Split(input.Trim(), @"[^A-Za-z0-9]+").Where(w => w.Length > 0).ToArray();
 
             DA.SetData(0, input.ToLower());
             DA.SetData(1, input.ToUpper());
             DA.SetData(2, System.Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(input.ToLower()));
             // Regex.Split yields an empty first element when the trimmed text begins with a
-            // separator, e.g. "-foo bar" gives "", "foo", "bar", so camelCase becomes "FooBar".
+            // separator, e.g. "-foo bar" gives "", "foo", "bar"; such empty pieces are dropped.
             DA.SetData(3, words.Length > 0
                 ? words[0].ToLower() + string.Concat(words.Skip(1).Select(w => Capitalize(w)))
                 : "");
