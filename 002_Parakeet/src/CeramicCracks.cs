@@ -124,6 +124,7 @@ namespace Parakeet
                         Curve Curv = Curve.CreateControlPointCurve(Output, 3);
                         Curve[] IC = new Curve[] { Curv };
                         Brep Br = CC[j].Faces[0].Split(IC, 0.01);
+                        if (Br == null) { Faces.Add(CC[j]); continue; }
                         for (int k = 0; k < Br.Faces.Count; k++) Faces.Add(Br.Faces.ExtractFace(k));
                     }
                     else
