@@ -79,9 +79,9 @@ namespace Parakeet
                 Rhino.DocObjects.Material P_Material = new Rhino.DocObjects.Material();
                 if (filePath != null)
                     P_Material.SetBitmapTexture(filePath);
-                // Diffuse stays white while the chosen colour goes to ReflectionColor, so the
-                // picked colour reaches the material only as its reflection colour.
-                P_Material.DiffuseColor = Color.White;
+                // The chosen colour goes to both DiffuseColor and ReflectionColor, so the
+                // picked colour shows in the preview and tints the reflection.
+                P_Material.DiffuseColor = DiffuseColor;
                 P_Material.AmbientColor = Color.Black;
                 P_Material.EmissionColor = Color.Black;
                 P_Material.Reflectivity = ReflectionValue;
@@ -117,15 +117,18 @@ namespace Parakeet
                     FilePath0 = new Grasshopper.Kernel.Parameters.Param_FilePath();
                     FilePath0.CreateAttributes();
                     FilePath0.Attributes.Pivot = new PointF(this.Attributes.Pivot.X - 100, this.Attributes.Pivot.Y - 30);
-                    Instances.ActiveCanvas.Document.AddObject(FilePath0, false, int.MaxValue);
+                    OnPingDocument().ScheduleSolution(1, doc =>
+                    {
+                        doc.AddObject(FilePath0, false, int.MaxValue);
 
-                    parameter0.AddSource(FilePath0);
+                        parameter0.AddSource(FilePath0);
 
-                    // Collects the newly wired source's data and expires the solution so the solve
-                    // that follows sees the new wire.
-                    parameter0.CollectData();
+                        // Collects the newly wired source's data and expires the solution so the solve
+                        // that follows sees the new wire.
+                        parameter0.CollectData();
 
-                    ExpireSolution(true);
+                        ExpireSolution(false);
+                    });
                 }
 
 

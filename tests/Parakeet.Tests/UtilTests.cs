@@ -125,12 +125,13 @@ namespace Parakeet.Tests
         public void CreateMaterial_WiresAFilePathParam_AndUsesColourAsReflection()
         {
             var (s, c) = Run("Create Material", ("C", V(Color.FromArgb(255, 0, 0))), ("R", V(1.7)), ("S", V(0.3)));
+            Assert.Equal(1, s.SolveScheduled(1));
 
             var file = Assert.Single(s.Document.Objects.OfType<Param_FilePath>());
             Assert.Equal(new PointF(c.Attributes.Pivot.X - 100, c.Attributes.Pivot.Y - 30), file.Attributes.Pivot);
             Assert.Same(file, Assert.Single(Session.Input(c, "TP").Sources));
             var m = One<GH_Material>(c, "M").Value.ToMaterial();
-            Assert.Equal(Color.White.ToArgb(), m.DiffuseColor.ToArgb());
+            Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), m.DiffuseColor.ToArgb());
             Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), m.ReflectionColor.ToArgb());
             Assert.Equal(1, m.Reflectivity);
             Assert.Equal(0.3, m.ReflectionGlossiness);
