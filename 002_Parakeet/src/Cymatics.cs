@@ -85,7 +85,7 @@ namespace Parakeet
                         // unscaled unit-square coordinates, while X and Y are scaled by length.
                         // When N equals M the two terms cancel and the surface is flat, so no
                         // lines appear.
-                        xyz.Add(new Point3d(pt3d.X * length, pt3d.Y * length, Math.Cos(N * Math.PI * pt3d.X / length) * Math.Cos(M * Math.PI * pt3d.Y / length) - (Math.Cos(M * Math.PI * pt3d.X / length) * Math.Cos(N * Math.PI * pt3d.Y / length))));
+                        xyz.Add(new Point3d(pt3d.X * length, pt3d.Y * length, Math.Cos(N * Math.PI * pt3d.X) * Math.Cos(M * Math.PI * pt3d.Y) - (Math.Cos(M * Math.PI * pt3d.X) * Math.Cos(N * Math.PI * pt3d.Y))));
                     }
                     meshbase.Vertices.Clear();
                     meshbase.Vertices.AddVertices(xyz);
