@@ -63,9 +63,9 @@ namespace Parakeet
             if (n > 0 && m > 0 && length > 0)
             {
                 var pts = new List<Point3d>();
-                // Samples per axis: with step 1/20 the loops cover -0.5 up to just under 0.5,
-                // giving about 20 x 20 points.
-                var num = 20;
+                // Samples per axis: at least 20, and several per wave of the highest factor; the
+                // loops cover -0.5 up to just under 0.5, giving about num x num points.
+                var num = Math.Max(20, 4 * Math.Max(n, m));
                 var step = 1.0 / num;
                 var count = 0;
                 // Count tracks the rows so the surface grid size matches the samples even when
