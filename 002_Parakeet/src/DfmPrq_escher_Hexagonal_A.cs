@@ -369,7 +369,7 @@ namespace Parakeet
                 Array.Sort(Len2, CrvSet2);
                 int N = ICrv3.Count - 1;
                 Plane MaxInSet2;
-                CrvSet2[0].ToNurbsCurve().TryGetPlane(out MaxInSet2);
+                CrvSet2[N].ToNurbsCurve().TryGetPlane(out MaxInSet2);
 
                 //Iteration
                 List<Curve> Output_TileSet_10 = new List<Curve>();
