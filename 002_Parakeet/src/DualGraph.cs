@@ -56,10 +56,11 @@ namespace Parakeet
             foreach (Curve curve in curves)
             {
                 Polyline polyline_from_curve;
-                // The return value is not checked, so a curve that is not a polyline still adds
-                // whatever polyline the call leaves in the out variable.
-                curve.TryGetPolyline(out polyline_from_curve);
-                curves_polyline.Add(polyline_from_curve);
+                // Only curves that can be read as a polyline are added; other curves are skipped.
+                if (curve.TryGetPolyline(out polyline_from_curve))
+                {
+                    curves_polyline.Add(polyline_from_curve);
+                }
             }
 
 
