@@ -69,7 +69,11 @@ namespace Parakeet
             if (!DA.GetData(1, ref factor)) return;
 
             Polyline basePoly = new Polyline();
-            baseCurve[0].TryGetPolyline(out basePoly);
+            if (!baseCurve[0].TryGetPolyline(out basePoly) || basePoly == null)
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
 
             List<Line> patternLines = new List<Line>();
 
