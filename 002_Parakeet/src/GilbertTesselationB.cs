@@ -124,7 +124,13 @@ namespace Parakeet
 
                 Polyline offsetPolyline = new Polyline(pts);
                 Plane plane;
-                offsetPolyline.ToNurbsCurve().TryGetPlane(out plane);
+                Curve seedCrv = offsetPolyline.ToNurbsCurve();
+                if (seedCrv == null)
+                {
+                    this.AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "At least two points are needed.");
+                    return;
+                }
+                seedCrv.TryGetPlane(out plane);
 
                 List<Point3d> itp = new List<Point3d>();
                 foreach(var s in pts) { itp.Add(plane.ClosestPoint(s));}
@@ -172,7 +178,7 @@ namespace Parakeet
                 List<double> chs = new List<double>();
                 // Base angles are evenly spaced including both ends. With domain 0.6..2.6 and cc =
                 // 4, diff = 2/3, giving 0.6, 1.267, 1.933, 2.6.
-                double diff = domain.Length / (cc - 1);
+                double diff = cc > 1 ? domain.Length / (cc - 1) : 0;
                   
                  for (int i = 0; i < cc; i++)
                  {
@@ -371,6 +377,7 @@ namespace Parakeet
         private List<Curve> CurveTriming(List<Curve> X, double ExtD)
         {
             List<Curve> A1 = new List<Curve>();
+            List<Curve> X1 = new List<Curve>();
             List<Curve> fnl = new List<Curve>();
             List<double> prm = new List<double>();
             for (int i = 0; i < X.Count; i++)
@@ -411,12 +418,13 @@ namespace Parakeet
                 if (crd != null)
                 {
                     A1.Add(crd);
+                    X1.Add(X[i]);
                 };
 
                 prm.Clear();
             }
 
-            fnl.AddRange( UnExtendedCurves(A1, X, ExtD));
+            fnl.AddRange( UnExtendedCurves(A1, X1, ExtD));
 
             return fnl;
         }
