@@ -100,7 +100,13 @@ namespace Parakeet
             // a bounding box. Everything later is flattened onto that plane.
             Polyline offsetPolyline = new Polyline(pts);
             Plane plane;
-            offsetPolyline.ToNurbsCurve().TryGetPlane(out plane);
+            Curve seedCrv = offsetPolyline.ToNurbsCurve();
+            if (seedCrv == null)
+            {
+                this.AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "At least two points are needed.");
+                return;
+            }
+            seedCrv.TryGetPlane(out plane);
 
 
             List<Point3d> itp = new List<Point3d>();
@@ -145,7 +151,7 @@ namespace Parakeet
             List<double> chs = new List<double>();
             // Base angles are spread evenly and include both domain ends. With domain 0.6..2.6 and
             // cc = 10, diff = 2/9 ≈ 0.222, giving 0.6, 0.822 … 2.6 radians.
-            double diff = domain.Length / (cc - 1);
+            double diff = cc > 1 ? domain.Length / (cc - 1) : 0;
        
             for (int i = 0; i < cc; i++)
             {
