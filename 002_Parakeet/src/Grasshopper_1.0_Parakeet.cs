@@ -129,7 +129,13 @@ namespace Parakeet
                 // The first corner is repeated at the end so the polyline closes.
                 cornersSortedbyAngle.Add(cornersSortedbyAngle[0]);
                 // Only the first offset result is kept.
-                Curve boundaryCrv = new PolylineCurve(cornersSortedbyAngle).Offset(new Plane(l_ClosestPlane.Origin, l_ClosestPlane.ZAxis), Offset, 0.01, CurveOffsetCornerStyle.Sharp)[0];
+                Curve[] boundaryOffsets = new PolylineCurve(cornersSortedbyAngle).Offset(new Plane(l_ClosestPlane.Origin, l_ClosestPlane.ZAxis), Offset, 0.01, CurveOffsetCornerStyle.Sharp);
+                if (boundaryOffsets == null || boundaryOffsets.Length == 0)
+                {
+                    AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Points do not span an area, so no bounding rectangle can be built.");
+                    return;
+                }
+                Curve boundaryCrv = boundaryOffsets[0];
                 // The box diagonal is used as the extension length, enough for a curve grown from
                 // any point to cross the whole area.
                 double dgo = boundary.Diagonal.Length;
@@ -334,6 +340,8 @@ namespace Parakeet
                             }
                     }
                 }
+                if (Trimmerindices.Count == 0)
+                    Trimmerindices.Add(1);
                 double[] Trimmerindicesarray = Trimmerindices.ToArray();
                 Array.Sort(Trimmerindicesarray);
                 Curve Trimmedone = X[i].Trim(0, Trimmerindicesarray[0]);
