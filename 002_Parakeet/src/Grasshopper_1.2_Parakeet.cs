@@ -136,8 +136,12 @@ namespace Parakeet
                         {
                             lock (lockObj)
                             {
-                                path = TwoOptSwap(path, i, k);
-                                improved = true;
+                                if (dist[path[i - 1], path[k]] + dist[path[i], path[k + 1]]
+                                    - dist[path[i - 1], path[i]] - dist[path[k], path[k + 1]] < -1e-6)
+                                {
+                                    path = TwoOptSwap(path, i, k);
+                                    improved = true;
+                                }
                             }
                             state.Break();
                         }
