@@ -72,15 +72,18 @@ namespace Parakeet
                 if (MODE)
                 {
                     // On an open mesh, the boundary faces are deleted and the first naked edge of
-                    // what remains becomes the starting curve. This uses the input mesh instance
-                    // itself.
+                    // what remains becomes the starting curve. This works on a copy of the input
+                    // mesh.
                     if (!M.IsClosed)
                     {
+                        M = M.DuplicateMesh();
                         List<int> faces = new List<int>();
                         for (int i = 0; i < M.Faces.Count(); i++)
                             if (M.Faces.HasNakedEdges(i)) faces.Add(i);
                         M.Faces.DeleteFaces(faces);
-                        Cr = M.GetNakedEdges()[0].ToNurbsCurve();
+                        Polyline[] naked = M.GetNakedEdges();
+                        if (naked == null || naked.Length == 0) return;
+                        Cr = naked[0].ToNurbsCurve();
                     }
                     else
                     {
