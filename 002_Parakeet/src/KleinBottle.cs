@@ -63,6 +63,11 @@ namespace Parakeet
 
                 // If any input can't be read, return with no outputs set.
                 if (!DA.GetData(0, ref RowCount)) { return; }
+                if (RowCount < 1)
+                {
+                    AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "U Division must be at least 1");
+                    return;
+                }
                 if (!DA.GetData(1, ref X)) { return; }
                 if (!DA.GetData(2, ref Y)) { return; }
                 if (!DA.GetData(3, ref R)) { return; }
