@@ -67,8 +67,8 @@ namespace Parakeet
             var iteration = 0;
             var tolerance = 0.0;
 
-            // Curves that are not polylines leave TryGetPolyline's out value unfilled, and that
-            // polyline is still added to the list.
+            // Curves that are not polylines leave TryGetPolyline's out value unfilled, so only
+            // curves that are polylines are added to the list.
             if (!DA.GetDataList(0, curves)) return;
             if (!DA.GetData(1, ref dist)) return;
             if (!DA.GetData(2, ref iteration)) return;
@@ -83,8 +83,8 @@ namespace Parakeet
             foreach (var c in curves)
             {
                 Polyline pol;
-                c.TryGetPolyline(out pol);
-                poly.Add(pol);
+                if (c.TryGetPolyline(out pol))
+                    poly.Add(pol);
             }
 
 
@@ -195,7 +195,7 @@ namespace Parakeet
                         Plane plane;
 
                         var pl = new PolylineCurve(lines_add);
-                        pl.TryGetPlane(out plane);
+                        Plane.FitPlaneToPoints(lines_add, out plane);
 
                         var pl_center = pl.ToPolyline().CenterPoint();
 
