@@ -82,11 +82,11 @@ namespace Parakeet
                 // is empty.
                 double Step = (1.0 / (Ucoef * 1.0));
                 double Step1 = (1.0 / (Vcoef * 1.0));
-                // The 0.01 slack lets the last step run despite rounding. With Ucoef=10 the
-                // patches span [0,0.1] through [0.9,1.0].
-                for (double p = Step; p <= (1.00 + 0.01); p = p + Step)
+                // The slack (0.01, or half a step if smaller) lets the last step run despite
+                // rounding. With Ucoef=10 the patches span [0,0.1] through [0.9,1.0].
+                for (double p = Step; p <= (1.00 + Math.Min(0.01, Step / 2)); p = p + Step)
                 {
-                    for (double q = Step1; q <= (1.00 + 0.01); q = q + Step1)
+                    for (double q = Step1; q <= (1.00 + Math.Min(0.01, Step1 / 2)); q = q + Step1)
                     {
                         Surface CurveNicht = TrgSrfTemp.Trim(new Interval(p - Step, p), new Interval(q - Step1, q));
                         // Each patch is reset to [0,1] so it receives the whole source parameter
