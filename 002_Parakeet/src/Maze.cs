@@ -170,6 +170,7 @@ namespace Parakeet
                     }
 
                     Stk.RemoveAt(Stk.Count - 1);
+                    if (Stk.Count == 0) { Stk.Add(Uvst[0]); }          // Start a new walk on a disconnected piece
                     cF = Stk[Stk.Count - 1];
                     Vst.Add(cF);
                     Uvst.Remove(cF);
