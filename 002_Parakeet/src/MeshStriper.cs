@@ -109,9 +109,9 @@ namespace Parakeet
             var rand = new Random(seed);
             var bias = 0;
 
-            // Stops once every face has been collected. A mesh in parts that never touch the
-            // seeds, or steps that add no faces, keep this loop running.
-            while (cloneMesh1.Faces.Count < faceIndicesList.Count)
+            // Stops once every face that the seeds can reach by adjacency has been collected.
+            int reachableCount = cloneMesh.Faces.Count == 0 ? 0 : CountReachableFaces(cloneMesh, indexList);
+            while (cloneMesh1.Faces.Count < reachableCount)
             {
                 #region pre-peeling
                 //Add all adjacent Faces indices to indexList And cloneMesh
@@ -177,9 +177,9 @@ namespace Parakeet
 
                 #endregion
 
-                // The final, partial strip is flushed when the region covers the whole mesh, even
-                // if no step boundary was reached.
-                if (cloneMesh1.Faces.Count == cloneMesh.Faces.Count)
+                // The final, partial strip is flushed when the region covers every reachable face,
+                // even if no step boundary was reached.
+                if (cloneMesh1.Faces.Count == reachableCount)
                 {
                     var index1 = indexList.Except(getPastList).ToList();
                     dupMesh.Faces.Clear();
@@ -202,6 +202,18 @@ namespace Parakeet
             DA.SetDataList(1, peeledCurves);
             
         }
+        private static int CountReachableFaces(Mesh mesh, IEnumerable<int> seeds)
+        {
+            var seen = new HashSet<int>(seeds);
+            var queue = new Queue<int>(seen);
+            while (queue.Count > 0)
+            {
+                foreach (var adj in mesh.Faces.AdjacentFaces(queue.Dequeue()))
+                    if (seen.Add(adj)) queue.Enqueue(adj);
+            }
+            return seen.Count;
+        }
+
         protected override System.Drawing.Bitmap Icon => Properties.Resources.rsz_102;
 
         public override GH_Exposure Exposure => GH_Exposure.quarternary;
