@@ -161,9 +161,9 @@ namespace Parakeet
             DataTree<int> tree3 = new DataTree<int>();
             for (int i = 0; i < baseMesh.Vertices.Count; i++)
             {
-                // PP, PL and PF loop over raw vertices while LP and PL compare against topology
-                // vertex indices; the two numberings only agree when the mesh has no duplicate
-                // vertices at the same location.
+                // PP, PL and PF loop over raw vertices while LP gives topology vertex indices; PL
+                // maps each raw vertex to its topology vertex before comparing, and the two
+                // numberings only agree when the mesh has no duplicate vertices at the same location.
                 tree3.AddRange(baseMesh.Vertices.GetConnectedVertices(i), new GH_Path(i));
             }
             PP = tree3;
@@ -175,7 +175,7 @@ namespace Parakeet
                 {
                     // Edge j is listed under point i when i is either of its ends, so each PL
                     // branch gets its edges in ascending order.
-                    if (i == baseMesh.TopologyEdges.GetTopologyVertices(j)[0] || i == baseMesh.TopologyEdges.GetTopologyVertices(j)[1])
+                    if (baseMesh.TopologyVertices.TopologyVertexIndex(i) == baseMesh.TopologyEdges.GetTopologyVertices(j)[0] || baseMesh.TopologyVertices.TopologyVertexIndex(i) == baseMesh.TopologyEdges.GetTopologyVertices(j)[1])
                     {
                         tree4.Add(j, new GH_Path(i));
                     }

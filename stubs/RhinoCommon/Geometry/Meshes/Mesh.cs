@@ -66,6 +66,7 @@ namespace Rhino.Geometry
             FaceNormals = new MeshFaceNormalList(this);
             VertexColors = new MeshVertexColorList(this);
             TopologyEdges = new MeshTopologyEdgeList(this);
+            TopologyVertices = new MeshTopologyVertexList(this);
         }
 
         public MeshVertexList Vertices { get; }
@@ -74,6 +75,7 @@ namespace Rhino.Geometry
         public MeshFaceNormalList FaceNormals { get; }
         public MeshVertexColorList VertexColors { get; }
         public MeshTopologyEdgeList TopologyEdges { get; }
+        public MeshTopologyVertexList TopologyVertices { get; }
 
         internal bool HasNormals => N.Count == V.Count && V.Count > 0;
         internal bool HasColors => Col.Count == V.Count && V.Count > 0;

@@ -151,6 +151,13 @@ namespace Rhino.Geometry.Collections
         public int Add(Color color) { m.Col.Add(color); return m.Col.Count - 1; }
     }
 
+    public class MeshTopologyVertexList
+    {
+        readonly Mesh m;
+        internal MeshTopologyVertexList(Mesh mesh) { m = mesh; }
+        public int TopologyVertexIndex(int vertexIndex) => m.Topo.VT[vertexIndex];
+    }
+
     public class MeshTopologyEdgeList
     {
         readonly Mesh m;
