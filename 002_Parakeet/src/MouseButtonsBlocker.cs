@@ -93,6 +93,19 @@ namespace Parakeet
             base.RemovedFromDocument(document);
         }
 
+        /// <summary>
+        /// The callback is paused while the document is unloaded, resumed when it loads again,
+        /// and dropped when the document closes.
+        /// </summary>
+        public override void DocumentContextChanged(GH_Document document, GH_DocumentContext context)
+        {
+            base.DocumentContextChanged(document, context);
+            if (_mouse == null) return;
+            if (context == GH_DocumentContext.Close) StopMouse();
+            else if (context == GH_DocumentContext.Unloaded) _mouse.Enabled = false;
+            else if (context == GH_DocumentContext.Loaded) _mouse.Enabled = true;
+        }
+
         private class BlockMouse : MouseCallback
         {
             public bool DisableLeft   = false;

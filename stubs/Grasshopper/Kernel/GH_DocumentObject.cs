@@ -58,6 +58,7 @@ namespace Grasshopper.Kernel
         public virtual GH_Document OnPingDocument() => m_document;
         public virtual void AddedToDocument(GH_Document document) { }
         public virtual void RemovedFromDocument(GH_Document document) { }
+        public virtual void DocumentContextChanged(GH_Document document, GH_DocumentContext context) { }
 
         // Undo is not kept here: the record only notes the name.
         public void RecordUndoEvent(string name) => m_document?.m_undoNames.Add(name);

@@ -15,6 +15,7 @@ namespace Grasshopper.Kernel
     public enum GH_RuntimeMessageLevel { Blank, Remark, Warning, Error }
     public enum GH_LoadingInstruction { Proceed, Abort }
     public enum GH_ParamWireDisplay { @default, faint }
+    public enum GH_DocumentContext { Unknown, None, Open, Close, Loaded, Unloaded, Lock, Unlock }
 }
 
 namespace Grasshopper.GUI.Canvas
