@@ -66,7 +66,8 @@ namespace Parakeet
                 
                 // Scheduling a new solution on every run keeps the component polling for as long
                 // as the trigger stays true.
-                ExpireSolution(true);
+                GH_Document doc = OnPingDocument();
+                if (doc != null) doc.ScheduleSolution(1, d => ExpireSolution(false));
                 
                 // MouseButtons is a flags value, so the string equals "Right" only when that
                 // button is pressed alone; with two buttons down, all three flags come out false.
