@@ -93,6 +93,7 @@ namespace Parakeet
                     // BranchCount children in each iteration.
                     est = 0;
                     int e = 0;
+                    m_expand.FaceNormals.ComputeFaceNormals();
                     //count expansion
                     foreach (MeshFace face in m_expand.Faces)
                     {
@@ -102,8 +103,8 @@ namespace Parakeet
                         if (face.IsQuad)
                         {
                             // The mirror plane passes through the face centroid along the face
-                            // normal; this indexes FaceNormals by face order, which assumes the
-                            // input mesh already has face normals.
+                            // normal; this indexes FaceNormals by face order, which are computed
+                            // for each mesh before its faces are visited.
                             aPlane = new Plane(  ( new Point3d(m_expand.Vertices[face.A].X, m_expand.Vertices[face.A].Y, m_expand.Vertices[face.A].Z) + 
                                 new Point3d(m_expand.Vertices[face.B].X, m_expand.Vertices[face.B].Y, m_expand.Vertices[face.B].Z) + 
                                 new Point3d(m_expand.Vertices[face.C].X, m_expand.Vertices[face.C].Y, m_expand.Vertices[face.C].Z) +

@@ -142,6 +142,7 @@ namespace Rhino.Geometry.Collections
         readonly Mesh m;
         internal MeshFaceNormalList(Mesh mesh) { m = mesh; }
         public Vector3f this[int index] => (Vector3f)m.FaceNormal(index);
+        public bool ComputeFaceNormals() => m.F.Count > 0;
     }
 
     public class MeshVertexColorList
