@@ -63,6 +63,11 @@ namespace Parakeet
                 if (!DA.GetData(1, ref crv2)) return;
                 if (!DA.GetData(2, ref Count1)) return;
                 if (!DA.GetData(3, ref Count2)) return;
+                if (Count1 < 0 || Count2 < 0)
+                {
+                    AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "U and V Division must not be negative");
+                    return;
+                }
 
                 // Creating surface from another function
                 srfL = Lsrf(crv1, crv2, Count1, Count2);
