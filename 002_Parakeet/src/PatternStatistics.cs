@@ -71,7 +71,7 @@ namespace Parakeet
             List<Curve> Pt = new List<Curve>();
             if (!DA.GetDataList(0, Pt)) { return; }
             // Null entries are dropped before counting. If every entry is null, SegsArray is empty
-            // and indexing it at [0] throws.
+            // and the component reports a warning.
             Pt.RemoveAll(item => item == null);
 
             List<double> SegmntCollector = new List<double>();
@@ -115,6 +115,12 @@ namespace Parakeet
             // After sorting, the first entry is the shortest length and the last entry is the
             // longest. For lengths {2, 0.5, 3}, SS is 0.5 and LS is 3.
             Array.Sort(SegsArray);
+
+            if (SegsArray.Length == 0)
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "The Pattern contains no segments to analyze");
+                return;
+            }
 
             ShortestSegment = SegsArray[0];
             LongestSegment = SegsArray[SegsArray.Length - 1];
