@@ -51,12 +51,11 @@ namespace Parakeet
                 //calculation
                 Point3d q = p1.Origin;
                 // q to r is the part of the vector from the origin to the point that lies in the
-                // plane. The mirror plane through q uses this as its normal.
+                // plane.
                 Point3d r = p1.ClosestPoint(p2);
                 Vector3d v1 = r - q;
-                // The mirror plane is perpendicular to p1 and not p1 itself. A point whose
-                // projection lands on the origin gives a zero normal here.
-                Plane p4 = new Plane(q, v1);
+                // The mirror plane is p1 itself.
+                Plane p4 = p1;
                 Transform t1 = Transform.Mirror(p4);
                 // The transform is applied to p2 in place, and that value is what is output.
                 p2.Transform(t1);
