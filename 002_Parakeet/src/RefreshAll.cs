@@ -45,8 +45,8 @@ namespace Parakeet
                 {
                     if (flag1)
                     {
-                        // Passing true recomputes each object at once, this component included.
-                        obj.ExpireSolution(true);
+                        // Each object, this component included, is expired once the current solution ends.
+                        Instances.ActiveCanvas.Document.ScheduleSolution(1, doc => obj.ExpireSolution(false));
                     }
                 }
             }
@@ -64,11 +64,14 @@ namespace Parakeet
 
                 // Adding the object at index Int32.MaxValue places it at the end of the object
                 // list.
-                Instances.ActiveCanvas.Document.AddObject(btn1, false, Int32.MaxValue);
-                parameter1.AddSource(btn1);
+                Instances.ActiveCanvas.Document.ScheduleSolution(1, doc =>
+                {
+                    doc.AddObject(btn1, false, Int32.MaxValue);
+                    parameter1.AddSource(btn1);
 
-                parameter1.CollectData();
-                this.ExpireSolution(true);
+                    parameter1.CollectData();
+                    this.ExpireSolution(false);
+                });
             }
         }
         /// <summary>

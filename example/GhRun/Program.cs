@@ -126,6 +126,7 @@ namespace GhRun
                     button.ExpireSolution(true);
                     button.ButtonDown = false;
                     button.ExpireSolution(true);
+                    session.SolveScheduled(1);
                 }
             if (menu != null || doubleClick)
                 Console.Write("Document before:\n" + Printer.Document(session.Document));

@@ -383,6 +383,7 @@ namespace Parakeet.Tests
             s.Feed(golden, "B", new Point3d(10, 0, 0));
             var c = s.Place("RefreshAll");
             s.Solve();
+            Assert.Equal(1, s.SolveScheduled(1));
             var button = Assert.Single(s.Document.Objects.OfType<GH_ButtonObject>());
             Assert.Equal(new PointF(c.Attributes.Pivot.X - 150, c.Attributes.Pivot.Y - 11), button.Attributes.Pivot);
             Assert.Same(button, Assert.Single(Session.Input(c, "B").Sources));
@@ -398,6 +399,7 @@ namespace Parakeet.Tests
                 button.ButtonDown = down;
                 button.ExpireSolution(true);
             }
+            Assert.Equal(1, s.SolveScheduled(1));
             Assert.Equal(10 / (1 + (1 + Math.Sqrt(5)) / 2), One<Point3d>(golden, "C").Y, 9);
         }
 
