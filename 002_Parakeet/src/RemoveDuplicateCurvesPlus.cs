@@ -92,6 +92,7 @@ namespace Parakeet
 
                     int sampleCount = 5;
                     bool pointsMatch = true;
+                    bool useForward = forward;
 
                     for (int k = 1; k <= sampleCount; k++)
                     {
@@ -107,10 +108,11 @@ namespace Parakeet
                         if (!ci.NormalizedLengthParameter(normalizedParam, out param1)) continue;
                         // For a reversed match, position t on the first curve is compared with 1 −
                         // t on the second.
-                        if (!cj.NormalizedLengthParameter(forward ? normalizedParam : (1.0 - normalizedParam), out param2)) continue;
+                        if (!cj.NormalizedLengthParameter(useForward ? normalizedParam : (1.0 - normalizedParam), out param2)) continue;
 
                         if (ci.PointAt(param1).DistanceTo(cj.PointAt(param2)) > threshold)
                         {
+                            if (useForward && reverse) { useForward = false; k = 0; continue; }
                             pointsMatch = false;
                             break;
                         }
