@@ -64,9 +64,9 @@ namespace Parakeet
             // With no surfaces connected, the component returns here and sets neither output.
             if (!DA.GetDataList(0, inputsrf)) { return; }
 
-            // This one set is shared by every surface, so each sample point is checked against the
-            // points of all earlier surfaces.
-            HashSet<Point3d> mainpointlist = new HashSet<Point3d>();
+            // This one set holds the five sample points of each surface as a single entry, so each
+            // surface is checked against the whole point sets of all earlier surfaces.
+            HashSet<Tuple<Point3d, Point3d, Point3d, Point3d, Point3d>> mainpointlist = new HashSet<Tuple<Point3d, Point3d, Point3d, Point3d, Point3d>>();
             List<Point3d> pt1srf = new List<Point3d>();
             List<Point3d> pt2srf = new List<Point3d>();
             List<Point3d> pt3srf = new List<Point3d>();
@@ -78,10 +78,20 @@ namespace Parakeet
 
 
 
-            foreach (var srf in inputsrf)
+            foreach (var inputitem in inputsrf)
             {
-                // Both domains are set to 0..1 on each input surface, so the same parameters
+                // Both domains are set to 0..1 on a copy of each input surface, so the same parameters
                 // sample the same fractions of every surface whatever its original domain.
+                Surface srf = inputitem == null ? null : (Surface)inputitem.Duplicate();
+                if (srf == null)
+                {
+                    pt1srf.Add(Point3d.Unset);
+                    pt2srf.Add(Point3d.Unset);
+                    pt3srf.Add(Point3d.Unset);
+                    pt4srf.Add(Point3d.Unset);
+                    pt5srf.Add(Point3d.Unset);
+                    continue;
+                }
                 Interval domain = new Interval(0, 1);
                 srf.SetDomain(0, domain);
                 srf.SetDomain(1, domain);
@@ -101,12 +111,10 @@ namespace Parakeet
             // each list.
             for (int i = 0; i < pt1srf.Count; i++)
             {
-                // A surface is kept only if all five of its points are new. Because && stops at
-                // the first repeat, the later points of that surface are never added. Points added
-                // before the repeat stay in the set and count against later surfaces. Point3d
-                // compares exact coordinates, so no tolerance applies. The first of several
-                // matching surfaces is the one kept.
-                if (mainpointlist.Add(pt1srf[i]) && mainpointlist.Add(pt2srf[i]) && mainpointlist.Add(pt3srf[i]) && mainpointlist.Add(pt4srf[i]) && mainpointlist.Add(pt5srf[i]))
+                // A surface is kept only if its five points together are new; null items are
+                // skipped. Point3d compares exact coordinates, so no tolerance applies. The first
+                // of several matching surfaces is the one kept.
+                if (inputsrf[i] != null && mainpointlist.Add(Tuple.Create(pt1srf[i], pt2srf[i], pt3srf[i], pt4srf[i], pt5srf[i])))
                 {
                     unqsrf.Add(inputsrf[i]);
                     unqsrfindex.Add(i);

@@ -159,13 +159,13 @@ namespace Parakeet.Tests
         }
 
         [Fact]
-        public void RemoveDuplicateSurface_CopyDropped_OneSharedSamplePointDropsToo()
+        public void RemoveDuplicateSurface_CopyDropped_NeighbourSharingACornerKept()
         {
             var c = Solve("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(0, 0, 10, 10), Sq(20, 0, 30, 10) });
             Assert.Equal(new[] { 0, 2 }, Out<int>(c, 1));
             Assert.Equal(20, Out<Brep>(c)[1].GetBoundingBox(true).Min.X, 9);
-            // as coded, all surfaces share one point set: D's PointAt(0,0) equals A's PointAt(1,1)
-            Assert.Equal(new[] { 0 }, Out<int>(Solve("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(10, 10, 20, 20) }), 1));
+            // D's PointAt(0,0) equals A's PointAt(1,1), but its other sample points differ, so D is kept
+            Assert.Equal(new[] { 0, 1 }, Out<int>(Solve("RemoveDuplicateSurface", "S", new object[] { Sq(0, 0, 10, 10), Sq(10, 10, 20, 20) }), 1));
         }
 
         [Fact]
