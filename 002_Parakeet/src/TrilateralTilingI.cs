@@ -53,7 +53,7 @@ namespace Parakeet
 
             // Only a polyline with exactly three segments is tiled. Anything else leaves the
             // output empty with a warning.
-            if (Plg.GetSegments().Length == 3)
+            if (Plg != null && Plg.GetSegments().Length == 3)
             {
                 Line[] Lins = new Line[3]; double[] MG = new double[3];
                 Lins = Plg.GetSegments();
