@@ -70,6 +70,7 @@ namespace Parakeet
                         oldsels.Add(x.Selected);
                     }
                     opts = I; vals = M;
+                    bool changed = !valueList.ListItems.Select(x => Tuple.Create(x.Name, x.Expression)).SequenceEqual(I.Zip(M, (n, v) => Tuple.Create(n, v)));
                     valueList.ListItems.Clear();
                     for (int i=0; i<opts.Count;i++)
                     {
@@ -83,7 +84,9 @@ namespace Parakeet
                     // Expiring the value list lets downstream components recompute with the new
                     // items. The input data is then cleared and the wire faded, because this
                     // component only steers the list and does not consume its values.
-                    valueList.ExpireSolution(true);
+                    GH_ValueList target = valueList;
+                    GH_Document doc = OnPingDocument();
+                    if (doc != null && changed) doc.ScheduleSolution(1, d => target.ExpireSolution(false));
                     Params.Input[0].ClearData();
                     Params.Input[0].WireDisplay = GH_ParamWireDisplay.faint;
                 }

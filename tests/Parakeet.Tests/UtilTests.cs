@@ -467,6 +467,7 @@ namespace Parakeet.Tests
             s.Feed(c, "INames", "Red", "Green", "Blue");
             s.Feed(c, "IValues", "1", "2", "3");
             s.Solve();
+            Assert.Equal(1, s.SolveScheduled(2));
 
             Assert.Equal(new[] { "Red=1", "Green=2", "Blue=3" }, list.ListItems.Select(i => i.Name + "=" + i.Expression));
             Assert.Equal(new[] { false, true, false }, list.ListItems.Select(i => i.Selected));
