@@ -15,7 +15,7 @@ namespace Parakeet
     /// <summary>
     /// Grows a branching network of lines from root nodes toward attractor points ("oxins"),
     /// pulling each new tip onto the base mesh. Growth repeats until the node set stops changing,
-    /// measured by DD.
+    /// measured by DD and by comparing the node lists directly.
     /// </summary>
     public class VenationV2 : GH_Component
     {
@@ -109,11 +109,13 @@ namespace Parakeet
             // condition can always compare the last two.
             Diffs.Add(0.01);
             Diffs.Add(0.02);
+            List<Point3d> PrevNodes = new List<Point3d>();
             do
             {
                 // Each pass replaces the node list with what it returns. Nodes that attracted no
                 // oxin are not carried forward.
                 Oxinization(Oxins, Nodes, Ac, Co, BaseMesh[0], out newOxins, out newNodes, out Lines, out NewNodeCenters);
+                PrevNodes = new List<Point3d>(Nodes);
                 Oxins.Clear();
                 Nodes.Clear();
                 Oxins.AddRange(newOxins);
@@ -123,10 +125,11 @@ namespace Parakeet
                 LateNodes.AddRange(NewNodeCenters);
 
 
-                // The loop stops only when this sum exactly equals the previous pass's sum.
+                // The loop stops only when this sum exactly equals the previous pass's sum and the
+                // node list is unchanged.
                 Diffs.Add(DD(Nodes));
             }
-            while (Diffs[Diffs.Count - 1] != Diffs[Diffs.Count - 2]);
+            while (Diffs[Diffs.Count - 1] != Diffs[Diffs.Count - 2] || !Nodes.SequenceEqual(PrevNodes));
             DA.SetDataList(0, AllLines);
         }
 
