@@ -107,7 +107,7 @@ namespace Parakeet
 
                 // Data is only pushed while the switch is True; when False the target keeps what
                 // it last received.
-                targetParam.ExpireSolution(true); 
+                doc.ScheduleSolution(1, (iDoc) => targetParam.ExpireSolution(false));
             }
 
             DA.SetData(0, targetParam.NickName);
