@@ -74,6 +74,7 @@ namespace Parakeet
             if (!DA.GetData(2, ref yv)) return;
             if (!DA.GetData(3, ref L1)) return;
             if (!DA.GetDataList(4, C1)) return;
+            for (int k = 0; k < C1.Count; k++) { C1[k] = C1[k].DuplicateCurve(); }
 
             // A wrong curve count only adds a remark; zero curves then fail when C1[0] is read.
             if (C1.Count < 1 || !(C1.Count < 4)) { AddRuntimeMessage(GH_RuntimeMessageLevel.Remark, "Number of Curves must be 1,2 or 3 Custom Curves "); }
@@ -206,7 +207,7 @@ namespace Parakeet
 
                 double L2 = C1[0].PointAtStart.DistanceTo(C1[0].PointAtEnd);
                 // Every edge has length L1, so each curve is scaled so its chord equals L1; the
-                // scaling changes the input curves themselves.
+                // scaling changes the local copies held in C1.
                 double L3 = L1;
                 double scale = L3 / L2;
                 C1[0].Scale(scale);
