@@ -108,7 +108,7 @@ namespace Parakeet
                         iS[0].ClosestPoint(item.CenterPoint(), out face1, out face2);
                         // A negative distance with a 0.01 tolerance and sharp corners insets the
                         // outline; one outline may yield several pieces.
-                        Outs.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None));
+                        Outs.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                         // Pieces are joined per brick and the buffer is cleared, so curves from
                         // different bricks are never joined.
                         Outss.AddRange(Curve.JoinCurves(Outs));
