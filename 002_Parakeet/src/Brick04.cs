@@ -167,7 +167,7 @@ namespace Parakeet
                     {
                         double face1, face2;
                         iS[0].ClosestPoint(item.CenterPoint(), out face1, out face2);
-                        Outs.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None));
+                        Outs.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                         // Joining and clearing per brick keeps pieces of separate bricks apart.
                         Outss.AddRange(Curve.JoinCurves(Outs));
                         Outs.Clear();
@@ -177,7 +177,7 @@ namespace Parakeet
                     {
                         double face1, face2;
                         iS[0].ClosestPoint(item.CenterPoint(), out face1, out face2);
-                        Outs2.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None));
+                        Outs2.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                         Outss2.AddRange(Curve.JoinCurves(Outs2));
                         Outs2.Clear();
                     }
