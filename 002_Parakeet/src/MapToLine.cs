@@ -44,6 +44,7 @@ namespace Parakeet
             if (!DA.GetData(0, ref crv)) return;
             if (!DA.GetData(1, ref Sline)) return;
             if (!DA.GetData(2, ref Tline)) return;
+            crv = crv.DuplicateCurve();
             var sl = Sline.Length;
             var tl = Tline.Length;
             // A zero-length source line gives a division by zero here, and the transform that
