@@ -7,8 +7,8 @@ using System.Drawing;
 namespace Parakeet
 {
     /// <summary>
-    /// Moves each closed curve's seam to a randomly chosen Greville point, editing the input curves
-    /// in place.
+    /// Moves each closed curve's seam to a randomly chosen Greville point, editing copies of the
+    /// input curves.
     /// </summary>
     public class ChangeCurveSeamRandomly : GH_Component
     {
@@ -39,6 +39,7 @@ namespace Parakeet
             List<Curve> Temp1 = new List<Curve>();
             int SeedN = 20;
             if (!DA.GetDataList(0, Temp1)) { return; }
+            for (int k = 0; k < Temp1.Count; k++) { Temp1[k] = Temp1[k].DuplicateCurve(); }
             if (!DA.GetData(1, ref SeedN)) { return; }
             Random Seed = new Random(SeedN);
             List<Curve> Outf = new List<Curve>();
