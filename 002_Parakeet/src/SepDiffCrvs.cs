@@ -76,7 +76,7 @@ namespace Parakeet
                 // every polygon runs the same way before being compared.
                 if (Vector3d.VectorAngle(vi, vec) > Vector3d.VectorAngle(vi2, vec))
                 {
-                    Curve c = Cruves[i];
+                    Curve c = Cruves[i].DuplicateCurve();
                     c.Reverse();
                     Cruves[i] = c;
                 }
