@@ -188,6 +188,7 @@ namespace Parakeet
                  Transform Projc = Transform.PlanarProjection(plane);
                  // The base curve is flattened onto the fitted plane once. Every copy then lies in
                  // the same plane as the seeds and the boundary.
+                 crv = crv.DuplicateCurve();
                  crv.Transform(Projc);
 
                  for (int i = 0; i < itp.Count; i++)
