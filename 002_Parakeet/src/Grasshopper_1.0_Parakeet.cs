@@ -144,6 +144,7 @@ namespace Parakeet
                 Transform pj = Transform.PlanarProjection(l_ClosestPlane);
                 // The base curve is flattened in place, so every copy below inherits the
                 // projection.
+                BaseCurve = BaseCurve.DuplicateCurve();
                 BaseCurve.Transform(pj);
                 // For each point, the base curve is split at its midpoint into two halves, each
                 // grown from its middle end and moved so that middle end lands on the point. Both
