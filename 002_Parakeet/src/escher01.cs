@@ -69,6 +69,7 @@ namespace Parakeet
             if (!DA.GetData(2, ref yv)) return;
             if (!DA.GetData(3, ref L1)) return;
             if (!DA.GetDataList(4, C1)) return;
+            for (int k = 0; k < C1.Count; k++) { C1[k] = C1[k].DuplicateCurve(); }
 
             // Corners go counter-clockwise in the base plane: origin, +X, +X+Y, +Y, then back to
             // origin to close the square.
@@ -117,7 +118,7 @@ namespace Parakeet
                     // Scale is edge length divided by the curve's start-to-end chord; for a chord
                     // of 4 and a cell size of 1 the curve is scaled by 0.25.
                     double scale = L3 / L2;
-                    // Scaling changes the input curve itself, and later cells scale it again using
+                    // Scaling changes the local copy in C1, and later cells scale it again using
                     // the updated chord.
                     C1[0].Scale(scale);
 
