@@ -55,6 +55,7 @@ namespace Parakeet
             if (!DA.GetData(2, ref exY)) { return; }
             if (!DA.GetData(3, ref S)) { return; }
             if (!DA.GetDataList(4, cr)) { return; }
+            for (int k = 0; k < cr.Count; k++) { cr[k] = cr[k].DuplicateCurve(); }
 
             // input test
 
