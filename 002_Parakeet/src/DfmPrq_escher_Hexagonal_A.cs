@@ -277,7 +277,7 @@ namespace Parakeet
                     }
                     else
                     {
-                        cnv[0] = ic;
+                        cnv[0] = ic.DuplicateCurve();
                     }
 
                     double Line_crv = cnv[0].PointAtStart.DistanceTo(cnv[0].PointAtEnd);
@@ -307,7 +307,7 @@ namespace Parakeet
                     }
                     else
                     {
-                        cnv[0] = ic;
+                        cnv[0] = ic.DuplicateCurve();
                     }
 
                     double Line_crv = cnv[0].PointAtStart.DistanceTo(cnv[0].PointAtEnd);
@@ -334,7 +334,7 @@ namespace Parakeet
                     }
                     else
                     {
-                        cnv[0] = ic;
+                        cnv[0] = ic.DuplicateCurve();
                     }
 
                     double Line_crv = cnv[0].PointAtStart.DistanceTo(cnv[0].PointAtEnd);
