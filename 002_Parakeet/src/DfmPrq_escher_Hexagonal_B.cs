@@ -272,15 +272,15 @@ namespace Parakeet
                         }
                         else
                         {
-                            holdcurve[0] = c1c;
+                            holdcurve[0] = c1c.DuplicateCurve();
                         }
                         // Each curve is scaled uniformly about the world origin so that its
                         // start-to-end chord equals the cell edge length. A closed curve has a
                         // zero chord, which makes the factor infinite.
                         var crvDist_Before_Modification = holdcurve[0].PointAtStart.DistanceTo(holdcurve[0].PointAtEnd);
                         var scaleFactor = lgc / crvDist_Before_Modification;
-                        // Scale changes the curve in place, so in the else branch the caller's
-                        // input curve object is changed too.
+                        // Scale changes the curve in place; in the else branch that is a copy of
+                        // the input curve.
                         holdcurve[0].Scale(scaleFactor);
 
                         c1New.Add(holdcurve[0]);
@@ -309,7 +309,7 @@ namespace Parakeet
                         }
                         else
                         {
-                            holdcurve[0] = c2c;
+                            holdcurve[0] = c2c.DuplicateCurve();
                         }
                         var crvDist_Before_Modification = holdcurve[0].PointAtStart.DistanceTo(holdcurve[0].PointAtEnd);
                         var scaleFactor = lgc / crvDist_Before_Modification;
@@ -339,7 +339,7 @@ namespace Parakeet
                         }
                         else
                         {
-                            holdcurve[0] = c3c;
+                            holdcurve[0] = c3c.DuplicateCurve();
                         }
                         var crvDist_Before_Modification = holdcurve[0].PointAtStart.DistanceTo(holdcurve[0].PointAtEnd);
                         var scaleFactor = lgc / crvDist_Before_Modification;
