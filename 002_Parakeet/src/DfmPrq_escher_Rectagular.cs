@@ -201,7 +201,7 @@ namespace Parakeet
                         }
                         else
                         {
-                            crv1[0] = crv;
+                            crv1[0] = crv.DuplicateCurve();
                         }
 
                         double dis = crv1[0].PointAtStart.DistanceTo(crv1[0].PointAtEnd);
@@ -233,7 +233,7 @@ namespace Parakeet
                         }
                         else
                         {
-                            crv1[0] = crv;
+                            crv1[0] = crv.DuplicateCurve();
                         }
 
                         double dis = crv1[0].PointAtStart.DistanceTo(crv1[0].PointAtEnd);
