@@ -330,15 +330,15 @@ namespace Parakeet
                     }
                     else
                     {
-                        cur[0] = crv;
+                        cur[0] = crv.DuplicateCurve();
                     }
 
                     double length = cur[0].PointAtStart.DistanceTo(cur[0].PointAtEnd);
                     // A curve whose start and end coincide has zero chord, so this factor is only
                     // finite for open curves.
                     double factor = S / length;
-                    // Scaling is done about the world origin and changes the caller's curve object
-                    // in place when it is not replaced by the polyline rebuild.
+                    // Scaling is done about the world origin and changes a copy of the input
+                    // curve when it is not replaced by the polyline rebuild.
                     cur[0].Scale(factor);
                     crvA.Add(cur[0]);
                 }
@@ -367,7 +367,7 @@ namespace Parakeet
                     }
                     else
                     {
-                        cur[0] = crv;
+                        cur[0] = crv.DuplicateCurve();
                     }
 
                     double length = cur[0].PointAtStart.DistanceTo(cur[0].PointAtEnd);
@@ -399,7 +399,7 @@ namespace Parakeet
                     }
                     else
                     {
-                        cur[0] = crv;
+                        cur[0] = crv.DuplicateCurve();
                     }
 
                     double length = cur[0].PointAtStart.DistanceTo(cur[0].PointAtEnd);
