@@ -33,6 +33,10 @@ namespace Parakeet.Tests
             Assert.Equal(2, r.Count);
             Pts(Pl(r[0]), 10, 5, 9, 5);
             Pts(Pl(r[1]), 10, 6, 8, 6);
+            // two parameters: each solve maps the same ornaments afresh, transforms don't pile up
+            var two = Out(Solve("AddOrn", "BC", Poly(0, 0, 10, 0, 10, 10), "OCr", Poly(0, 0, 0, 1), "Dir", Ln(0, 0, 1, 0), "Pr", new object[] { 0.25, 0.75 }));
+            Pts(Pl(two[0]), 5, 0, 5, 1);
+            Pts(Pl(two[1]), 10, 5, 9, 5);
         }
 
         [Fact]
