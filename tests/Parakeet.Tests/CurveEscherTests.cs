@@ -50,6 +50,10 @@ namespace Parakeet.Tests
             At(r[0].PointAtNormalizedLength(0.25), 5, 0);
             Assert.Equal(CurveOrientation.Clockwise, r[0].ClosedCurveOrientation(Plane.WorldXY));
             Assert.Equal(10 * Math.PI, r[0].GetLength(), 6);
+            // one curve, two guides: each result is aligned to its own guide
+            var two = Out(Solve("AlignCrv", "C", Poly(0, 0, 10, 0, 10, 10, 0, 10, 0, 0), "G", new object[] { Poly(0, 0, 0, 10, 10, 10, 0, 0), Poly(10, 10, 20, 10, 20, 20, 10, 10) }));
+            Pts(Pl(two[0]), 0, 0, 0, 10, 10, 10, 10, 0, 0, 0);
+            Pts(Pl(two[1]), 10, 10, 0, 10, 0, 0, 10, 0, 10, 10);
         }
 
         [Fact]
