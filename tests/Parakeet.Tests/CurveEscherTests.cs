@@ -193,6 +193,9 @@ namespace Parakeet.Tests
         {
             var r = Out(Solve("MapToLn", "C", Poly(0, 0, 2, 0, 2, 1), "SL", Ln(0, 0, 2, 0), "T", Ln(0, 0, 0, 5)));
             Pts(Pl(r.Single()), 0, 0, 0, 5, -2.5, 5);
+            // two targets: each is mapped from the untouched curve
+            var two = Out(Solve("MapToLn", "C", Poly(0, 0, 2, 0, 2, 1), "SL", Ln(0, 0, 2, 0), "T", new object[] { Ln(0, 0, 0, 5), Ln(0, 0, 4, 0) }));
+            Pts(Pl(two[1]), 0, 0, 4, 0, 4, 2);
         }
 
         [Fact]
