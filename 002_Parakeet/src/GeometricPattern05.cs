@@ -43,9 +43,12 @@ namespace Parakeet
             if (!DA.GetData(0, ref InputCurve[0])) return;
             if (!DA.GetData(1, ref t)) return;
             Polyline polyline = new Polyline();
-            // The return value is ignored; a non-polyline input leaves an empty polyline and an
-            // empty output list.
-            InputCurve[0].TryGetPolyline(out polyline);
+            // A non-polyline input gives a warning and no output.
+            if (!InputCurve[0].TryGetPolyline(out polyline))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
             List<Polyline> polylineList = new List<Polyline>();
             List<Line> lineList = new List<Line>();
             List<Point3d> PointList = new List<Point3d>();
