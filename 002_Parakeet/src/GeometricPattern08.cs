@@ -43,9 +43,12 @@ namespace Parakeet
             if (!DA.GetData(0, ref InputCurve[0])) return;
             if (!DA.GetData(1, ref t)) return;
             Polyline polyline = new Polyline();
-            // The return value is ignored; a curve that is not a polyline leaves an empty
-            // polyline, so no segments and an empty output.
-            InputCurve[0].TryGetPolyline(out polyline);
+            // A curve that is not a polyline gives a warning and no output.
+            if (!InputCurve[0].TryGetPolyline(out polyline))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
             List<Polyline> polylineList = new List<Polyline>();
             List<Line> lineList = new List<Line>();
             List<Point3d> PointList = new List<Point3d>();
