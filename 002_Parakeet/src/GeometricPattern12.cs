@@ -76,7 +76,11 @@ namespace Parakeet
             if (!DA.GetData(2, ref scale)) return;
 
             Polyline basePoly = new Polyline();
-            baseCurve[0].TryGetPolyline(out basePoly);
+            if (!baseCurve[0].TryGetPolyline(out basePoly))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
 
             Point3d centerPt = basePoly.CenterPoint();
 
