@@ -72,7 +72,11 @@ namespace Parakeet
             if (!DA.GetData(1, ref factor)) return;
 
             Polyline basePoly = new Polyline();
-            baseCurve[0].TryGetPolyline(out basePoly);
+            if (!baseCurve[0].TryGetPolyline(out basePoly))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
 
             List<Polyline> patternSegs = new List<Polyline>();
 
