@@ -73,7 +73,11 @@ namespace Parakeet
                 
                 for (int i = 0; i < Crvs.Count; i++)
                 {
-                    B[0].TryGetPolyline(out Polyline BP);
+                    if (!B[0].TryGetPolyline(out Polyline BP))
+                    {
+                        AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                        return;
+                    }
                     Point3d BC = BP.CenterPoint();
 
                     Line A = new Line(Crvs[StIndex].PointAtStart, Crvs[StIndex].PointAtEnd);
