@@ -62,7 +62,11 @@ namespace Parakeet
                 if (Bf < 0) { Bf = 0; }
                 if (Bf > 1) { Bf = 1; }
 
-                B[0].TryGetPolyline(out Polyline BP);
+                if (!B[0].TryGetPolyline(out Polyline BP))
+                {
+                    AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                    return;
+                }
                 Point3d BC = BP.CenterPoint();
                 // If the cell is not planar, BPln is left as its default value, and its ZAxis sets
                 // the rotation axis.
