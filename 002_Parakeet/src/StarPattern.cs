@@ -69,7 +69,11 @@ namespace Parakeet
             Seg = crv[0].DuplicateSegments();
 
             Polyline Plg;
-            crv[0].TryGetPolyline(out Plg);
+            if (!crv[0].TryGetPolyline(out Plg))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
             Plane P;
             crv[0].TryGetPlane(out P);
             Point3d C = Plg.CenterPoint();
@@ -269,7 +273,11 @@ namespace Parakeet
 
             List<Polyline> PP = new List<Polyline>();
             Polyline Plg = new Polyline();
-            crv[0].TryGetPolyline(out Plg);
+            if (!crv[0].TryGetPolyline(out Plg))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
 
             List<Line> LN = new List<Line>();
             // The four extra rows copy rows 0 to 3, so that index i + S wraps around the polygon
