@@ -74,7 +74,11 @@ namespace Parakeet
             Polyline pl = new Polyline();
             // The cell must convert to a polyline, because its center point is the middle of the
             // star.
-            Pol[0].TryGetPolyline(out pl);
+            if (!Pol[0].TryGetPolyline(out pl))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
             Point3d c = pl.CenterPoint();
             
             // Starts at 1 and wraps with modulo, so segment i - 1 and the next segment around are
