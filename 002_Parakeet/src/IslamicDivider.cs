@@ -37,7 +37,11 @@ namespace Parakeet
             if (!DA.GetData(1, ref mirror)) return;
 
             Polyline pl = new Polyline();
-            curve[0].TryGetPolyline(out pl);
+            if (!curve[0].TryGetPolyline(out pl))
+            {
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
+                return;
+            }
             DA.SetDataList(0, LsPL(curve[0], mirror));
 
         }
