@@ -103,7 +103,7 @@ namespace Parakeet
                     List<Point3d> Pts0 = new List<Point3d> { };
                     List<Vector3d> Pts0i = new List<Vector3d> { };
                     Crvs.AddRange(crv.DuplicateSegments());
-                    crv.TryGetPolyline(out Polyline polyline);
+                    if (!crv.TryGetPolyline(out Polyline polyline)) continue;
                     Point3d Center = polyline.CenterPoint();
                     // Points sit at parameters m/d for m = 1..SN. Example: SN = 2 gives d = 3 and
                     // points at 1/3 and 2/3 of each edge; corners are never used.
