@@ -90,13 +90,16 @@ namespace Parakeet.Tests
             Assert.Equal("xml_http_request", One<string>(c, "snake"));
             Assert.Equal("xml-http-request", One<string>(c, "kebab"));
 
-            // Blank text sets no output; a trailing separator gives an empty last word.
+            // Blank text sets no output; a leading or trailing separator gives no empty word.
             Set(s, c, "T", "   ");
             s.Solve();
             Assert.Empty(Session.Items(c, "low"));
             Set(s, c, "T", "foo bar-");
             s.Solve();
-            Assert.Equal("foo_bar_", One<string>(c, "snake"));
+            Assert.Equal("foo_bar", One<string>(c, "snake"));
+            Set(s, c, "T", "-foo bar");
+            s.Solve();
+            Assert.Equal("fooBar", One<string>(c, "camel"));
         }
 
         [Fact]
@@ -368,10 +371,10 @@ namespace Parakeet.Tests
         }
 
         [Fact]
-        public void ReflectionPoint_MirrorsInThePlaneNormalToTheInPlaneOffset()
+        public void ReflectionPoint_MirrorsInThePlane()
         {
             var (s, c) = Run("Reflection Point", ("P", V(new Point3d(3, 4, 5))), ("Pl", V(new Plane(new Point3d(1, 0, 0), Vector3d.ZAxis))));
-            Near(new Point3d(-1, -4, 5), One<Point3d>(c, "P"));
+            Near(new Point3d(3, 4, -5), One<Point3d>(c, "P"));
         }
 
         [Fact]
