@@ -123,6 +123,8 @@ namespace Parakeet.Tests
             Assert.True(p.IsClosed);
             Assert.Equal(1, Area(r[0]), 9);
             Assert.Equal(new[] { "0.5,0.5", "0.5,1.5", "1.5,0.5", "1.5,1.5" }, p.Skip(1).Select(q => $"{q.X},{q.Y}").OrderBy(x => x));
+            // a curve that is not a polyline is left out
+            Assert.Equal(1, Area(Out(Solve("Dual", "P", sq.Append(new Circle(new Point3d(5, 5, 0), 1).ToNurbsCurve()).ToArray())).Single()), 9);
         }
 
         [Fact]
@@ -174,6 +176,12 @@ namespace Parakeet.Tests
             Assert.Equal(6.25, Area(r[0]), 9);
             Pts(Pl(r[1]), 2.5, 0, 7.5, 0, 2.5, 0);
             Pts(Pl(r[3]), -2.5, 0, -7.5, 0, -2.5, 0);
+            // a curve that is not a polyline is left out
+            Assert.Equal(4, Out(Solve("Trancate", "C", new object[] { Poly(0, 0, 10, 0), Poly(0, 0, 0, 10), Poly(0, 0, -10, 0), new Circle(new Point3d(50, 0, 0), 1).ToNurbsCurve() })).Count);
+            // five spokes off the XY plane: the vertex polygon goes round them in order, without crossing itself
+            var up = Out(Solve("Trancate", "C", new object[] { Poly(0, 0, 10, 0), new Polyline(new[] { Point3d.Origin, new Point3d(0, 0, 10) }).ToPolylineCurve(), Poly(0, 0, -10, 0),
+                new Polyline(new[] { Point3d.Origin, new Point3d(0, 0, -10) }).ToPolylineCurve(), new Polyline(new[] { Point3d.Origin, new Point3d(7, 1, 7) }).ToPolylineCurve() }));
+            Assert.Equal(3 * 2.5 * Math.Sqrt(2) + 2 * Math.Sqrt(0.75 * 0.75 + 0.25 * 0.25 + 1.75 * 1.75), up[0].GetLength(), 9);
         }
 
         [Fact]
@@ -352,6 +360,10 @@ namespace Parakeet.Tests
             var len = r.Select(k => k.GetLength()).ToList();
             Assert.All(len, l => Assert.InRange(l, 4 * ZigLen + 2 * half - 1e-6, 6 * ZigLen + 1e-6));
             Assert.True(len.Distinct().Count() > 10);
+            // set 3's frame comes from its longest curve, as sets 1 and 2's do: a shorter curve bent the other way doesn't flip its edges
+            object Arch() => Poly(0, 0, 0.5, 0.3, 1, 0);
+            var one = Out(Solve("MetaEscherHexA", "C1", Arch(), "C2", Arch(), "C3", new object[] { Poly(0, 0, 0.5, -0.05, 1, 0), Arch() }, "Ex", 1, "Ey", 1)).Single();
+            Assert.InRange(one.PointAtNormalizedLength(19 / 24.0).X, -0.45, -0.4);
         }
 
         [Fact]

@@ -45,6 +45,9 @@ namespace Parakeet.Tests
             var c = Solve("PatternGenI", "B", Poly(0, 0, 10, 0, 5, 8, 0, 0));
             Assert.Empty(Out(c));
             Assert.Contains("Warning: Number of Base Polygon's Segments Should be Even (4 or higher)", Session.Messages(c));
+            c = Solve("PatternGenI", "B", new Circle(Point3d.Origin, 5).ToNurbsCurve());
+            Assert.Empty(Out(c));
+            Assert.Contains("Warning: Base Curve Should be a Polyline", Session.Messages(c));
         }
 
         [Fact]
