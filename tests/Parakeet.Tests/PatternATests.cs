@@ -33,6 +33,14 @@ namespace Parakeet.Tests
 
         static List<Curve> Crv(GH_Component c, string nick) => Session.Values<Curve>(c, nick);
 
+        // Two unit squares that share no edge: a mesh in two pieces.
+        static Mesh TwoPieces()
+        {
+            var m = new Mesh();
+            foreach (var x in new[] { 0, 2 }) { int a = m.Vertices.Count; m.Vertices.Add(x, 0, 0); m.Vertices.Add(x + 1, 0, 0); m.Vertices.Add(x + 1, 1, 0); m.Vertices.Add(x, 1, 0); m.Faces.AddFace(a, a + 1, a + 2, a + 3); }
+            return m;
+        }
+
         // No two segments cross away from their ends (the first-arrival rule of the Gilbert jobs).
         static void NoCrossings(IList<Line> ls)
         {
@@ -285,6 +293,10 @@ namespace Parakeet.Tests
                     if (y < 2 && !ls.Any(l => l.From.Y == y + 1 && l.To.Y == y + 1 && Math.Min(l.From.X, l.To.X) == x)) cell[root(y * 3 + x)] = root(y * 3 + x + 3);
                 }
             Assert.Single(Enumerable.Range(0, 9).Select(root).Distinct());
+            // a mesh in two pieces: the walk starts again on the second piece, no wall is shared
+            var two = Run("Maze", "M", TwoPieces(), "S", 10);
+            Assert.Empty(Session.Messages(two));
+            Assert.Equal(8, Session.Values<Line>(two, "MP").Count);
         }
 
         [Fact]
@@ -294,6 +306,8 @@ namespace Parakeet.Tests
             var c = Run("MPeel I", "M", "grid:10,10,10,10");
             Assert.Equal(new[] { 6, 22, 17, 34, 11, 10 }, Session.Values<Mesh>(c, "M").Select(m => m.Faces.Count));
             Assert.Equal(new[] { 12.0, 28, 36, 40, 40, 40 }, Crv(c, "P").Select(k => Math.Round(k.GetLength(), 9)));
+            // the piece that face 0 can't reach is left out instead of being waited for
+            Assert.Equal(new[] { 1 }, Session.Values<Mesh>(Run("MPeel I", "M", TwoPieces()), "M").Select(m => m.Faces.Count));
         }
 
         [Fact]
