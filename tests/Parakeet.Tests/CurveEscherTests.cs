@@ -254,6 +254,8 @@ namespace Parakeet.Tests
             var c = Solve("RmDupCrv+", "C", new object[] { Poly(0, 0, 10, 0), Poly(10, 0, 0, 0), Poly(0, 0, 10, 0.005), Poly(0, 5, 10, 5) }, "T", 0.01);
             Assert.Equal(new[] { 0, 3 }, Session.Values<int>(c, "UI"));
             Assert.Equal(new[] { 1, 2 }, Session.Values<int>(c, "DI"));
+            // closed copies of opposite orientation: both end pairings hold, the reversed samples match
+            Assert.Equal(new[] { 1 }, Session.Values<int>(Solve("RmDupCrv+", "C", new object[] { Poly(0, 0, 10, 0, 10, 10, 0, 10, 0, 0), Poly(0, 0, 0, 10, 10, 10, 10, 0, 0, 0) }), "DI"));
         }
 
         [Fact]

@@ -235,6 +235,10 @@ namespace Parakeet.Tests
             Assert.Equal(6, l.Count); // the 6th step starts within the cut-off (0.2) and overshoots
             Assert.All(l, x => Assert.Equal(0.2, x.Length, 9));
             At(l[0].From, 1, 1); At(l[5].To, 2.2, 1);
+            // diagonal growth keeps the coordinate sum of the nodes, yet it still runs on to the attractor
+            l = Session.Values<Line>(Solve("Venation II", "M", mesh, "RP", new Point3d(1, 2, 0), "P", new Point3d(2, 1, 0)), "V");
+            Assert.Equal(8, l.Count);
+            At(l[7].To, 1 + 1.6 / S2, 2 - 1.6 / S2);
         }
 
         // Grey ramp 25*x over a 10x10 grid: brightness gradient (25/255) per unit in x.

@@ -342,6 +342,12 @@ namespace Parakeet.Tests
             Assert.Equal(new[] { 1, 2, 1, 1, 1, 1, 1 }, Counts(c, "LF"));
             Assert.Equal(new[] { 1, 2, 1, 1, 2, 1 }, Counts(c, "PF"));
             Assert.Equal(new[] { 1, 3, 5 }, Branch(c, "PP", 4).OrderBy(i => i));
+            // each quad with its own copies of the shared corners: vertex 4 lies on vertex 1, vertex 7 on vertex 2
+            var m = new Mesh();
+            foreach (var x in new[] { 0, 1 }) { m.Vertices.Add(x, 0, 0); m.Vertices.Add(x + 1, 0, 0); m.Vertices.Add(x + 1, 1, 0); m.Vertices.Add(x, 1, 0); m.Faces.AddFace(4 * x, 4 * x + 1, 4 * x + 2, 4 * x + 3); }
+            c = Solve("Mesh Topology", "M", m);
+            Assert.Equal(Branch(c, "PL", 1), Branch(c, "PL", 4));
+            Assert.Equal(Branch(c, "PL", 2), Branch(c, "PL", 7));
         }
 
         [Fact]
