@@ -144,7 +144,13 @@ namespace Parakeet
             // The first corner is repeated so that the polyline is closed before it is offset.
             csfll.Add(csfll[0]);
             
-            Curve Boundary = new PolylineCurve(csfll).Offset(new Plane(plane.Origin, plane.ZAxis), ro, 0.01, CurveOffsetCornerStyle.Sharp)[0];
+            Curve[] bndOffsets = new PolylineCurve(csfll).Offset(new Plane(plane.Origin, plane.ZAxis), ro, 0.01, CurveOffsetCornerStyle.Sharp);
+            if (bndOffsets == null || bndOffsets.Length == 0)
+            {
+                this.AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Points do not span an area, so no bounding rectangle can be built.");
+                return;
+            }
+            Curve Boundary = bndOffsets[0];
 
             Random rd = new Random(sd);
             List<Line> chords = new List<Line>();
