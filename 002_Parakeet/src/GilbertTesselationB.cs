@@ -166,7 +166,13 @@ namespace Parakeet
                  csfll.AddRange(pt2);
                  csfll.Add(csfll[0]);
                  
-                 Curve Boundary = new PolylineCurve(csfll).Offset(new Plane(plane.Origin, plane.ZAxis), ro, 0.01, CurveOffsetCornerStyle.Sharp)[0];
+                 Curve[] bndOffsets = new PolylineCurve(csfll).Offset(new Plane(plane.Origin, plane.ZAxis), ro, 0.01, CurveOffsetCornerStyle.Sharp);
+                 if (bndOffsets == null || bndOffsets.Length == 0)
+                 {
+                    this.AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Points do not span an area, so no bounding rectangle can be built.");
+                    return;
+                 }
+                 Curve Boundary = bndOffsets[0];
                  // The box diagonal is used both as the extension length for each copy and for
                  // re-extending dangling ends later.
                  double maxdia = bb.Diagonal.Length;
