@@ -317,6 +317,7 @@ namespace Parakeet
         {
             List<Curve> LstLn = new List<Curve>();
             List<Curve> normalized = new List<Curve>();
+            List<Curve> untrimmed = new List<Curve>();
             List<double> Trimmerindices = new List<double>();
             for (int i = 0; i < X.Count; i++)
             {
@@ -351,11 +352,12 @@ namespace Parakeet
                 if (Trimmedone != null)
                 {
                     LstLn.Add(Trimmedone);
+                    untrimmed.Add(X[i]);
                 }
                 Trimmerindices.Clear();
 
             }
-            normalized.AddRange(UnExtendedCurves(LstLn, X, ExtD));
+            normalized.AddRange(UnExtendedCurves(LstLn, untrimmed, ExtD));
             return normalized;
         }
         public override GH_Exposure Exposure => GH_Exposure.quarternary;
