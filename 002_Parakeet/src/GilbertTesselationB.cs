@@ -416,6 +416,8 @@ namespace Parakeet
                     }
 
                 }
+                if (prm.Count == 0)
+                    prm.Add(1);
                 double[] prmAry = prm.ToArray();
                 Array.Sort(prmAry);
 
