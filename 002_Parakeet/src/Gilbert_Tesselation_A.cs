@@ -216,6 +216,7 @@ namespace Parakeet
                         else { itr.Add(1); }                     
                     }
                 }
+                if (itr.Count == 0) { itr.Add(1); }
                 szs = itr.ToArray(); 
                 // The smallest recorded parameter is the first point where c is blocked, so the
                 // kept segment runs from its seed to that point.
