@@ -190,6 +190,9 @@ namespace Parakeet.Tests
             Assert.All(ls, l => Assert.InRange(l.To.X, -0.5 - 1e-9, 5.5 + 1e-9));
             NoCrossings(ls);
             Assert.Equal(20.8, Crv(Run("GilbertA", "RO", 0.0), "B")[0].GetLength(), 9);   // offset < 0.01 -> 0.1
+            var one = Session.Values<Line>(Run("GilbertA", "P", "0,0,0", "P", "4,1,0", "Cc", 1, "R", 1.0, "S", 6), "GP");   // one ray a seed
+            Assert.Equal(2, one.Count);
+            At(one[0].To, 1.741123, -0.5); At(one[1].To, 3.119162, -0.5);
         }
 
         [Fact]
@@ -203,6 +206,9 @@ namespace Parakeet.Tests
             var d = Crv(Run("GilbertB", "Crv", "0,0,0;1,0,0"), "GP");        // 25 seeds x 4 angles, none cut to nothing
             Assert.Equal(100, d.Count);
             NoCrossings(d.Select(x => new Line(x.PointAtStart, x.PointAtEnd)).ToList());
+            var one = Crv(Run("GilbertB", "P", "0,0,0", "P", "4,1,0", "Crv", "0,0,0;1,0,0", "Cc", 1, "R", 1.0, "S", 6), "GP");   // one curve a seed
+            Assert.Equal(2, one.Count);
+            At(one[0].PointAtEnd, 1.741123, -0.5); At(one[1].PointAtEnd, 3.119162, -0.5);
         }
 
         [Fact]
@@ -241,6 +247,7 @@ namespace Parakeet.Tests
             s.Feed(c, "R", false);
             s.Solve();
             Assert.True(Pl(Crv(c, "P")[0]).Length > 5);                         // kept its points and pushed on
+            Assert.Empty(Session.Messages(Run("GrowthM", "M", "grid:10,10,2,2", "R", true)));   // no faces left inside the boundary ring
         }
 
         [Fact]
