@@ -118,6 +118,7 @@ namespace Parakeet.Tests
                 At(r[k][0], at[k][0], at[k][1], 0);
                 At(r[k][2], at[k][0] + 3, at[k][1] + 3, 0);
             }
+            Assert.Equal(101, Out<Curve>(Solve("Map To Surface", "C", V("Curve", "2,2,0;8,2,0"), "S", src, "T", Sq(0, 0, 10, 10), "U", 101, "V", 1)).Count);   // no patch past the domain
         }
 
         [Fact]
@@ -237,6 +238,7 @@ namespace Parakeet.Tests
             At(Corners(s)[0], 7.5, 0, 0);
             At(Corners(s)[1], 2.5, 0, 0);
             Assert.True(Out<Mesh>(c, 2).Single().Faces.Count > 0);
+            Assert.Contains("Error: U Division must be at least 1", Session.Messages(Solve("Klein Bottle", "U", 0)));
         }
 
         [Fact]
