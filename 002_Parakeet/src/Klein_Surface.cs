@@ -54,6 +54,11 @@ namespace Parakeet
                 // If any input can't be read, return before building anything. The initial values
                 // only stand until GetData succeeds.
                 if (!DA.GetData(0, ref Col_Count)) { return; }
+                if (Col_Count < 1)
+                {
+                    AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "U Division must be at least 1");
+                    return;
+                }
                 if (!DA.GetData(1, ref Radius1)) { return; }
                 if (!DA.GetData(2, ref Radius2)) { return; }
                 Surface[] Kleins = new Surface[1];
