@@ -44,6 +44,7 @@ namespace Parakeet
 
             if (!DA.GetData(0, ref mesh)) return;
             if (!DA.GetDataList(1, remD)) return;
+            mesh = mesh.DuplicateMesh();
 
             // The default list holds -1, so with no faces given this call gets an index that is
             // not a valid face.
