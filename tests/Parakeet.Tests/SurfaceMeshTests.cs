@@ -252,6 +252,7 @@ namespace Parakeet.Tests
             Assert.Equal(101 * 21, Out<Point3d>(c, 1).Count);
             At(Out<Point3d>(c, 1)[0], 3, 0, 0);
             Assert.True(Out<Mesh>(c, 2).Single().Vertices.Count > 0);
+            Assert.Contains("Error: U Division must be at least 1", Session.Messages(Solve("Klein Surface", "U", 0)));
         }
 
         [Fact]
