@@ -175,16 +175,15 @@ namespace Parakeet
             Vector3d YT = Pn.YAxis * Sgm;
             Point3d z = vertex_centre1 + XT;
             Vector3d V1 = new Vector3d(XT);
-            // (3 / 3) is integer division and equals 1, so these angles stay exactly 60° and 30°.
-            V1.Rotate((Math.PI * 2 / 6) * (3 / 3), Pn.ZAxis);
+            V1.Rotate(Math.PI * 2 / 6, Pn.ZAxis);
             Point3d y = vertex_centre1 + V1;
             Vector3d V2 = new Vector3d(XT);
-            V2.Rotate((Math.PI / 6) * (3 / 3), Pn.ZAxis);
+            V2.Rotate(Math.PI / 6, Pn.ZAxis);
             Point3d w = z + V2;
-            Point3d halperinhalperin = y + V2;
+            Point3d yV2 = y + V2;
 
             Vector3d V2inv = new Vector3d(XT);
-            V2inv.Rotate(-(Math.PI / 6) * (3 / 3), Pn.ZAxis);
+            V2inv.Rotate(-(Math.PI / 6), Pn.ZAxis);
             Point3d x = z + V2inv;
             Point3d ww = x + XT;
             Point3d wr = w + XT;
@@ -196,29 +195,28 @@ namespace Parakeet
 
 
             Vector3d V4 = new Vector3d(YT);
-            V4.Rotate((Math.PI / 6) * (3 / 3), Pn.ZAxis);
+            V4.Rotate(Math.PI / 6, Pn.ZAxis);
             Point3d wwf = wwR + V4;
             Point3d wwf1 = wwa + V4;
             Point3d wwf2 = wwf + YT;
 
-            // V4inv is minus XT, a step of length Sgm back along the plane X axis. It is not the
-            // inverse of V4.
-            Vector3d V4inv = -1 * XT;
-            Point3d P3D1 = wwf + V4inv;
+            // XTinv is minus XT, a step of length Sgm back along the plane X axis.
+            Vector3d XTinv = -1 * XT;
+            Point3d P3D1 = wwf + XTinv;
 
-            Point3d P3D2 = wwf2 + V4inv;
+            Point3d P3D2 = wwf2 + XTinv;
 
-            Vector3d Z4op = new Vector3d(V4inv);
-            Z4op.Rotate((Math.PI / 6) * (3 / 3), Pn.ZAxis);
+            Vector3d Z4op = new Vector3d(XTinv);
+            Z4op.Rotate(Math.PI / 6, Pn.ZAxis);
 
-            Vector3d Z41op = new Vector3d(V4inv);
-            Z41op.Rotate((Math.PI * 2 / 6) * (3 / 3), Pn.ZAxis);
+            Vector3d Z41op = new Vector3d(XTinv);
+            Z41op.Rotate(Math.PI * 2 / 6, Pn.ZAxis);
 
             Point3d P3D3 = P3D2 + Z4op;
             Point3d P3D4 = P3D3 + Z41op;
 
             Vector3d V4op = new Vector3d(YT);
-            V4op.Rotate((Math.PI / 6) * (3 / 3), Pn.ZAxis);
+            V4op.Rotate(Math.PI / 6, Pn.ZAxis);
             Point3d P3D5 = P3D4 + V4op;
 
             //----------
@@ -235,7 +233,7 @@ namespace Parakeet
             Polyline triglyph1 = new Polyline();
             triglyph1.Add(z);
             triglyph1.Add(w);
-            triglyph1.Add(halperinhalperin);
+            triglyph1.Add(yV2);
             triglyph1.Add(y);
             triglyph1.Add(z);
             //----------
@@ -318,19 +316,19 @@ namespace Parakeet
 
             //--------
             Polyline triglyph5Left = new Polyline();
-            triglyph5Left.Add(halperinhalperin);
+            triglyph5Left.Add(yV2);
             triglyph5Left.Add(P3D1);
             triglyph5Left.Add(P3D3);
             triglyph5Left.Add(P3D4);
-            triglyph5Left.Add(halperinhalperin);
+            triglyph5Left.Add(yV2);
             //-------
 
             //--------
             Polyline triglyph6 = new Polyline();
-            triglyph6.Add(halperinhalperin);
+            triglyph6.Add(yV2);
             triglyph6.Add(P3D4);
             triglyph6.Add(y);
-            triglyph6.Add(halperinhalperin);
+            triglyph6.Add(yV2);
             //------
 
             //--------
@@ -350,7 +348,7 @@ namespace Parakeet
             triglyph1Surf.Add(wwR);
             triglyph1Surf.Add(wwf);
             triglyph1Surf.Add(P3D1);
-            triglyph1Surf.Add(halperinhalperin);
+            triglyph1Surf.Add(yV2);
             triglyph1Surf.Add(w);
             //-----------
 
