@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using static Parakeet.ArabesquePattern;
-using Utility = System.Math;
 
 namespace Parakeet
 {
@@ -123,9 +122,9 @@ namespace Parakeet
       // All three rotations turn about vertex 4 of the placed tile, the corner that was placed on
       // the origin of BasePlane. The half turn is applied to Pent and its mirror, and the quarter
       // turns are applied only to Pent.
-      Transform rot1 = Transform.Rotation(Utility.PI, BasePlane.ZAxis, Points2[4]);
-      Transform rot2 = Transform.Rotation(0.5 * Utility.PI, BasePlane.ZAxis, Points2[4]);
-      Transform rot3 = Transform.Rotation(1.5 * Utility.PI, BasePlane.ZAxis, Points2[4]);
+      Transform rot1 = Transform.Rotation(Math.PI, BasePlane.ZAxis, Points2[4]);
+      Transform rot2 = Transform.Rotation(0.5 * Math.PI, BasePlane.ZAxis, Points2[4]);
+      Transform rot3 = Transform.Rotation(1.5 * Math.PI, BasePlane.ZAxis, Points2[4]);
 
       Polyline Pent3 = Pent.Duplicate();
       Pent3.Transform(rot1);

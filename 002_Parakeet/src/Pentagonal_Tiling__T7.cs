@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using Grasshopper.Kernel;
 using Rhino.Geometry;
 using static Parakeet.ArabesquePattern;
-using Utility = System.Math;
 
 namespace Parakeet
 {
@@ -91,7 +90,7 @@ namespace Parakeet
 
       // Maps the Rotation input linearly onto an angle in radians. 0 gives 2π/3, 0.25 (the
       // default) gives 3π/4, and 1 gives π.
-      Rotation = Utility.PI / 3 * Rotation + 2 * Utility.PI / 3;
+      Rotation = Math.PI / 3 * Rotation + 2 * Math.PI / 3;
 
       Point3d P0 = new Point3d(1 - Math.Cos(Rotation) / 2, Math.Sin(Rotation) / 2, 0);
       Point3d P1 = new Point3d(-1 * Math.Cos(Rotation) / 2, Math.Sin(Rotation) / 2, 0);
@@ -128,10 +127,10 @@ namespace Parakeet
       // copy in BasePlane.
       Vector3d p0 = Points2[1] - Points2[2];
       Vector3d p1 = p0;
-      p1.Rotate((0.5 * Utility.PI), BasePlane.ZAxis);
+      p1.Rotate((0.5 * Math.PI), BasePlane.ZAxis);
       Vector3d p2 = Points2[2] - Points2[1];
       Vector3d p3 = p2;
-      p3.Rotate((0.5 * Utility.PI), BasePlane.ZAxis);
+      p3.Rotate((0.5 * Math.PI), BasePlane.ZAxis);
       Transform orientToPent2 = Transform.PlaneToPlane(new Plane(Points2[1], p0, p1), new Plane(Points2[2], p2, p3));
       Pent2.Transform(orientToPent2);
       Tiles.Add(Pent2);
@@ -141,10 +140,10 @@ namespace Parakeet
       Polyline Pent3 = Pent.Duplicate();
       Vector3d p4 = Points2[1] - Points2[2];
       Vector3d p5 = p4;
-      p5.Rotate((0.5 * Utility.PI), BasePlane.ZAxis);
+      p5.Rotate((0.5 * Math.PI), BasePlane.ZAxis);
       Vector3d p6 = Points2[1] - Points2[0];
       Vector3d p7 = p6;
-      p7.Rotate((0.5 * Utility.PI), BasePlane.ZAxis);
+      p7.Rotate((0.5 * Math.PI), BasePlane.ZAxis);
       // Uses the same source frame as Pent2, edge 2→1 anchored at vertex 2, but the target frame
       // sits on edge 0→1 at vertex 0.
       Transform orientToPent3 = Transform.PlaneToPlane(new Plane(Points2[2], p4, p5), new Plane(Points2[0], p6, p7));
@@ -156,10 +155,10 @@ namespace Parakeet
       Polyline Pent4 = Pent.Duplicate();
       Vector3d p8 = Points2[1] - Points2[0];
       Vector3d p9 = p8;
-      p9.Rotate((0.5 * Utility.PI), BasePlane.ZAxis);
+      p9.Rotate((0.5 * Math.PI), BasePlane.ZAxis);
       Vector3d p10 = Points2[2] - Points2[3];
       Vector3d p11 = p10;
-      p11.Rotate((0.5 * Utility.PI), BasePlane.ZAxis);
+      p11.Rotate((0.5 * Math.PI), BasePlane.ZAxis);
       // Source frame anchored at vertex 1 on edge 0→1, target frame anchored at vertex 2 on edge
       // 3→2.
       Transform orientToPent4 = Transform.PlaneToPlane(new Plane(Points2[1], p8, p9), new Plane(Points2[2], p10, p11));
