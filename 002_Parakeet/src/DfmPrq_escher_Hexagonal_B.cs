@@ -105,12 +105,10 @@ namespace Parakeet
                 pts[0] = plane.Origin;
                 pts[1] = plane.XAxis*size + pts[0];
                 var vec1 = plane.XAxis;
-                // 1.0471975511965976 is pi/3 (60 degrees) and 2.0943951023931953 is 2*pi/3 (120
-                // degrees), both turned about the plane normal.
-                vec1.Rotate(1.0471975511965976, plane.ZAxis);
+                vec1.Rotate(Math.PI / 3, plane.ZAxis);
                 pts[2] = pts[1] + (vec1 * size);
                 var vec2 = plane.XAxis;
-                vec2.Rotate(2.0943951023931953, plane.ZAxis);
+                vec2.Rotate(2 * Math.PI / 3, plane.ZAxis);
                 pts[3] = pts[2] + (vec2 * size);
                 var vec3 = plane.XAxis;
                 vec3 *= -1;
@@ -118,7 +116,7 @@ namespace Parakeet
                 var vec4 = vec3;
                 // vec4 starts from -X and turns another 60 degrees, giving the fifth edge; the
                 // sixth edge comes from closing back to pts[0].
-                vec4.Rotate(1.0471975511965976, plane.ZAxis);
+                vec4.Rotate(Math.PI / 3, plane.ZAxis);
                 pts[5] = pts[4] + (vec4 * size);
                 pts[6] = pts[0];
 
@@ -134,7 +132,7 @@ namespace Parakeet
                     {
                         if (i%2 == 0)
                         {
-                            var vec = (plane.XAxis*3*e*size) + (plane.YAxis*(Math.Sin(1.0471975511965976))*i*size);
+                            var vec = (plane.XAxis*3*e*size) + (plane.YAxis*(Math.Sin(Math.PI / 3))*i*size);
                             // Duplicate is needed because Transform changes the polyline in place;
                             // moving poly itself would shift every later cell as well.
                             p[i, e, 0] = poly.Duplicate();
@@ -145,7 +143,7 @@ namespace Parakeet
                         }
                         if (i%2 == 1)
                         {
-                            var vec = (plane.XAxis*3*e*size) + (plane.YAxis*(Math.Sin(1.0471975511965976))*i*size) -
+                            var vec = (plane.XAxis*3*e*size) + (plane.YAxis*(Math.Sin(Math.PI / 3))*i*size) -
                                       (plane.XAxis*1.5*size);
                             p[i, e, 0] = poly.Duplicate();
                             var trans = Transform.Translation(vec);
