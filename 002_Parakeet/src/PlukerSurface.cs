@@ -109,9 +109,9 @@ namespace Parakeet
 
 
 
-            DA.SetData(0, (Surface)srf[0]);
+            DA.SetData(0, srf[0]);
             DA.SetDataList(1, pts);
-            DA.SetData(2, (Mesh)testMesh);
+            DA.SetData(2, testMesh);
             
         }
         /// <summary>

@@ -88,7 +88,7 @@ namespace Parakeet
             // slightly smaller than A.
             crv[0] = Curve.CreateFilletCornersCurve(pLine.ToNurbsCurve(), filletR, 0, 0);
 
-            DA.SetData(0, (Curve)crv[0]);
+            DA.SetData(0, crv[0]);
         }
 
         /// <summary>

@@ -104,7 +104,7 @@ namespace Parakeet
                 List<Point3d> SrfPolyPts = new List<Point3d>();
                 // Each vertex's X and Y are surface parameters. PointAt places the vertex on the
                 // surface, but the segments between vertices stay straight in 3D.
-                foreach (Point3d pt in ((RhinoList<Point3d>)polys[i]).ToArray())
+                foreach (Point3d pt in polys[i].ToArray())
                 {
                     SrfPolyPts.Add(s[0].PointAt(pt.X, pt.Y));
                 }

@@ -269,10 +269,10 @@ namespace Bifocals
             List<GH_Group> allGroups = allObjects.Where(obj => obj is GH_Group).Cast<GH_Group>().ToList();
             // One-member groups count as existing labels, and their members' GUIDs go into
             // singleObjGuids.
-            List<GH_Group> singleObjGroups = allGroups.Where(grp => grp.ObjectIDs.Count == 1).Cast<GH_Group>().ToList();
-            List<GH_Group> multipleObjGroups = allGroups.Where(grp => grp.ObjectIDs.Count > 1).Cast<GH_Group>().ToList();
+            List<GH_Group> singleObjGroups = allGroups.Where(grp => grp.ObjectIDs.Count == 1).ToList();
+            List<GH_Group> multipleObjGroups = allGroups.Where(grp => grp.ObjectIDs.Count > 1).ToList();
 
-            List<Guid> singleObjGuids = singleObjGroups.Select(grp => grp.ObjectIDs[0]).Cast<Guid>().ToList();
+            List<Guid> singleObjGuids = singleObjGroups.Select(grp => grp.ObjectIDs[0]).ToList();
 
 
             for (int i = 0; i < objs.Count; i++)
