@@ -98,8 +98,8 @@ Public Class MATH_Torus
         Loop
 
         ' Degree 2 in both directions needs at least three points each way.
-        Dim Mesh As NurbsSurface = NurbsSurface.CreateFromPoints(Pts, CInt(rowCount), CInt(colCount), 2, 2)
-        DA.SetData(0, Mesh)
+        Dim srf As NurbsSurface = NurbsSurface.CreateFromPoints(Pts, CInt(rowCount), CInt(colCount), 2, 2)
+        DA.SetData(0, srf)
 
     End Sub
 

@@ -70,7 +70,6 @@ Public Class PANEL_HexCells
         Dim TPolylines As New List(Of PolylineCurve)
 
         ' Designate points of transposed and scaled quad
-        Dim tS As Double = t
 
         Dim polygonPts0 = New List(Of Point3d)
         Dim polygonPts1 = New List(Of Point3d)
@@ -99,20 +98,20 @@ Public Class PANEL_HexCells
 
                         ' An offset that would pass the last row is dropped, and the vertex stays
                         ' on row j, keeping v within 0..1.
-                        If j + tS > divY Then
+                        If j + t > divY Then
                             p0 = sourceSurface.PointAt((i - 1) * length_surface_dom_X, j * length_surface_dom_Y)
                             polygonPts0.Add(p0)
                         Else
-                            p0 = sourceSurface.PointAt((i - 1) * length_surface_dom_X, (j + tS) * length_surface_dom_Y)
+                            p0 = sourceSurface.PointAt((i - 1) * length_surface_dom_X, (j + t) * length_surface_dom_Y)
                             polygonPts0.Add(p0)
                         End If
 
                         ' Likewise, an offset below row 0 is dropped.
-                        If j - tS < 0.0 Then
+                        If j - t < 0.0 Then
                             p1 = sourceSurface.PointAt((i - 1) * length_surface_dom_X, j * length_surface_dom_Y)
                             polygonPts1.Add(p1)
                         Else
-                            p1 = sourceSurface.PointAt((i - 1) * length_surface_dom_X, (j - tS) * length_surface_dom_Y)
+                            p1 = sourceSurface.PointAt((i - 1) * length_surface_dom_X, (j - t) * length_surface_dom_Y)
                             polygonPts1.Add(p1)
                         End If
 
@@ -134,11 +133,11 @@ Public Class PANEL_HexCells
                     If j > 0 Then
                         ' j is at least 1 here, so this branch is taken only for a negative t, and
                         ' p2 then falls on row j - 1.
-                        If j - (1 - tS) < 0.0 Then
+                        If j - (1 - t) < 0.0 Then
                             p2 = sourceSurface.PointAt(i * length_surface_dom_X, (j - 1) * length_surface_dom_Y)
                             polygonPts2.Add(p2)
                         Else
-                            p2 = sourceSurface.PointAt(i * length_surface_dom_X, (j - (1 - tS)) * length_surface_dom_Y)
+                            p2 = sourceSurface.PointAt(i * length_surface_dom_X, (j - (1 - t)) * length_surface_dom_Y)
                             polygonPts2.Add(p2)
                         End If
 
@@ -149,19 +148,19 @@ Public Class PANEL_HexCells
 
                     If i < divX Then
 
-                        If j + tS > divY Then
+                        If j + t > divY Then
                             p3 = sourceSurface.PointAt((i + 1) * length_surface_dom_X, j * length_surface_dom_Y)
                             polygonPts3.Add(p3)
                         Else
-                            p3 = sourceSurface.PointAt((i + 1) * length_surface_dom_X, (j + tS) * length_surface_dom_Y)
+                            p3 = sourceSurface.PointAt((i + 1) * length_surface_dom_X, (j + t) * length_surface_dom_Y)
                             polygonPts3.Add(p3)
                         End If
 
-                        If j - tS < 0.0 Then
+                        If j - t < 0.0 Then
                             p4 = sourceSurface.PointAt((i + 1) * length_surface_dom_X, j * length_surface_dom_Y)
                             polygonPts4.Add(p4)
                         Else
-                            p4 = sourceSurface.PointAt((i + 1) * length_surface_dom_X, (j - tS) * length_surface_dom_Y)
+                            p4 = sourceSurface.PointAt((i + 1) * length_surface_dom_X, (j - t) * length_surface_dom_Y)
                             polygonPts4.Add(p4)
                         End If
 
@@ -175,7 +174,7 @@ Public Class PANEL_HexCells
                     End If
 
                     If j <= divY - 1 Then
-                        p5 = sourceSurface.PointAt(i * length_surface_dom_X, (j + (1 - tS)) * length_surface_dom_Y)
+                        p5 = sourceSurface.PointAt(i * length_surface_dom_X, (j + (1 - t)) * length_surface_dom_Y)
                         polygonPts5.Add(p5)
                     Else
                         p5 = sourceSurface.PointAt(i * length_surface_dom_X, j * length_surface_dom_Y)

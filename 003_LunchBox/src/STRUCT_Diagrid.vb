@@ -69,23 +69,23 @@ Public Class STRUCT_Diagrid
         Dim stepU As Double = 1 / sUdiv
         Dim stepV As Double = 1 / sVdiv
 
-        Dim sderivative As Integer
+        Dim parity As Integer
         ' Type True keeps points where i + j is odd, False where it is even. On a 10 by 10 grid,
         ' False keeps 61 of the 121 points.
-        If sType Then sderivative = 1 Else sderivative = 0
+        If sType Then parity = 1 Else parity = 0
 
         'Generate Panel Grid
         For i As Integer = 0 To sUdiv
             For j As Integer = 0 To sVdiv
 
                 'Create nodes for diagrid
-                If (i + j) Mod 2 = sderivative Then
+                If (i + j) Mod 2 = parity Then
                     Dim xNodeA As Point3d = xSrf.PointAt(i * stepU, j * stepV)
                     xNodes.Add(xNodeA)
                 End If
 
                 'Construct diagonal
-                If (i + j) Mod 2 = sderivative And i < sUdiv Then
+                If (i + j) Mod 2 = parity And i < sUdiv Then
 
                     ' Diagonals go to (i + 1, j - 1) and (i + 1, j + 1), whose index sums have the
                     ' same parity, so both ends of every line are kept nodes. Lines start only
