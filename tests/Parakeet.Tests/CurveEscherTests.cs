@@ -9,7 +9,7 @@ using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
-    // Curve jobs (issue 4) and M.C. Escher tiling jobs (issue 8).
+    // Curve jobs and M.C. Escher tiling jobs.
     public class CurveEscherTests
     {
         static List<Curve> Out(GH_Component c, string nick = null) => Session.Values<Curve>(c, nick ?? c.Params.Output[0].NickName);

@@ -10,7 +10,7 @@ using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
-    // Pattern generation jobs, first half: 2D/3D Aggregation .. Pattern Genotype D.
+    // Pattern generation jobs: 2D/3D Aggregation .. Pattern Genotype D.
     public class PatternATests
     {
         static readonly double S2 = Math.Sqrt(2);

@@ -11,7 +11,7 @@ using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
-    // Pattern generation jobs, second half: Pattern Genotype E..Q, Pattern Statistics, Star Patterns,
+    // Pattern generation jobs: Pattern Genotype E..Q, Pattern Statistics, Star Patterns,
     // TSP, Venation I/II, Wave Pattern.
     public class PatternBTests
     {

@@ -9,7 +9,7 @@ using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
-    // Surface, Primitive and Mesh jobs (issues 7 and 8).
+    // Surface, Primitive and Mesh jobs.
     public class SurfaceMeshTests
     {
         // Values written as on GhRun's command line.

@@ -9,7 +9,7 @@ using static Parakeet.Tests.Jobs;
 
 namespace Parakeet.Tests
 {
-    // Tiling jobs: 2- and 4-uniform tilings, bricks, hyperbolic and Penrose (first half of the list).
+    // Tiling jobs: 2- and 4-uniform tilings, bricks, hyperbolic and Penrose.
     public class TilingATests
     {
         const double Tri = 0.4330127, Hex = 2.5980762, Dod = 11.1961524; // unit-edge polygon areas

@@ -2,7 +2,7 @@ Imports GhRun
 Imports Rhino.Geometry
 Imports Xunit
 
-Public Class FirstJobTests
+Public Class AttractorWaveTests
 
     <Fact>
     Public Sub AttractorWave_ScalesSineOfDistanceToDomain()

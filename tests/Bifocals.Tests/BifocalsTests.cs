@@ -12,7 +12,7 @@ using Xunit;
 
 namespace Bifocals.Tests
 {
-    public class FirstJobTests
+    public class BifocalsTests
     {
         private static (Session, GH_Component, GH_Component) Setup()
         {

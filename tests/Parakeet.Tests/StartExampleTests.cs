@@ -7,7 +7,7 @@ using Xunit;
 
 namespace Parakeet.Tests
 {
-    public class FirstJobTests
+    public class StartExampleTests
     {
         [Fact]
         public void PolygonByArea_SixSegmentsOnCircleOfArea()
