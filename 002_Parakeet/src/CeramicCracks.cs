@@ -94,7 +94,7 @@ namespace Parakeet
                             Mid1 = 0.5 * PtNor + 0.5 * PtSor;
                             Mid2 = 0.5 * PtNem + 0.5 * PtSem;
                             Vector3d V1 = Mid2 - Mid1;
-                            V1.Rotate(1.5707963267948966, P.ZAxis);
+                            V1.Rotate(Math.PI / 2, P.ZAxis);
                             V1.Unitize();
                             // P1 + 1 control points from Mid2 to Mid1, each pushed sideways by up
                             // to ±A/2 times the crack length; e.g. A = 0.6 and length 10 give at
@@ -111,7 +111,7 @@ namespace Parakeet
                             Mid1 = 0.5 * PtSor + 0.5 * PtNem;
                             Mid2 = 0.5 * PtSem + 0.5 * PtNor;
                             Vector3d V1 = Mid2 - Mid1;
-                            V1.Rotate(1.5707963267948966, P.ZAxis);
+                            V1.Rotate(Math.PI / 2, P.ZAxis);
                             V1.Unitize();
                             for (int k = P1, ii = 0; !(ii > k); ii++)
                             {
