@@ -101,12 +101,12 @@ namespace Parakeet
                 Mesh meshface = new Mesh();
                 // Each face becomes its own mesh built from copies of its corner points, so later
                 // changes to the base mesh do not reach these pieces.
-                meshface.Vertices.Add(vertices[(int)baseMesh.Faces[i].A]);
-                meshface.Vertices.Add(vertices[(int)baseMesh.Faces[i].B]);
-                meshface.Vertices.Add(vertices[(int)baseMesh.Faces[i].C]);
+                meshface.Vertices.Add(vertices[baseMesh.Faces[i].A]);
+                meshface.Vertices.Add(vertices[baseMesh.Faces[i].B]);
+                meshface.Vertices.Add(vertices[baseMesh.Faces[i].C]);
                 if (baseMesh.Faces[i].IsQuad)
                 {
-                    meshface.Vertices.Add(vertices[(int)baseMesh.Faces[i].D]);
+                    meshface.Vertices.Add(vertices[baseMesh.Faces[i].D]);
                     meshface.Faces.AddFace(new MeshFace(0, 1, 2, 3));
                 }
                 else
@@ -128,8 +128,8 @@ namespace Parakeet
             {
                 // Every topology edge has exactly two end vertices, so each LP branch always holds
                 // two entries in start, end order.
-                tree.Add((int)baseMesh.TopologyEdges.GetTopologyVertices(i)[0], new GH_Path(i));
-                tree.Add((int)baseMesh.TopologyEdges.GetTopologyVertices(i)[1], new GH_Path(i));
+                tree.Add(baseMesh.TopologyEdges.GetTopologyVertices(i)[0], new GH_Path(i));
+                tree.Add(baseMesh.TopologyEdges.GetTopologyVertices(i)[1], new GH_Path(i));
             }
             LP = tree;
             //Line-Line topology

@@ -146,7 +146,7 @@ namespace Parakeet
                     {
                         // Even rows step 3·L1 along X per cell and 3·L1·sin60 along Y per row.
                         Vector3d Vn = Pl.XAxis * L1 * 3 * i + L1 * 3 * Pl.YAxis * Math.Sin(Math.PI / 3) * j;
-                        pl[j, i, 0] = seed[0].Duplicate() as Polyline;
+                        pl[j, i, 0] = seed[0].Duplicate();
                         Transform m = Transform.Translation(Vn);
                         pl[j, i, 0].Transform(m);
                         pl1.Add(pl[j, i, 0]);
@@ -154,12 +154,12 @@ namespace Parakeet
                         // does not go past Ex.
                         if (!(i == xv - 1))
                         {
-                            pl[j, i, 1] = seed[1].Duplicate() as Polyline;
+                            pl[j, i, 1] = seed[1].Duplicate();
                             Transform m1 = Transform.Translation(Vn);
                             pl[j, i, 1].Transform(m1);
                             pl1.Add(pl[j, i, 1]);
 
-                            pl[j, i, 2] = seed[2].Duplicate() as Polyline;
+                            pl[j, i, 2] = seed[2].Duplicate();
                             Transform m2 = Transform.Translation(Vn);
                             pl[j, i, 2].Transform(m2);
                             pl1.Add(pl[j, i, 2]);
@@ -173,17 +173,17 @@ namespace Parakeet
                         // The first cell of an odd row skips its seed hexagon.
                         if (i != 0)
                         {
-                            pl[j, i, 0] = seed[0].Duplicate() as Polyline;
+                            pl[j, i, 0] = seed[0].Duplicate();
                             Transform m3 = Transform.Translation(Vo);
                             pl[j, i, 0].Transform(m3);
                             pl1.Add(pl[j, i, 0]);
                         }
-                        pl[j, i, 1] = seed[1].Duplicate() as Polyline;
+                        pl[j, i, 1] = seed[1].Duplicate();
                         Transform m4 = Transform.Translation(Vo);
                         pl[j, i, 1].Transform(m4);
                         pl1.Add(pl[j, i, 1]);
 
-                        pl[j, i, 2] = seed[2].Duplicate() as Polyline;
+                        pl[j, i, 2] = seed[2].Duplicate();
                         Transform m5 = Transform.Translation(Vo);
                         pl[j, i, 2].Transform(m5);
                         pl1.Add(pl[j, i, 2]);
