@@ -88,17 +88,17 @@ namespace Parakeet
                 {
                     for (double q = Step1; q <= (1.00 + Math.Min(0.01, Step1 / 2)); q = q + Step1)
                     {
-                        Surface CurveNicht = TrgSrfTemp.Trim(new Interval(p - Step, p), new Interval(q - Step1, q));
+                        Surface patch = TrgSrfTemp.Trim(new Interval(p - Step, p), new Interval(q - Step1, q));
                         // Each patch is reset to [0,1] so it receives the whole source parameter
                         // range.
-                        CurveNicht.SetDomain(0, Cf);
-                        CurveNicht.SetDomain(1, Cf);
-                        Fin.Add(CurveNicht);
+                        patch.SetDomain(0, Cf);
+                        patch.SetDomain(1, Cf);
+                        Fin.Add(patch);
 
 
                     }
                 }
-                foreach (Surface External in Fin)
+                foreach (Surface patch in Fin)
                 {
                     for (int i = 0; i < Crvs.Count; i++)
                     {
@@ -112,7 +112,7 @@ namespace Parakeet
                         {
                             ScrSrf[0].ClosestPoint(pt, out double u, out double v);
 
-                            Pts.Add(External.PointAt(u, v));
+                            Pts.Add(patch.PointAt(u, v));
 
                         }
                         // Polylines are rebuilt as straight segments between the mapped points;
@@ -123,7 +123,7 @@ namespace Parakeet
                         }
                         else
                         {
-                            TrimCrvs.Add(External.InterpolatedCurveOnSurface(Pts, 0.1));
+                            TrimCrvs.Add(patch.InterpolatedCurveOnSurface(Pts, 0.1));
                         }
                         // The lists are cleared for each curve so every mapped curve uses only its
                         // own points.
