@@ -171,11 +171,12 @@ namespace Parakeet
             DataTree<int> tree4 = new DataTree<int>();
             for (int i = 0; i < baseMesh.Vertices.Count; i++)
             {
+                int tv = baseMesh.TopologyVertices.TopologyVertexIndex(i);
                 for (int j = 0; j < baseMesh.TopologyEdges.Count; j++)
                 {
-                    // Edge j is listed under point i when i is either of its ends, so each PL
-                    // branch gets its edges in ascending order.
-                    if (baseMesh.TopologyVertices.TopologyVertexIndex(i) == baseMesh.TopologyEdges.GetTopologyVertices(j)[0] || baseMesh.TopologyVertices.TopologyVertexIndex(i) == baseMesh.TopologyEdges.GetTopologyVertices(j)[1])
+                    // Edge j is listed under point i when i's topology vertex is either of its
+                    // ends, so each PL branch gets its edges in ascending order.
+                    if (tv == baseMesh.TopologyEdges.GetTopologyVertices(j)[0] || tv == baseMesh.TopologyEdges.GetTopologyVertices(j)[1])
                     {
                         tree4.Add(j, new GH_Path(i));
                     }
