@@ -49,14 +49,8 @@ namespace Parakeet
                 if (!DA.GetData(1, ref p1)) return;
 
                 //calculation
-                Point3d q = p1.Origin;
-                // q to r is the part of the vector from the origin to the point that lies in the
-                // plane.
-                Point3d r = p1.ClosestPoint(p2);
-                Vector3d v1 = r - q;
                 // The mirror plane is p1 itself.
-                Plane p4 = p1;
-                Transform t1 = Transform.Mirror(p4);
+                Transform t1 = Transform.Mirror(p1);
                 // The transform is applied to p2 in place, and that value is what is output.
                 p2.Transform(t1);
 
