@@ -244,8 +244,7 @@ namespace Parakeet
                         // The offset plane uses the surface normal at the brick centre, so the
                         // negative distance insets each outline on a curved surface. Square
                         // corners are dropped, with tolerance 0.01.
-                        Curve[] offs = item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), s[0].NormalAt(u1, v1)), -1 * offDistance, 0.01, CurveOffsetCornerStyle.None);
-                        if (offs != null) trim.AddRange(offs);
+                        trim.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), s[0].NormalAt(u1, v1)), -1 * offDistance, 0.01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
 
                         if (trim != null)
                         {

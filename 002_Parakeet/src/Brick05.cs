@@ -143,8 +143,7 @@ namespace Parakeet
                         // The offset plane uses the surface normal at the point nearest the brick
                         // centre, so each inset follows the local tilt.
                         iS[0].ClosestPoint(item.CenterPoint(), out face1, out face2);
-                        Curve[] offs = item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None);
-                        if (offs != null) Outs.AddRange(offs);
+                        Outs.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                         // Each brick's pieces are joined alone and the buffer is cleared before
                         // the next brick.
                         Outss.AddRange(Curve.JoinCurves(Outs));

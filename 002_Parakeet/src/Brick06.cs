@@ -160,8 +160,7 @@ namespace Parakeet
                         // Each strip is inset in the plane of the surface normal at the point
                         // nearest its centre, using a negative offset.
                         iS[0].ClosestPoint(item.CenterPoint(), out face1, out face2);
-                        Curve[] offs = item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None);
-                        if (offs != null) Outs.AddRange(offs);
+                        Outs.AddRange(item.ToPolylineCurve().Offset(new Plane(item.CenterPoint(), iS[0].NormalAt(face1, face2)), -1.0 * Offsdis, .01, CurveOffsetCornerStyle.None) ?? new Curve[0]);
                         // Joining per strip, then clearing the buffer, stops pieces of different
                         // strips from being joined together.
                         Outss.AddRange(Curve.JoinCurves(Outs));

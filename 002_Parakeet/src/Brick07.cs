@@ -172,9 +172,7 @@ namespace Parakeet
                     BASE[0].ClosestPoint(l.CenterPoint(), out u, out v);
                     // The offset may give zero or several pieces. They are joined into closed
                     // curves, so one brick can give no curve or more than one.
-                    Curve[] offsetCurves = l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx*1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None);
-                    if (offsetCurves != null)
-                        LineOffSET.AddRange(offsetCurves);
+                    LineOffSET.AddRange(l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx*1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None) ?? new Curve[0]);
 
                     if(LineOffSET != null)
                     {

@@ -155,8 +155,7 @@ namespace Parakeet
                     // The offset is done in a plane normal to the surface at the point closest to
                     // each outline centre, using a tolerance of 0.01. A negative distance is taken
                     // as inward here, as the summary says.
-                    Curve[] off = l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None);
-                    if (off != null) LineOffSET.AddRange(off);
+                    LineOffSET.AddRange(l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None) ?? new Curve[0]);
 
                     // JoinCurves is given every offset piece of one brick. The list is cleared
                     // after each brick so that pieces never mix between bricks.

@@ -171,8 +171,7 @@ namespace Parakeet
                 {
                     double u, v;
                     BASE[0].ClosestPoint(l.CenterPoint(), out u, out v);
-                    var offsetCurves = l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None);
-                    if (offsetCurves != null) LineOffSET.AddRange(offsetCurves);
+                    LineOffSET.AddRange(l.ToPolylineCurve().Offset(new Plane(l.CenterPoint(), BASE[0].NormalAt(u, v)), -Dx * 1, 0.01, Rhino.Geometry.CurveOffsetCornerStyle.None) ?? new Curve[0]);
 
                     // Each brick's offset pieces are joined on their own, and the list is cleared
                     // before the next brick.
