@@ -69,7 +69,7 @@ namespace Parakeet
             if (!DA.GetData(1, ref factor)) return;
 
             Polyline basePoly = new Polyline();
-            if (!baseCurve[0].TryGetPolyline(out basePoly) || basePoly == null)
+            if (!baseCurve[0].TryGetPolyline(out basePoly))
             {
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Base Curve Should be a Polyline");
                 return;
