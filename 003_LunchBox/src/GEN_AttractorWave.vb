@@ -130,7 +130,7 @@ Public Class GEN_AttractorWave
 
       ' Linear remap from [minDist, maxDist] to the domain. For example, min -5, max 5 and domain
       ' -1 to 1 map 0 to -1 + (5 / 10) * 2 = 0.
-      Dim scaledAttValue As Double = Min + ((DistanceArr(k) - minDist) / distDiff * Diff)
+      Dim scaledAttValue As Double = Min + If(distDiff = 0, 0.0, (DistanceArr(k) - minDist) / distDiff * Diff)
       'Determines the direction for AttVectors
       Dim scaledVector As Vector3d = AttVectors(k)
       'Made AvgVec a unit vector

@@ -31,6 +31,11 @@ Public Class AttractorWaveTests
         Assert.Equal(-mid, vectors(1).X, 9)
         Assert.Equal(-1.0, vectors(2).X, 9)
         Assert.Empty(Session.Messages(c))
+
+        ' One target: the lowest and highest value coincide, and it maps to the domain's start, not NaN.
+        c = JobTests.Run("Attractor Wave", "Attractors", New Point3d(0, 0, 0), "Targets", New Point3d(1, 0, 0))
+        Assert.Equal(-1.0, Session.Values(Of Double)(c, "Values").Single(), 9)
+        Assert.Equal(1.0, Session.Values(Of Vector3d)(c, "Vectors").Single().X, 9)
     End Sub
 
 End Class
