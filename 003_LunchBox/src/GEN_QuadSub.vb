@@ -253,7 +253,7 @@ Public Class GEN_QuadSub
     cornerPts.Add(D)
     cornerPts.Add(A)
 
-    wire = Curve.CreateControlPointCurve(cornerPts, 1)
+    wire = New PolylineCurve(cornerPts)
     wiresList.Add(wire)
 
   End Sub
