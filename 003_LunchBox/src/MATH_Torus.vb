@@ -65,6 +65,11 @@ Public Class MATH_Torus
 
         Dim Pts As New List(Of Point3d)
 
+        If uDivs < 2 OrElse vDivs < 2 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "U and V divisions must be at least 2.")
+            Return
+        End If
+
         Dim u0 As Double = D1.Min, u1 As Double = D1.Max, v0 As Double = D2.Min, v1 As Double = D2.Max
         ' With the default domains, 90 and 96 divisions give uStep = 2π/89 ≈ 0.0706 and vStep =
         ' 2π/95 ≈ 0.0661.

@@ -272,6 +272,10 @@ Public Class JobTests
         ' Degree 2 over the v control points x = 10, 20, 30, 20, 10 (z = 0, -10, 0, 10, 0): mid-span
         ' weights 1/8, 3/4, 1/8 give x = 27.5.
         Near(27.5, 0, 0, s.PointAt(u.Min, v.Mid))
+        ' One division makes the step infinite; the sampling loop never ended.
+        c = Run("Torus Surface", "U", 1)
+        Assert.Empty(Session.Items(c, "Srf"))
+        Assert.Equal({"Error: U and V divisions must be at least 2."}, Session.Messages(c))
     End Sub
 
     <Fact>
