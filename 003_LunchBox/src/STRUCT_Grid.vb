@@ -64,6 +64,10 @@ Public Class STRUCT_Grid
         Dim xNodes As New List(Of Point3d)
 
         'Construct Items
+        If sUdiv = 0 OrElse sVdiv = 0 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
+            Return
+        End If
         Dim stepU As Double = 1 / sUdiv
         ' The / operator is floating-point division in Visual Basic, so U = 4 gives a step of
         ' 0.25.

@@ -95,6 +95,10 @@ Public Class JobTests
         Assert.Equal(49, l.Count) : Assert.Equal(24 * 5 + 25 * 2, Total(l), 9)
         Dim n = Session.Values(Of Point3d)(c, "Nodes")
         Assert.Equal(30, n.Count) : Near(0, 2, 0, n(1)) : Near(20, 10, 0, n(29))
+        ' Zero divisions: a warning and no nodes, where nodes at NaN parameters came out.
+        c = Run("Grid Structure", "Srf", Rect(20, 10), "U", 0, "V", 5)
+        Assert.Empty(Session.Items(c, "Nodes"))
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(c))
     End Sub
 
     <Fact>
