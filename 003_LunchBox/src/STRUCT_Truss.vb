@@ -46,6 +46,10 @@ Public Class STRUCT_Truss
         DA.GetData(1, cCrvB)
         DA.GetData(2, iNum)
         DA.GetData(3, iToggle)
+        If iNum < 1 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Number of divisions must be at least 1.")
+            Return
+        End If
 
         '----------------------------------------------------------------
         'PROCESS

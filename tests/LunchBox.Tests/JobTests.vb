@@ -61,6 +61,11 @@ Public Class JobTests
         Assert.Equal(4, b.Count) : Assert.Equal(4 * Math.Sqrt(31.25), Total(b), 9)
         Near(0, 5, 0, b(0).From) : Near(2.5, 0, 0, b(0).To)
         Near(5, 5, 0, b(1).From) : Near(2.5, 0, 0, b(1).To)
+        ' No divisions: an error and no lines, where stations at NaN parameters came out.
+        c = Run("2D Truss", "CrvA", New LineCurve(New Point3d(0, 5, 0), New Point3d(10, 5, 0)),
+                "CrvB", New LineCurve(New Point3d(0, 0, 0), New Point3d(10, 0, 0)), "N", 0)
+        Assert.Empty(Session.Items(c, "LinesC")) : Assert.Empty(Session.Items(c, "Nodes"))
+        Assert.Equal({"Error: Number of divisions must be at least 1."}, Session.Messages(c))
     End Sub
 
     <Fact>
