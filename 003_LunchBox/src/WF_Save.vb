@@ -131,6 +131,7 @@ Public Class WF_Save
             Next
 
             ' Skip dialog boxes (Enter)
+            Call Rhino.RhinoApp.RunScript("_SelNone", True)
             Call Rhino.RhinoApp.RunScript("-_SelLayer " + Chr(34) + layer + Chr(34), True)
             ' The export takes the current selection, so it must run after the layer select. The
             ' two Enters accept the export option prompts. The file extension picks the format.

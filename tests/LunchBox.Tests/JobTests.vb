@@ -301,7 +301,17 @@ Public Class JobTests
         Dim doc = Rhino.RhinoDoc.ActiveDoc
         Assert.Empty(doc.Objects) : Assert.True(doc.Layers.Find("GH_Export", True) < 0)
         Dim h = Rhino.RhinoApp.CommandHistory
-        Assert.Equal({"-_SelLayer ""GH_Export"" -> Success", $"-_Export ""{dir}/out.txt"" Enter Enter -> Success", "_delete -> Success"}, h.Skip(h.Count - 3))
+        Assert.Equal({"_SelNone -> Success", "-_SelLayer ""GH_Export"" -> Success", $"-_Export ""{dir}/out.txt"" Enter Enter -> Success", "_delete -> Success"}, h.Skip(h.Count - 4))
+        ' A point that the user had selected on another layer is neither exported nor deleted.
+        Dim s As New Session()
+        c = s.Place("Object Save")
+        doc = Rhino.RhinoDoc.ActiveDoc
+        doc.Objects.AddPoint(New Point3d(7, 7, 7), Nothing)
+        doc.Objects.Single().IsSelected = True
+        s.Feed(c, "Bake", True) : s.Feed(c, "Dir", dir) : s.Feed(c, "File", "out.txt") : s.Feed(c, "Objects", New Point3d(1, 2, 3))
+        s.Solve()
+        Assert.StartsWith("# 1 objects", IO.File.ReadAllLines(IO.Path.Combine(dir, "out.txt"))(0))
+        Assert.Single(doc.Objects)
         IO.Directory.Delete(dir, True)
     End Sub
 

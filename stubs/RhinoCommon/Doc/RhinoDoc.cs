@@ -87,7 +87,7 @@ namespace Rhino
         public static List<string> CommandHistory { get; } = new List<string>();
 
         // A script is a command name (prefixes '-', '_', '!' dropped) followed by its arguments;
-        // "Enter" accepts a prompt. Known commands: SelLayer "name", Export "file", Delete.
+        // "Enter" accepts a prompt. Known commands: SelNone, SelLayer "name", Export "file", Delete.
         public static bool RunScript(string script, bool echo)
         {
             var words = Split(script);
@@ -97,7 +97,8 @@ namespace Rhino
             {
                 string cmd = words[0].TrimStart('-', '_', '!').ToLowerInvariant();
                 var args = words.Skip(1).Where(w => !w.Equals("Enter", StringComparison.OrdinalIgnoreCase)).ToList();
-                if (cmd == "sellayer" && args.Count > 0) r = SelLayer(doc, args[0]);
+                if (cmd == "selnone") { foreach (var o in doc.Objects) o.IsSelected = false; r = Result.Success; }
+                else if (cmd == "sellayer" && args.Count > 0) r = SelLayer(doc, args[0]);
                 else if (cmd == "export" && args.Count > 0) r = Export(doc, args[0]);
                 else if (cmd == "delete") r = Delete(doc);
             }
