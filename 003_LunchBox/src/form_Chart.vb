@@ -74,6 +74,7 @@ Public Class form_Chart
                 MessageBox.Show("File saved to " & _path)
             End If
         Catch ex As Exception
+            MessageBox.Show("The chart image could not be saved: " & ex.Message)
 
         End Try
     End Sub
@@ -226,6 +227,7 @@ Public Class form_Chart
 
 
         Catch ex As Exception
+            MessageBox.Show("The chart could not be drawn: " & ex.Message)
 
         End Try
 
