@@ -136,10 +136,10 @@ Public Class GEN_ConstQuadSub
     cornerPts.Add(B)
     cornerPts.Add(C)
     cornerPts.Add(D)
-    ' Repeating the first corner closes the loop, and degree 1 keeps every segment straight.
+    ' Repeating the first corner closes the loop.
     cornerPts.Add(A)
 
-    wire = Curve.CreateControlPointCurve(cornerPts, 1)
+    wire = New PolylineCurve(cornerPts)
     wiresList.Add(wire)
 
   End Sub
@@ -181,7 +181,7 @@ Public Class GEN_ConstQuadSub
       cornerPts.Add(DD)
       cornerPts.Add(AA)
 
-      wire = Curve.CreateControlPointCurve(cornerPts, 1)
+      wire = New PolylineCurve(cornerPts)
       outputWireList.Add(wire)
 
     Next

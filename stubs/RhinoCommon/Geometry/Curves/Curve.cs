@@ -486,7 +486,7 @@ namespace Rhino.Geometry
         {
             var p = points.ToList();
             if (p.Count < 2) return null;
-            return degree <= 1 ? new PolylineCurve(p) : (Curve)NurbsCurve.Create(false, Math.Min(degree, p.Count - 1), p); // degree 1 gives a polyline (LunchBox casts it so)
+            return degree <= 1 ? new PolylineCurve(p) : (Curve)NurbsCurve.Create(false, Math.Min(degree, p.Count - 1), p); // degree 1 gives a polyline
         }
 
         // rounded corners on a polyline: radius 0 gives the sharp polyline back
