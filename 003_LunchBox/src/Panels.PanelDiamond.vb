@@ -72,6 +72,10 @@ Public Class PANEL_Diamond
         Dim diamonds As New List(Of NurbsSurface)
         Dim ends As New List(Of NurbsSurface)
 
+        If divX = 0 OrElse divY = 0 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
+            Return
+        End If
         length_surface_dom_X = 1 / divX
         length_surface_dom_Y = 1 / divY
 

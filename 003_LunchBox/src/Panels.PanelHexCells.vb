@@ -79,6 +79,10 @@ Public Class PANEL_HexCells
         Dim polygonPts5 = New List(Of Point3d)
         Dim polygonPtsP = New List(Of Point3d)
 
+        If divX = 0 OrElse divY = 0 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
+            Return
+        End If
         length_surface_dom_X = 1 / divX
         length_surface_dom_Y = 1 / divY
 

@@ -68,6 +68,10 @@ Public Class STRUCT_BraceGrid2D
         Dim xNodes As New List(Of Point3d)
 
         'Construct Items
+        If sUdiv = 0 OrElse sVdiv = 0 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
+            Return
+        End If
         Dim stepU As Double = 1 / sUdiv
         ' One step is one cell in normalized parameters, e.g. U = 10 gives 0.1. The loops run 0 to
         ' the division count inclusive, so the far edge is reached.

@@ -74,6 +74,10 @@ Public Class STRUCT_SpaceTruss
         Dim xSrfOfst As Surface = xSrf.Offset(sDepth, 0.001)
 
         'Construct Items
+        If sUdiv = 0 OrElse sVdiv = 0 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
+            Return
+        End If
         Dim stepU As Double = 1 / sUdiv
         Dim stepV As Double = 1 / sVdiv
 

@@ -79,6 +79,10 @@ Public Class STRUCT_SpaceTruss2srf
         Dim xNodes As New List(Of Point3d)
 
         'Construct Items
+        If sUdiv = 0 OrElse sVdiv = 0 Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
+            Return
+        End If
         Dim stepU As Double = 1 / sUdiv
         Dim stepV As Double = 1 / sVdiv
 

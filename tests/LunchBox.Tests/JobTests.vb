@@ -77,6 +77,7 @@ Public Class JobTests
         Assert.Equal(80, b.Count) : Assert.All(b, Sub(l) Assert.Equal(Math.Sqrt(7.25), l.Length, 9))
         Dim n = Session.Values(Of Point3d)(c, "Nodes")
         Assert.Equal(30 + 20, n.Count) : Near(2.5, 1, 0, n(1))
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Braced Grid 2-D Structure", "Srf", Rect(20, 10), "U", 0)))
     End Sub
 
     <Fact>
@@ -91,6 +92,7 @@ Public Class JobTests
         c = Run("Diagrid Structure", "Srf", Rect(20, 10), "U", 4, "V", 5, "T", False)
         Assert.Equal(20, Lines(c, "Lines").Count)
         Near(0, 0, 0, Session.Values(Of Point3d)(c, "Nodes")(0))
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Diagrid Structure", "Srf", Rect(20, 10), "U", 0)))
     End Sub
 
     <Fact>
@@ -119,6 +121,7 @@ Public Class JobTests
         ' Type True: remainder 0 of (i + j) / 3 branches along U and V, remainder 1 runs a diagonal.
         c = Run("Hexagonal Structure", "Srf", Rect(10, 10), "T", True)
         Assert.Equal(107, Lines(c, "Lines").Count)
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Hexagonal Structure", "Srf", Rect(10, 10), "U", 0)))
     End Sub
 
     <Fact>
@@ -132,6 +135,7 @@ Public Class JobTests
         Dim web = Lines(c, "Web")
         Assert.Equal(80, web.Count) : Assert.All(web, Sub(x) Assert.Equal(Math.Sqrt(32.25), x.Length, 9))
         Assert.Equal(50, Session.Values(Of Point3d)(c, "Nodes").Count)
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Space Truss Structure 1", "Srf", Rect(20, 10), "U", 0)))
     End Sub
 
     <Fact>
@@ -143,6 +147,7 @@ Public Class JobTests
         Dim web = Lines(c, "Web")
         Assert.Equal(80, web.Count) : Assert.All(web, Sub(x) Assert.Equal(Math.Sqrt(16.25), x.Length, 9))
         Assert.Equal(50, Session.Values(Of Point3d)(c, "Nodes").Count)
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Space Truss Structure 2", "Srf-A", Rect(20, 10), "Srf-B", Rect(20, 10, 3), "U", 0)))
     End Sub
 
     <Fact>
@@ -174,6 +179,7 @@ Public Class JobTests
         ' 41 diamonds of 2, 16 edge triangles of 1 and 4 corner triangles of 0.5.
         Assert.Equal(41, d.Count) : Assert.All(d, Sub(s) Assert.Equal(2.0, Area(s), 6))
         Assert.Equal(20, t.Count) : Assert.Equal(18.0, t.Sum(Function(s) Area(s)), 6)
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Diamond Panels", "Srf", Rect(10, 10), "U", 0)))
     End Sub
 
     <Fact>
@@ -187,6 +193,7 @@ Public Class JobTests
         Near(0, 5, 0, Session.Values(Of Point3d)(c, "C1")(2)) : Near(5, 0, 0, Session.Values(Of Point3d)(c, "C2")(2))
         Near(10, 5, 0, Session.Values(Of Point3d)(c, "C3")(2)) : Near(5, 10, 0, Session.Values(Of Point3d)(c, "C4")(2))
         Assert.All(Session.Values(Of Vector3d)(c, "N"), Sub(v) Near(0, 0, 1, New Point3d(v)))
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Diamond Grid", "Srf", Rect(10, 10), "U", 0)))
     End Sub
 
     <Fact>
@@ -200,6 +207,7 @@ Public Class JobTests
         ' The cell of node (1,1) runs (0,1.25), (0,0.75), (1,0.25), (2,0.75), (2,1.25), (1,1.75).
         Near(0, 1.25, 0, Corner(cells(6), 0)) : Near(1, 0.25, 0, Corner(cells(6), 2)) : Near(1, 1.75, 0, Corner(cells(6), 5))
         Assert.Equal(61, Session.Values(Of Point3d)(c, "Centers").Count)
+        Assert.Equal({"Warning: U and V divisions must not be zero."}, Session.Messages(Run("Hexagon Cells", "Srf", Rect(10, 10), "U", 0)))
     End Sub
 
     <Fact>
