@@ -118,18 +118,17 @@ Public Class GEN_ConstQuadSub
     Dim cornerPts As List(Of Point3d)
     Dim unitX As Interval
     Dim unitY As Interval
-    Dim quadSurface As NurbsSurface = Quad
 
     unitX = New Interval(0, 1)
     unitY = New Interval(0, 1)
 
-    quadSurface.SetDomain(0, unitX)
-    quadSurface.SetDomain(1, unitY)
+    Quad.SetDomain(0, unitX)
+    Quad.SetDomain(1, unitY)
 
-    Dim A As Point3d = quadSurface.PointAt(0, 0)
-    Dim B As Point3d = quadSurface.PointAt(1, 0)
-    Dim C As Point3d = quadSurface.PointAt(1, 1)
-    Dim D As Point3d = quadSurface.PointAt(0, 1)
+    Dim A As Point3d = Quad.PointAt(0, 0)
+    Dim B As Point3d = Quad.PointAt(1, 0)
+    Dim C As Point3d = Quad.PointAt(1, 1)
+    Dim D As Point3d = Quad.PointAt(0, 1)
 
     cornerPts = New List(Of Point3d)
     cornerPts.Add(A)
@@ -159,20 +158,19 @@ Public Class GEN_ConstQuadSub
 
       Dim unitX As Interval
       Dim unitY As Interval
-      Dim quadSurface As NurbsSurface = q
       unitX = New Interval(0, 1)
       unitY = New Interval(0, 1)
 
       ' Reparameterizing in place fixes the corner parameters at 0 and 1, and it also changes the
       ' surfaces in the list.
-      quadSurface.SetDomain(0, unitX)
-      quadSurface.SetDomain(1, unitY)
+      q.SetDomain(0, unitX)
+      q.SetDomain(1, unitY)
 
 
-      Dim AA As Point3d = quadSurface.PointAt(0, 0)
-      Dim BB As Point3d = quadSurface.PointAt(1, 0)
-      Dim CC As Point3d = quadSurface.PointAt(1, 1)
-      Dim DD As Point3d = quadSurface.PointAt(0, 1)
+      Dim AA As Point3d = q.PointAt(0, 0)
+      Dim BB As Point3d = q.PointAt(1, 0)
+      Dim CC As Point3d = q.PointAt(1, 1)
+      Dim DD As Point3d = q.PointAt(0, 1)
 
       cornerPts = New List(Of Point3d)
       cornerPts.Add(AA)

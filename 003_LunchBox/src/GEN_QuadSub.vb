@@ -233,18 +233,16 @@ Public Class GEN_QuadSub
     Dim unitX As Interval
     Dim unitY As Interval
 
-    Dim quadSurface As NurbsSurface = Quad
-
     unitX = New Interval(0, 1)
     unitY = New Interval(0, 1)
 
-    quadSurface.SetDomain(0, unitX)
-    quadSurface.SetDomain(1, unitY)
+    Quad.SetDomain(0, unitX)
+    Quad.SetDomain(1, unitY)
 
-    Dim A As Point3d = quadSurface.PointAt(0, 0)
-    Dim B As Point3d = quadSurface.PointAt(1, 0)
-    Dim C As Point3d = quadSurface.PointAt(1, 1)
-    Dim D As Point3d = quadSurface.PointAt(0, 1)
+    Dim A As Point3d = Quad.PointAt(0, 0)
+    Dim B As Point3d = Quad.PointAt(1, 0)
+    Dim C As Point3d = Quad.PointAt(1, 1)
+    Dim D As Point3d = Quad.PointAt(0, 1)
 
     cornerPts = New List(Of Point3d)
     cornerPts.Add(A)
