@@ -65,7 +65,6 @@ Public Class STRUCT_Truss
         ' With N = 10, div is 0.1 and the stations fall at parameters 0, 0.1, ... 1.0, which gives
         ' 11 stations.
         Dim div As Double = 1 / iNum ' Division Interval for the Primary Structure
-        Dim divLen As Double = 1 / iNum ' Division Interval for the Braces
 
         Dim dom As New Rhino.Geometry.Interval(0, 1)
         ' Setting both domains to 0..1 lets the same parameter pick matching stations on each
