@@ -79,11 +79,11 @@ Public Class PANEL_DiamondGrid
         Dim midPt As New List(Of Point3d)
         Dim normal As New List(Of Vector3d)
 
-        ' In VB, / divides as Double even with Integer operands, so divX = 4 gives a step of 0.25.
         If divX = 0 OrElse divY = 0 Then
             AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "U and V divisions must not be zero.")
             Return
         End If
+        ' In VB, / divides as Double even with Integer operands, so divX = 4 gives a step of 0.25.
         length_surface_dom_X = 1 / divX
         length_surface_dom_Y = 1 / divY
 
