@@ -174,8 +174,19 @@ namespace Parakeet
                     S1 = PE.Count - 1;
                 }
 
-                // PE[S1] is read without a check. A ray with no valid crossing leaves PE empty and
-                // S1 at -1.
+                // A negative shift takes the nearest crossing.
+                if (S1 < 0)
+                {
+                    S1 = 0;
+                }
+
+                // A ray with no valid crossing is left out of the pattern.
+                if (PE.Count == 0)
+                {
+                    UP.Clear();
+                    continue;
+                }
+
                 Curve CL = Crvp[i].Trim(0, PE[S1]);
 
                 Vector3d directionVector = CL.PointAtNormalizedLength(1.0) - CL.PointAtNormalizedLength(0.0);
@@ -269,6 +280,12 @@ namespace Parakeet
             if (!DA.GetData(4, ref S)) { return; }
             if (!DA.GetData(5, ref G)) { return; }
 
+            // A negative shift pairs each edge's rays with each other, as a shift of 0 does.
+            if (S < 0)
+            {
+                S = 0;
+            }
+
             // construct output arrays
 
             List<Polyline> PP = new List<Polyline>();
@@ -317,7 +334,8 @@ namespace Parakeet
                 double S0 = 0;
 
                 // The first ray of edge i and the second ray of edge i + S are trimmed where they meet.
-                // When there are two or more crossings, the second is used.
+                // When there are two or more crossings, the second is used; with none, the ray is
+                // left out.
                 CurveIntersections LPT = Intersection.CurveCurve(LP[i, 0].ToNurbsCurve(), LP[i + S, 1].ToNurbsCurve(), 0.0001, 0.0001);
 
                 if (LPT.Count > 1)
@@ -325,7 +343,7 @@ namespace Parakeet
                     double UPR = LPT[1].ParameterA;
                     SP[i, 0] = LP[i, 0].Trim(new Interval(S0, UPR));
                 }
-                else
+                else if (LPT.Count > 0)
                 {
                     double UPR = LPT[0].ParameterA;
                     SP[i, 0] = LP[i, 0].Trim(new Interval(S0, UPR));
@@ -338,7 +356,7 @@ namespace Parakeet
 
                     SP[(i + S) % Plg.GetSegments().Length, 1] = LP[i + S, 1].Trim(new Interval(S0, UP1));
                 }
-                else
+                else if (LPT1.Count > 0)
                 {
                     double UP1 = LPT1[0].ParameterA;
                     SP[(i + S) % Plg.GetSegments().Length, 1] = LP[i + S, 1].Trim(new Interval(S0, UP1));

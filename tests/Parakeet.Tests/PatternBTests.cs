@@ -164,6 +164,9 @@ namespace Parakeet.Tests
             At(p[0].PointAtStart, 5, 0); At(p[0].PointAtEnd, 5 - s * Math.Sin(0.25), s * Math.Cos(0.25));
             At(p[7].PointAtEnd, 5 - s * Math.Sin(0.25), s * Math.Cos(0.25));
             Assert.Empty(Out(Solve("StarPatternI", "C", Square(), "D", 2.0))); // offset outside 0..1: no rays
+            Assert.Equal(8, Out(Solve("StarPatternI", "C", Square(), "S", -1)).Count); // a negative shift takes the nearest crossing
+            var c = Solve("StarPatternI", "C", Square(), "A", 2.0); // rays turned outward meet nothing and are left out
+            Assert.Empty(Out(c)); Assert.Empty(Session.Messages(c));
         }
 
         [Fact]
@@ -182,6 +185,9 @@ namespace Parakeet.Tests
             Assert.All(p, c => Assert.Equal(p[0].GetLength(), c.GetLength(), 6));
             var q = Out(Solve("StarPatternII", "C", Poly(0, 0, 8, 0, 10, 6, 2, 8, 0, 0), "S", 1)); // irregular cell
             for (int i = 0; i < 4; i++) At(q[2 * i].PointAtEnd, q[(2 * i + 3) % 8].PointAtEnd.X, q[(2 * i + 3) % 8].PointAtEnd.Y); // edge i's first ray ends where edge i + 1's second does
+            Assert.Equal(12, Out(Solve("StarPatternII", "C", hex, "S", -1)).Count); // as a shift of 0
+            var c = Solve("StarPatternII", "C", Square(), "A", 2.0); // rays turned outward meet nothing and are left out
+            Assert.Empty(Out(c)); Assert.Empty(Session.Messages(c));
         }
 
         [Fact]
