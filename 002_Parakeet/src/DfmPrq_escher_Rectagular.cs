@@ -154,8 +154,8 @@ namespace Parakeet
                     {
                         // This normalises each summed distance into 0..1 across the whole grid.
                         // With min 2 and max 6, a value of 5 gives 0.75, which is then used as the
-                        // tween parameter for that edge.
-                        Mtrans[i, j] = (Mdist[i, j] - min) / (max - min);
+                        // tween parameter for that edge. When every sum is equal, every edge takes 0.
+                        Mtrans[i, j] = max == min ? 0 : (Mdist[i, j] - min) / (max - min);
                     }
 
                 }

@@ -379,6 +379,9 @@ namespace Parakeet.Tests
             Cells(r, 4, 1);
             Assert.All(r, k => Assert.Equal(4 * ZigLen, k.GetLength(), 4));
             At(r[3].PointAtStart, 1, 1);
+            // one cell, the meta point at its centre: every edge is as far, and takes the first curve
+            var one = Out(Solve("MetaEscherQuad", "C1", Zig.DuplicateCurve(), "C2", Zig.DuplicateCurve(), "MP", new Point3d(0.5, 0.5, 0), "Ex", 1, "Ey", 1)).Single();
+            Assert.Equal(4 * ZigLen, one.GetLength(), 4);
         }
 
         [Fact]
