@@ -233,8 +233,8 @@ namespace Parakeet
                 {
                     // Rescales the sums so the nearest edge gets 0 and the farthest gets 1. For
                     // example, with min 2 and max 6, a sum of 3 maps to 0.25. That value is the
-                    // tween parameter for the edge.
-                    Dist_norm[i, l] = (Dist[i, l] - min) / (max - min);
+                    // tween parameter for the edge. When every sum is equal, every edge takes 0.
+                    Dist_norm[i, l] = max == min ? 0 : (Dist[i, l] - min) / (max - min);
                 }
             }
 

@@ -209,9 +209,8 @@ namespace Parakeet
                         // Normalises each sum into [0, 1] over the whole grid: the closest edge
                         // gets 0 (first curve in each list) and the farthest gets 1 (last curve).
                         // For min = 2 and max = 10, a sum of 6 maps to 0.5. If every sum is equal,
-                        // max - min is 0 and the result is NaN, which matches no interval in
-                        // TweenCurve.
-                        sumOfDistsRemapped[j, i] = (sumOfDists[j, i] - min)/(max - min);
+                        // every edge gets 0.
+                        sumOfDistsRemapped[j, i] = max == min ? 0 : (sumOfDists[j, i] - min)/(max - min);
                     }
                 }
 

@@ -279,8 +279,8 @@ namespace Parakeet
                 for (int j = 0; j < 6; j++)
                 {
                     // Maps the nearest half-edge to 0 and the farthest to 1; for distances 2, 5
-                    // and 8 the results are 0, 0.5 and 1.
-                    distancePercent[i, j] = (distance[i, j] - minDist) / (maxDist - minDist);
+                    // and 8 the results are 0, 0.5 and 1. When every distance is equal, all get 0.
+                    distancePercent[i, j] = maxDist == minDist ? 0 : (distance[i, j] - minDist) / (maxDist - minDist);
                 }
             }
             #endregion
