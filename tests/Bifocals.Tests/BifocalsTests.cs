@@ -56,6 +56,12 @@ namespace Bifocals.Tests
             Assert.Equal(GH_ObjectResponse.Handled, DoubleClick(bifocals));
             Assert.Equal("Inactive", bifocals.Message);
             Assert.Empty(Labels(s));
+
+            // with a second document on the active canvas, the labels still go from their own
+            var (s2, _, b2) = Setup();
+            new Session();
+            DoubleClick(b2);
+            Assert.Empty(Labels(s2));
         }
 
         [Fact]

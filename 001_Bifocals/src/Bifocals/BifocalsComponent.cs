@@ -236,7 +236,7 @@ namespace Bifocals
 
         private void Doc_ObjectsDeleted(object sender, GH_DocObjectEventArgs e)
         {
-            GH_Document doc = Instances.ActiveCanvas.Document;
+            GH_Document doc = sender as GH_Document;
 
             foreach (IGH_DocumentObject obj in e.Objects)
             {
@@ -354,12 +354,14 @@ namespace Bifocals
         private void removeAnnotations()
         {
 
-            //Def doesn't work with multiple docs open
-            GH_Document doc = Instances.ActiveCanvas.Document;
-
             if (annotatedGroups != null && annotatedGroups.Count > 0)
             {
-                doc.RemoveObjects(annotatedGroups, false);
+                // Each label is removed from the document that holds it, which need not be the
+                // active canvas's.
+                foreach (GH_Group grp in annotatedGroups)
+                {
+                    grp.OnPingDocument()?.RemoveObjects(new[] { grp }, false);
+                }
             }
             // Reset even when nothing was removed, so the list never holds groups from an earlier
             // pass.
