@@ -127,9 +127,9 @@ namespace Parakeet
             for (int i = 0; i < baseMesh.TopologyEdges.Count; i++)
             {
                 // Every topology edge has exactly two end vertices, so each LP branch always holds
-                // two entries in start, end order.
-                tree.Add(baseMesh.TopologyEdges.GetTopologyVertices(i)[0], new GH_Path(i));
-                tree.Add(baseMesh.TopologyEdges.GetTopologyVertices(i)[1], new GH_Path(i));
+                // two entries in start, end order; each is the first mesh vertex at that end.
+                tree.Add(baseMesh.TopologyVertices.MeshVertexIndices(baseMesh.TopologyEdges.GetTopologyVertices(i)[0])[0], new GH_Path(i));
+                tree.Add(baseMesh.TopologyVertices.MeshVertexIndices(baseMesh.TopologyEdges.GetTopologyVertices(i)[1])[0], new GH_Path(i));
             }
             LP = tree;
             //Line-Line topology
@@ -161,9 +161,9 @@ namespace Parakeet
             DataTree<int> tree3 = new DataTree<int>();
             for (int i = 0; i < baseMesh.Vertices.Count; i++)
             {
-                // PP, PL and PF loop over raw vertices while LP gives topology vertex indices; PL
-                // maps each raw vertex to its topology vertex before comparing, and the two
-                // numberings only agree when the mesh has no duplicate vertices at the same location.
+                // PP, PL and PF loop over raw vertices; PL maps each raw vertex to its topology
+                // vertex before comparing, and LP gives the first raw vertex of each topology vertex,
+                // so its point indices refer to the Vertices output.
                 tree3.AddRange(baseMesh.Vertices.GetConnectedVertices(i), new GH_Path(i));
             }
             PP = tree3;

@@ -351,6 +351,9 @@ namespace Parakeet.Tests
             c = Solve("Mesh Topology", "M", m);
             Assert.Equal(Branch(c, "PL", 1), Branch(c, "PL", 4));
             Assert.Equal(Branch(c, "PL", 2), Branch(c, "PL", 7));
+            // LP indexes the Vertices output: each edge's ends
+            List<Point3d> v = Out<Point3d>(c); List<Line> e = Out<Line>(c, 1);
+            for (int j = 0; j < e.Count; j++) Assert.Equal(new[] { e[j].From, e[j].To }, Branch(c, "LP", j).Select(k => v[k]));
         }
 
         [Fact]

@@ -157,6 +157,7 @@ namespace Rhino.Geometry.Collections
         readonly Mesh m;
         internal MeshTopologyVertexList(Mesh mesh) { m = mesh; }
         public int TopologyVertexIndex(int vertexIndex) => m.Topo.VT[vertexIndex];
+        public int[] MeshVertexIndices(int topologyVertexIndex) => m.Topo.TV[topologyVertexIndex].ToArray();
     }
 
     public class MeshTopologyEdgeList
