@@ -162,8 +162,8 @@ namespace Parakeet
             for (int i = 0; i < baseMesh.Vertices.Count; i++)
             {
                 // PP, PL and PF loop over raw vertices; PL maps each raw vertex to its topology
-                // vertex before comparing, and LP gives the first raw vertex of each topology vertex,
-                // so its point indices refer to the Vertices output.
+                // vertex before comparing, and LP and FP give the first raw vertex of each topology
+                // vertex, so every point index refers to the Vertices output.
                 tree3.AddRange(baseMesh.Vertices.GetConnectedVertices(i), new GH_Path(i));
             }
             PP = tree3;
@@ -195,9 +195,9 @@ namespace Parakeet
             DataTree<int> tree6 = new DataTree<int>();
             for (int i = 0; i < baseMesh.Faces.Count; i++)
             {
-               // Gives topology vertex indices for the face corners: three for a triangle, four
-               // for a quad.
-               tree6.AddRange(baseMesh.Faces.GetTopologicalVertices(i), new GH_Path(i));
+               // Gives the face corners' topology vertices, each as its first mesh vertex: three
+               // for a triangle, four for a quad.
+               tree6.AddRange(baseMesh.Faces.GetTopologicalVertices(i).Select(v => baseMesh.TopologyVertices.MeshVertexIndices(v)[0]), new GH_Path(i));
             }
             FP = tree6;
             //Face-Line Topology

@@ -351,9 +351,10 @@ namespace Parakeet.Tests
             c = Solve("Mesh Topology", "M", m);
             Assert.Equal(Branch(c, "PL", 1), Branch(c, "PL", 4));
             Assert.Equal(Branch(c, "PL", 2), Branch(c, "PL", 7));
-            // LP indexes the Vertices output: each edge's ends
+            // LP and FP index the Vertices output: each edge's ends, each face's corners
             List<Point3d> v = Out<Point3d>(c); List<Line> e = Out<Line>(c, 1);
             for (int j = 0; j < e.Count; j++) Assert.Equal(new[] { e[j].From, e[j].To }, Branch(c, "LP", j).Select(k => v[k]));
+            Assert.Equal(new[] { 1, 5, 6, 2 }, Branch(c, "FP", 1));
         }
 
         [Fact]
