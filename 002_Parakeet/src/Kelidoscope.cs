@@ -91,10 +91,10 @@ namespace Parakeet
                 double ang = Math.PI / divitr;
                 Vector3d vcL = vec;
                 Vector3d vcR = vec;
-                // Two rays turned ±half-angle from the axis are met with the unbounded line of the
-                // far edge, giving the other two wedge corners.
-                vcL.Rotate(-ang, bp.ZAxis);
-                vcR.Rotate(ang, bp.ZAxis);
+                // Two rays turned ±half-angle from the axis, about the working plane's own Z, are
+                // met with the unbounded line of the far edge, giving the other two wedge corners.
+                vcL.Rotate(-ang, Vector3d.ZAxis);
+                vcR.Rotate(ang, Vector3d.ZAxis);
                 Line RL = new Line(pt2, vcL, 1);
                 Line LL = new Line(pt2, vcR, 1);
                 double Rp; double Lp;

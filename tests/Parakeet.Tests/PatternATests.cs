@@ -258,6 +258,10 @@ namespace Parakeet.Tests
             Assert.Equal(12, k.Count(x => Math.Abs(x.GetLength() - 4.260636) < 1e-5));
             Assert.Equal(12, k.Count(x => Math.Abs(x.GetLength() - 1.882772) < 1e-5));
             At(k[2].PointAtStart, 5.804252, 5.804252); At(k[2].PointAtEnd, 2.13592, 7.971361);
+            // on the XZ plane the same wedge pieces are laid out in that plane
+            var xz = Crv(Run("Kelidoscope", "P", "0,0,0,1,0,0,0,0,1", "Crs", "0,0,0;10,0,0", "Crs", "0,2,0;10,8,0", "Cn", 6, "A", 0.01), "KP");
+            Assert.Equal(24, xz.Count);
+            At(xz[2].PointAtStart, 5.804252, 0, 5.804252); At(xz[2].PointAtEnd, 2.13592, 0, 7.971361);
             Assert.Empty(Crv(Run("Kelidoscope", "Crs", "0,0,0;10,0,0"), "KP"));   // needs two curves
         }
 
