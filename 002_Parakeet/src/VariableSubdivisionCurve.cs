@@ -50,8 +50,9 @@ namespace Parakeet
 			var plCrv					= new PolylineCurve();
 
 			// Only tolerance and maximum count are passed; zero for other limits leaves them
-			// unused, so bends get more points and straight runs fewer.
-			CrvSegments					= CV[0].ToPolyline(0, 0, 0.0, 0.0, 0.0, Telorance, 0.0, ME, true).DuplicateSegments().ToList();
+			// unused, so bends get more points and straight runs fewer. The count becomes a
+			// minimum edge length of the curve's length over ME, so there are at most ME edges.
+			CrvSegments					= CV[0].ToPolyline(0, 0, 0.0, 0.0, 0.0, Telorance, CV[0].GetLength() / ME, 0.0, true).DuplicateSegments().ToList();
 
 
 

@@ -101,16 +101,16 @@ namespace Parakeet.Tests
         }
 
         [Fact]
-        public void DivideCurveVariable_CircleWithinSag_MaxEdgeIsALength()
+        public void DivideCurveVariable_CircleWithinSag_MaxEdgeCountCapsTheSegments()
         {
             var p = Session.Values<Point3d>(Solve("DivideVar", "C", new ArcCurve(new Circle(Point3d.Origin, 10)), "T", 0.1, "ME", 1000.0), "P");
             Assert.InRange(p.Count, 24, 200); // sag 0.1 on r=10 needs at least 23 segments
             At(p[0], 10, 0); At(p[p.Count - 1], 10, 0);
             Assert.All(p, q => Assert.Equal(10, q.DistanceTo(Point3d.Origin), 9));
             for (int i = 0; i + 1 < p.Count; i++) Assert.True(10 - ((p[i] + p[i + 1]) / 2).DistanceTo(Point3d.Origin) <= 0.1);
-            // ME = 2 caps the edge length: 10 -> 5 edges of 2, 5 -> 3 edges of 5/3
-            var q2 = Session.Values<Point3d>(Solve("DivideVar", "C", Poly(0, 0, 10, 0, 10, 5), "T", 0.0, "ME", 2.0), "P");
-            Pts(new Polyline(q2), 0, 0, 2, 0, 4, 0, 6, 0, 8, 0, 10, 0, 10, 5 / 3.0, 10, 10 / 3.0, 10, 5);
+            // ME = 20 caps the count: a sag of 0.01 would take 28 segments, ME gives 20 at most
+            var q2 = Session.Values<Point3d>(Solve("DivideVar", "C", new ArcCurve(new Circle(Point3d.Origin, 10)), "T", 0.01, "ME", 20.0), "P");
+            Assert.InRange(q2.Count, 2, 21);
         }
 
         [Fact]

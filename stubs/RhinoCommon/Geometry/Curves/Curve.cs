@@ -376,7 +376,7 @@ namespace Rhino.Geometry
                 Point3d pa = PointAt(a), pb = PointAt(b); var ch = new Line(pa, pb);
                 double len = pa.DistanceTo(pb);
                 int k = maxEdgeLength > 0 && len > maxEdgeLength ? (int)Math.Ceiling(len / maxEdgeLength) : 2; // even pieces under the length limit
-                bool split = depth < 12 && (minEdgeLength <= 0 || len / k >= minEdgeLength) && (
+                bool split = depth < 12 && (minEdgeLength <= 0 || pa.DistanceTo(PointAt(a + (b - a) / k)) >= minEdgeLength) && ( // the edge a split would make
                     (maxEdgeLength > 0 && len > maxEdgeLength) ||
                     (tolerance > 0 && new[] { 0.25, 0.5, 0.75 }.Any(f => ch.DistanceTo(PointAt(a + (b - a) * f), true) > tolerance)) ||
                     (maxAngleRadians > 0 && Vector3d.VectorAngle(DerivAt(a), DerivAt(b - 1e-9 * (b - a))) > maxAngleRadians));
