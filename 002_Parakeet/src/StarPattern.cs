@@ -167,17 +167,12 @@ namespace Parakeet
                 // Sorting the parameters makes S1 mean "trim at the S1-th nearest valid crossing".
                 // S1 is clamped to the last one.
                 List<double> PE = UP.OrderBy(p => p).ToList();
-                int S1 = S;
+                // A negative shift takes the nearest crossing.
+                int S1 = Math.Max(S, 0);
 
                 if (S > PE.Count - 1)
                 {
                     S1 = PE.Count - 1;
-                }
-
-                // A negative shift takes the nearest crossing.
-                if (S1 < 0)
-                {
-                    S1 = 0;
                 }
 
                 // A ray with no valid crossing is left out of the pattern.
